@@ -20,14 +20,6 @@ Partial Public Class Reports
        Return String.Join(",", items.ToArray())
    End Function
 
-   Private Shared Function ToSortColumns(ByVal psColumns As String) As String
-       If psColumns Is Nothing Then Return psColumns
-       For Each c As Char In psColumns
-           If Not (Char.IsLetterOrDigit(c) OrElse c = "_"c OrElse c = "."c OrElse c = ","c OrElse c = " "c OrElse c = "$"c) Then Return " "
-       Next
-       Return psColumns
-   End Function
-
    ''' <summary>
    ''' Reterived records of Designation Wise Pendency
    ''' </summary>

@@ -449,7 +449,7 @@ Partial Public Class Reports
         Dim lsCondition As String
         Try
             lsCommand = " Select week, Sum (Total) as [Total Files], Sum (NotCheck) as [Not Formated] , Sum (Correct) as [Pre Formated] "
-            lsCommand = lsCommand & " From DBO.GetAllWeeksInMonth(" & clsFunctions.GetQuote(dFromDate, False) & "," & clsFunctions.GetQuote(ToDate, False) & ") Group By week Order By Week "
+            lsCommand = lsCommand & " From DBO.GetAllWeeksInMonth(" & clsEnums.GetQuote(dFromDate, False) & "," & clsEnums.GetQuote(ToDate, False) & ") Group By week Order By Week "
             Return clsDataAccessFunctions.GetData(lsCommand.ToString(), "", Nothing, "TCDataSource")
         Catch ex As Exception
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.Report", "Reports", "GetWeeklyReport", ex.Message)

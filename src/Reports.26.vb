@@ -23,7 +23,7 @@ Partial Public Class Reports
         Try
             strQ = " Select week, Sum (Total) as [Total Files], Sum (ScrutinyCanNotDone) as [Scrutiny Can Not Done], Sum (PassInRules) as [Pass In Rules] ,   "
             strQ += " Sum (FailedInRules) as [Failed In Rules], Sum (ScrutinyPending) as [Scrutiny Pending]  "
-            strQ += " From DBO.GetAllApprovalInMonth(" & clsFunctions.GetQuote(dFromDate, False) & "," & clsFunctions.GetQuote(ToDate, False) & ") Group By week Order By Week "
+            strQ += " From DBO.GetAllApprovalInMonth(" & clsEnums.GetQuote(dFromDate, False) & "," & clsEnums.GetQuote(ToDate, False) & ") Group By week Order By Week "
             dsReport = clsDataAccessFunctions.GetData(strQ.ToString, "", Nothing, "TCDataSource")
 
         Catch ex As Exception
@@ -218,12 +218,12 @@ Partial Public Class Reports
             If blnNeedOfPerson Then strQ.Append(" And P.PostId>0 AND P.DeptId=1 ")
 
             If psVillage <> "ALL" Then strQ.Append(" And AreaCode=").Append(SafeSqlList(psVillage))
-            If psProposalType <> "ALL" Then strQ.Append(" And ProposalType=").Append(clsFunctions.GetQuote(psProposalType, False))
-            If psProposalUSe <> "ALL" Then strQ.Append(" And ProposedProject=").Append(clsFunctions.GetQuote(psProposalUSe, False))
+            If psProposalType <> "ALL" Then strQ.Append(" And ProposalType=").Append(clsEnums.GetQuote(psProposalType, False))
+            If psProposalUSe <> "ALL" Then strQ.Append(" And ProposedProject=").Append(clsEnums.GetQuote(psProposalUSe, False))
             If psProposalStatus <> "ALL" Then strQ.Append(" And ProposalStatus in(").Append(SafeSqlList(psProposalStatus)).Append(")")
 
-            If psWardId <> "ALL" Then strQ.Append(" And WardId=").Append(clsFunctions.GetQuote(psWardId, False))
-            If psCurrentDesigId <> "ALL" Then strQ.Append(" And CurrentDesignationId=").Append(clsFunctions.GetQuote(psCurrentDesigId, False))
+            If psWardId <> "ALL" Then strQ.Append(" And WardId=").Append(clsEnums.GetQuote(psWardId, False))
+            If psCurrentDesigId <> "ALL" Then strQ.Append(" And CurrentDesignationId=").Append(clsEnums.GetQuote(psCurrentDesigId, False))
             ' The employee filter is applied only when Person is joined. Otherwise psEmpId is
             ' ignored.
             If psEmpId <> "ALL" And blnNeedOfPerson Then strQ.Append(" And P.PersonId in(").Append(SafeSqlList(psEmpId)).Append(")")

@@ -22,7 +22,7 @@ Partial Public Class Reports
 
             msSelectQuery = "select ProposalID , TotalInward, CaseType , BCPNO , ProposalType , ProposedProject ," & _
                         " WardID , Amount , Area, ChallanDate, VerificationDate, TempNo, LocationName from " & _
-                        "DBO.ScrutinyRevenue(" & iBudgetID & "," & ChallanStatus & "," & clsFunctions.GetQuote(pdtFromDate, False) & "," & clsFunctions.GetQuote(pdtToDate, False) & ")"
+                        "DBO.ScrutinyRevenue(" & iBudgetID & "," & ChallanStatus & "," & clsEnums.GetQuote(pdtFromDate, False) & "," & clsEnums.GetQuote(pdtToDate, False) & ")"
 
             Return clsDataAccessFunctions.GetData(msSelectQuery.ToString, "", Nothing, "TCDataSource")
         Catch ex As Exception
@@ -35,7 +35,7 @@ Partial Public Class Reports
         Try
 
             msSelectQuery = "select Sum(TotalInward) As TotalInward , Sum(Amount) as Amount  , Sum(Area) As Area from " & _
-                        "DBO.ScrutinyRevenue(" & iBudgetID & "," & ChallanStatus & "," & clsFunctions.GetQuote(pdtFromDate, False) & "," & clsFunctions.GetQuote(pdtToDate, False) & ")"
+                        "DBO.ScrutinyRevenue(" & iBudgetID & "," & ChallanStatus & "," & clsEnums.GetQuote(pdtFromDate, False) & "," & clsEnums.GetQuote(pdtToDate, False) & ")"
 
             Return clsDataAccessFunctions.GetData(msSelectQuery.ToString, "", Nothing, "TCDataSource")
         Catch ex As Exception
@@ -65,7 +65,7 @@ Partial Public Class Reports
                 pdtToDate = Now()
             End If
             If ChallanStatus <> "-1" Then
-                msSelectQuery += " And Mst1.Type In(" & clsFunctions.GetQuote(msType, False) & ") "
+                msSelectQuery += " And Mst1.Type In(" & clsEnums.GetQuote(msType, False) & ") "
             End If
             msSelectQuery += clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "BT.VerificationDate", " AND ", " BETWEEN ")
 

@@ -3,11 +3,6 @@ Imports RALNETEC.DataAccess.clsDataAccessFunctions
 Imports System.Data.OracleClient
 Partial Public Class Reports
 
-    Public Enum BudgetHeadType
-        WithChild = 1
-        WithOutChild
-    End Enum
-
     Public Function GetBudgetDetailsNew(Optional ByVal sPropTyp As String = "ALL", Optional ByVal sCaseType As String = "ALL", Optional ByVal psProposedProject As String = "ALL", Optional ByVal sBCPNO As String = "ALL", Optional ByVal piPlotArea As Double = 0, Optional ByVal piPlotSize As Double = 1000, Optional ByVal piProposalStatus As Integer = 0, Optional ByVal iPaymentStatus As ChallanPaymentStatus = ChallanPaymentStatus.ALL, Optional ByVal psBudgetID As String = "All", Optional ByVal pdtFromDate As Date = #1/1/1900#, Optional ByVal pdtToDate As Date = #1/1/1900#, Optional ByVal psSortOnColumn As String = "", Optional ByVal SortBy As SortOrd = SortOrd.ASCENDING, Optional ByVal msFilterOn As DateType = DateType.PaymentDate, Optional ByVal menBudgetHeadType As BudgetHeadType = BudgetHeadType.WithChild, Optional ByVal msOrgShortName As String = "", Optional ByVal msZoneId As String = "") As DataSet
         Dim mstrSQL As String
         Try

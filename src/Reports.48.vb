@@ -42,8 +42,7 @@ Partial Public Class Reports
             lsSQL.Append(" Where BP.ProposalStatus=3 ANd TD.ApplicationType=2 And TD.TrStatus=3 ")
 
             If (Trim(psDRCType) <> "") Then
-                ' ToSqlInList throws on any token that is neither numeric nor single-quoted. The
-                ' Catch below logs it and the report returns Nothing.
+                ' ToSqlInList keeps whole numbers and quotes every other token.
                 lsSQL.Append(" AND TD.DRCTYPE  in (").Append(ToSqlInList(psDRCType)).Append(")")
             End If
             If (Trim(psDRCNO) <> "") Then
@@ -333,31 +332,6 @@ Partial Public Class Reports
 #End Region
 
     ''' <summary>
-    ''' Turns a comma-separated list into SQL IN items. Numbers pass unchanged, single-quoted tokens
-    ''' get their inner apostrophes doubled, and anything else throws. Example: " 1, -2.5 ,'O'K'"
-    ''' gives "1,-2.5,'O''K'".
-    ''' </summary>
-    Private Shared Function ToSqlInList(ByVal psValues As String) As String
-        Dim lsItems As New System.Collections.Generic.List(Of String)
-        For Each lsToken As String In psValues.Split(","c)
-            Dim lsItem As String = lsToken.Trim()
-            Dim ldValue As Decimal
-            ' With invariant culture only digits, a leading sign and "." pass. Values like "1e3"
-            ' are rejected.
-            If Decimal.TryParse(lsItem, System.Globalization.NumberStyles.AllowLeadingSign Or System.Globalization.NumberStyles.AllowDecimalPoint, System.Globalization.CultureInfo.InvariantCulture, ldValue) Then
-                lsItems.Add(lsItem)
-            ElseIf lsItem.Length >= 2 AndAlso lsItem.StartsWith("'") AndAlso lsItem.EndsWith("'") Then
-                lsItems.Add("'" & lsItem.Substring(1, lsItem.Length - 2).Replace("'", "''") & "'")
-            Else
-                ' Empty tokens, as from "1,,2" or a trailing comma, also end here. So do bare
-                ' words such as abc.
-                Throw New ArgumentException("Invalid list value: " & lsItem)
-            End If
-        Next
-        Return String.Join(",", lsItems)
-    End Function
-
-    ''' <summary>
     ''' Expects values separated by "','", with the caller adding the outer quotes. Apostrophes
     ''' inside a value are doubled, e.g. "O'Neil','X" gives "O''Neil','X". An empty input gives one
     ''' empty value.
@@ -398,6 +372,19 @@ Partial Public Class Reports
         SiteVisitDate = 6
         PaymentDate = 7
         DocReceivedDate = 8
+        ApprovedDate = ApprovalDate
+        SanctionDate = SanctionedDate
+        ProposalDate = 9
+        ApproveDate = 10
+        ServiceDate = 11
+        SubDivisionLayoutDate = 12
+        CCDate = 13
+        PaymentDateonly = 14
+        CommencementDate = 15
+        ProposedDated = 16
+        ReceivedDate = 17
+        BetweenScrutiny = 18
+        BetweenPreSub = 19
     End Enum
 
     Public Enum HardCoprReceived As Integer
@@ -429,6 +416,18 @@ Partial Public Class Reports
         ProposalSanctionReport = 3
         case4 = 4
         PrintingCell = 5
+        PrintCellReport = PrintingCell
+        AreaWiseSanctionReport = AreaWiseSanactionReport
+        IllegalConstructionSummary = 6
+        AllApprovedCaseReport = 7
+        MonthWiseAreaSanctionReprot = 8
+        SanctionedList = 9
+        ZoneWiseProposalReceivedSanctioned = 10
+        MonthLandLocationWiseReport = 11
+        AllApplicationCardTypeMonthWiseREport = 12
+        LandLocationWiseReport = 13
+        KeywiseSanctionReport = 14
+        OverAllReport = 15
     End Enum
 
     Public Enum SanctionLimit As Integer
@@ -436,6 +435,12 @@ Partial Public Class Reports
         Intime = 1
         Warning = 2
         Overdue = 3
+        SPL = 4
+        NonImc = 5
+        IMC = 6
+        Normal = 7
+        Deviated = 8
+        DeliberatelyDeviated = 9
     End Enum
 
     Public Enum SortOrd As Integer

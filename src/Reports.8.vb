@@ -106,7 +106,7 @@ Partial Public Class Reports
                 ' GetStatus, so every query built here works only as a subquery inside that
                 ' SELECT.
                 lsb.Append(" AND MT.TargetId = OrgPerson.ID ")
-                lsb.Append(RALNETEC.Verification.clsEnums.GetDateRangeFilteration(mdFromDate, mdToDate, " MF.InwardDate ", " AND ", " BETWEEN "))
+                lsb.Append(clsEnums.GetDateRangeFilteration(mdFromDate, mdToDate, " MF.InwardDate ", " AND ", " BETWEEN "))
 
 
             End If
@@ -115,19 +115,19 @@ Partial Public Class Reports
                 ' Outward means the person is the flow source, filtered by outward date.
                 lsb.Append(" AND Msg.State NOT IN (3)  ").Append(" AND MF.MsgFlowSrcId = OrgPerson.ID  ")
                 lsb.Append(" AND PROP.CaseTrack = '").Append(Replace(psCaseTrack, "'", "''")).Append("' ")
-                lsb.Append(RALNETEC.Verification.clsEnums.GetDateRangeFilteration(mdFromDate, mdToDate, " MF.OutwardDate ", " AND ", " BETWEEN "))
+                lsb.Append(clsEnums.GetDateRangeFilteration(mdFromDate, mdToDate, " MF.OutwardDate ", " AND ", " BETWEEN "))
             End If
 
             If aiProcessOutwardApproved = 3 Then  'Approved
                 lsb.Append(" AND Msg.State IN (3)  ").Append(" AND MF.MsgFlowSrcId = OrgPerson.ID  ")
-                lsb.Append(RALNETEC.Verification.clsEnums.GetDateRangeFilteration(mdFromDate, mdToDate, " PROP.ApprovalDate ", " AND ", " BETWEEN "))
+                lsb.Append(clsEnums.GetDateRangeFilteration(mdFromDate, mdToDate, " PROP.ApprovalDate ", " AND ", " BETWEEN "))
             End If
 
             ' This branch never refers to OrgPerson, so AllApproved has the same value for every
             ' piPersonID.
             If aiProcessOutwardApproved = 4 Then  'OutWard(All) + Approved
                 lsb.Append("  AND Msg.State IN (3)   ").Append(" AND MT.ResponderActive IN ('1', '2') ")
-                lsb.Append(RALNETEC.Verification.clsEnums.GetDateRangeFilteration(mdFromDate, mdToDate, " PROP.ApprovalDate ", " AND ", " BETWEEN "))
+                lsb.Append(clsEnums.GetDateRangeFilteration(mdFromDate, mdToDate, " PROP.ApprovalDate ", " AND ", " BETWEEN "))
             End If
 
             ' On an exception this returns Nothing after logging.
@@ -270,13 +270,13 @@ Partial Public Class Reports
             ' DateType outside these four adds no date or payment condition.
             Select Case iDateType
                 Case DateType.ApprovalDate
-                    lsb.Append(RALNETEC.Verification.clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "ApprovalDate", " AND ", " BETWEEN ") & "  AND PaymentDate <> '01/01/1900' ")
+                    lsb.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "ApprovalDate", " AND ", " BETWEEN ") & "  AND PaymentDate <> '01/01/1900' ")
                 Case DateType.InwardDate
-                    lsb.Append(RALNETEC.Verification.clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "InwardDate", " AND ", " BETWEEN ") & "  AND PaymentDate <> '01/01/1900' ")
+                    lsb.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "InwardDate", " AND ", " BETWEEN ") & "  AND PaymentDate <> '01/01/1900' ")
                 Case DateType.CCDate
-                    lsb.Append(RALNETEC.Verification.clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "CCDate", " AND ", " BETWEEN ") & "    AND CCNo <> ''  AND CCDATE <>'01/01/1900'  AND PaymentDate <> '01/01/1900' ")
+                    lsb.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "CCDate", " AND ", " BETWEEN ") & "    AND CCNo <> ''  AND CCDATE <>'01/01/1900'  AND PaymentDate <> '01/01/1900' ")
                 Case DateType.ChallanDate
-                    lsb.Append(RALNETEC.Verification.clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "ChallanDate", " AND ", " BETWEEN ") & " AND PaymentDate <> '01/01/1900'")
+                    lsb.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "ChallanDate", " AND ", " BETWEEN ") & " AND PaymentDate <> '01/01/1900'")
 
             End Select
 

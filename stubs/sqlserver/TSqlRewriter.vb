@@ -1,0 +1,130 @@
+' Part of the SQL Server stand-in: rewrites, before a statement runs on PostgreSQL, the T-SQL that no
+' PostgreSQL definition can bridge (TOP n, CONVERT, unit words, [names], EXEC, alias = expr).
+' What a definition can do is in the .sql files beside this one.
+Imports System.Text.RegularExpressions
+
+Namespace RALNETEC.DataAccess
+
+    Public NotInheritable Class TSqlRewriter
+
+        Private Const Opts As RegexOptions = RegexOptions.IgnoreCase Or RegexOptions.Singleline
+
+        Public Shared Function Rewrite(ByVal psSQL As String) As String
+            Dim loLiterals As New List(Of String)
+            ' String literals are set aside first, so that nothing below rewrites their text.
+            Dim s As String = Regex.Replace(psSQL, "N?'(?:[^']|'')*'", Function(m)
+                                                                          loLiterals.Add(m.Value.TrimStart("N"c, "n"c))
+                                                                          Return ChrW(1) & (loLiterals.Count - 1) & ChrW(2)
+                                                                      End Function)
+            s = Regex.Replace(s, "\[([^\]]+)\]", Function(m) """" & m.Groups(1).Value.ToLowerInvariant() & """")
+            s = Regex.Replace(s, "^\s*EXEC(?:UTE)?\s+([\w.]+)\s*(.*?)\s*;?\s*$", "SELECT * FROM $1($2)", Opts)
+            s = Regex.Replace(s, "\b(datediff|dateadd|datepart|datename)\s*\(\s*([a-z]+)\s*,", "$1('$2',", Opts)
+            s = RewriteConvert(s)
+            s = RewriteTop(s)
+            s = RewriteAliasAssignments(s)
+            Return Regex.Replace(s, ChrW(1) & "(\d+)" & ChrW(2), Function(m) loLiterals(CInt(m.Groups(1).Value)))
+        End Function
+
+        ' The position just past the parenthesis that closes the one open before piStart.
+        Private Shared Function ScopeEnd(ByVal s As String, ByVal piStart As Integer) As Integer
+            Dim liDepth As Integer = 0
+            For i As Integer = piStart To s.Length - 1
+                If s(i) = "("c Then liDepth += 1
+                If s(i) = ")"c Then
+                    If liDepth = 0 Then Return i
+                    liDepth -= 1
+                End If
+            Next
+            Return s.Length
+        End Function
+
+        ' Splits the text at the commas that stand outside parentheses.
+        Private Shared Function SplitTopLevel(ByVal s As String) As List(Of String)
+            Dim loParts As New List(Of String)
+            Dim liDepth As Integer = 0, liFrom As Integer = 0
+            For i As Integer = 0 To s.Length - 1
+                If s(i) = "("c Then liDepth += 1
+                If s(i) = ")"c Then liDepth -= 1
+                If s(i) = ","c AndAlso liDepth = 0 Then
+                    loParts.Add(s.Substring(liFrom, i - liFrom))
+                    liFrom = i + 1
+                End If
+            Next
+            loParts.Add(s.Substring(liFrom))
+            Return loParts
+        End Function
+
+        Private Shared Function PgType(ByVal psType As String) As String
+            Dim t As String = Regex.Replace(psType.Trim(), "\s+", " ").ToLowerInvariant()
+            t = Regex.Replace(t, "^n?(var)?char\s*\(\s*max\s*\)$", "text")
+            t = Regex.Replace(t, "^n(var)?char", "$1char")
+            t = Regex.Replace(t, "^(small)?datetime2?$", "timestamp")
+            t = Regex.Replace(t, "^float\s*\(\s*53\s*\)$|^float$", "float8")
+            t = Regex.Replace(t, "^(small)?money$", "numeric")
+            Return t
+        End Function
+
+        ' CONVERT(type, x) becomes CAST(x AS type); with a style, dbo.tsql_convert does the formatting.
+        Private Shared Function RewriteConvert(ByVal s As String) As String
+            Dim loMatches As MatchCollection = Regex.Matches(s, "\bconvert\s*\(", Opts)
+            For liIndex As Integer = loMatches.Count - 1 To 0 Step -1
+                Dim m As Match = loMatches(liIndex)
+                Dim liEnd As Integer = ScopeEnd(s, m.Index + m.Length)
+                Dim loArgs As List(Of String) = SplitTopLevel(s.Substring(m.Index + m.Length, liEnd - m.Index - m.Length))
+                Dim lsType As String = PgType(loArgs(0))
+                Dim lsNew As String
+                If loArgs.Count > 2 Then
+                    lsNew = "CAST(dbo.tsql_convert('" & lsType & "', (" & loArgs(1) & ")," & loArgs(2) & ") AS " & lsType & ")"
+                Else
+                    lsNew = "CAST((" & loArgs(1) & ") AS " & lsType & ")"
+                End If
+                s = s.Substring(0, m.Index) & lsNew & s.Substring(liEnd + 1)
+            Next
+            Return s
+        End Function
+
+        ' SELECT TOP n … becomes SELECT … LIMIT n at the end of that SELECT's own parentheses.
+        Private Shared Function RewriteTop(ByVal s As String) As String
+            Dim loMatches As MatchCollection = Regex.Matches(s, "\bselect(\s+distinct)?\s+top\s*\(?\s*(\d+)\s*\)?", Opts)
+            For liIndex As Integer = loMatches.Count - 1 To 0 Step -1
+                Dim m As Match = loMatches(liIndex)
+                Dim liEnd As Integer = ScopeEnd(s, m.Index + m.Length)
+                s = s.Substring(0, liEnd) & " LIMIT " & m.Groups(2).Value & " " & s.Substring(liEnd)
+                s = s.Substring(0, m.Index) & "SELECT" & m.Groups(1).Value & " " & s.Substring(m.Index + m.Length)
+            Next
+            Return s
+        End Function
+
+        ' A select item written alias = expr becomes expr AS alias.
+        Private Shared Function RewriteAliasAssignments(ByVal s As String) As String
+            Dim loMatches As MatchCollection = Regex.Matches(s, "\bselect(\s+distinct)?\s", Opts)
+            For liIndex As Integer = loMatches.Count - 1 To 0 Step -1
+                Dim m As Match = loMatches(liIndex)
+                Dim liStart As Integer = m.Index + m.Length
+                Dim liEnd As Integer = ScopeEnd(s, liStart)
+                Dim loFrom As Match = Regex.Match(s.Substring(liStart, liEnd - liStart), "\bfrom\b", Opts)
+                Dim liDepth As Integer = 0
+                ' The FROM that closes the list stands outside parentheses.
+                While loFrom.Success
+                    Dim lsBefore As String = s.Substring(liStart, loFrom.Index)
+                    If lsBefore.Split("("c).Length = lsBefore.Split(")"c).Length Then Exit While
+                    loFrom = loFrom.NextMatch()
+                End While
+                If loFrom.Success Then liEnd = liStart + loFrom.Index
+                Dim loItems As List(Of String) = SplitTopLevel(s.Substring(liStart, liEnd - liStart))
+                Dim lbChanged As Boolean = False
+                For i As Integer = 0 To loItems.Count - 1
+                    Dim a As Match = Regex.Match(loItems(i), "^(\s*)(\w+|""[^""]+"")\s*=(?![=>])(.*)$", Opts)
+                    If a.Success AndAlso Not Regex.IsMatch(a.Groups(2).Value, "^(case|when|not|and|or)$", RegexOptions.IgnoreCase) Then
+                        loItems(i) = a.Groups(1).Value & "(" & a.Groups(3).Value & ") AS " & a.Groups(2).Value & " "
+                        lbChanged = True
+                    End If
+                Next
+                If lbChanged Then s = s.Substring(0, liStart) & String.Join(",", loItems) & s.Substring(liEnd)
+            Next
+            Return s
+        End Function
+
+    End Class
+
+End Namespace

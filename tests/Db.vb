@@ -1,0 +1,42 @@
+Imports Npgsql
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+' Puts a test's own rows into the database that the reports read.
+Public Module Db
+
+    Private Function Open() As NpgsqlConnection
+        Dim loConnection As New NpgsqlConnection(CStr(Configuration.ConfigurationSettings.GetConfig("DataSource")("ConnectionString")))
+        loConnection.Open()
+        Return loConnection
+    End Function
+
+    ' Empties the named tables.
+    Public Sub Reset(ParamArray psTables As String())
+        Using loConnection As NpgsqlConnection = Open()
+            Using loCommand As New NpgsqlCommand("TRUNCATE " & String.Join(", ", psTables.Select(Function(t) "dbo." & t)), loConnection)
+                loCommand.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    ' Adds one row: Insert("message", "msgid, msgclsid", 1, 6).
+    Public Sub Insert(ByVal psTable As String, ByVal psColumns As String, ParamArray poValues As Object())
+        Dim lsNames As String = String.Join(", ", Enumerable.Range(0, poValues.Length).Select(Function(i) "@p" & i))
+        Using loConnection As NpgsqlConnection = Open()
+            Using loCommand As New NpgsqlCommand("INSERT INTO dbo." & psTable & " (" & psColumns & ") VALUES (" & lsNames & ")", loConnection)
+                For i As Integer = 0 To poValues.Length - 1
+                    loCommand.Parameters.AddWithValue("p" & i, If(poValues(i), DBNull.Value))
+                Next
+                loCommand.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    ' The rows of a report's first table, or a failure when the report returned Nothing.
+    Public Function Rows(ByVal poData As DataSet) As DataRow()
+        Assert.NotNull(poData)
+        Return poData.Tables(0).Rows.Cast(Of DataRow)().ToArray()
+    End Function
+
+End Module
