@@ -306,6 +306,7 @@ Partial Public Class Reports
             End If
 
 
+            If pdtToDate = #1/1/1900# Then pdtToDate = Now
             ' Every branch excludes rows whose PaymentDate is '01/01/1900'. A DateType outside
             ' these five cases adds neither the range nor that exclusion.
             Select Case iDateType

@@ -20,6 +20,15 @@ Public Module Db
         End Using
     End Sub
 
+    ' Runs a statement of the test's own.
+    Public Sub Execute(ByVal psSQL As String)
+        Using loConnection As NpgsqlConnection = Open()
+            Using loCommand As New NpgsqlCommand(psSQL, loConnection)
+                loCommand.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
     ' Adds one row: Insert("message", "msgid, msgclsid", 1, 6).
     Public Sub Insert(ByVal psTable As String, ByVal psColumns As String, ParamArray poValues As Object())
         Dim lsNames As String = String.Join(", ", Enumerable.Range(0, poValues.Length).Select(Function(i) "@p" & i))
