@@ -7,15 +7,19 @@ Public Class Reports02To07Tests
         If psTable <> "vw_printcell" Then Execute("UPDATE dbo." & psTable & " SET sanactioncase = 1, monthyear = upper(to_char(sanctiondate, 'Mon YYYY')), sanctionyearint = to_char(sanctiondate, 'YYYYMM')::int")
     End Sub
 
-    <Fact>
-    Public Sub GetMonthWiseSanction_SumsSanctionsPerMonth()
-        Reset("vw_rptmonthwisesancation", "vw_recordlocation")
+    Private Shared Sub AddMonthSanctions()
+        Reset("vw_rptmonthwisesancation", "vw_printcell", "vw_recordlocation")
         Insert("vw_recordlocation", "locationid, locationname, locationshortname", 4, "North", "N")
         AddSanction("vw_rptmonthwisesancation", 1, New Date(2024, 1, 5), "BP", 100D)
         AddSanction("vw_rptmonthwisesancation", 2, New Date(2024, 1, 20), "BP", 50D)
         AddSanction("vw_rptmonthwisesancation", 3, New Date(2024, 2, 2), "BP", 30D)
         AddSanction("vw_rptmonthwisesancation", 4, New Date(2024, 2, 3), "TP", 70D)
         AddSanction("vw_rptmonthwisesancation", 5, New Date(2023, 2, 3), "BP", 70D)
+    End Sub
+
+    <Fact>
+    Public Sub GetMonthWiseSanction_SumsSanctionsPerMonth()
+        AddMonthSanctions()
 
         Dim loRows = Rows(moReports.GetMonthWiseSanction(pdtFromDate:=New Date(2024, 1, 1), pdtToDate:=New Date(2024, 12, 31), psSortOnColumn:="SanctionYearInt"))
 
@@ -27,13 +31,11 @@ Public Class Reports02To07Tests
 
     <Fact>
     Public Sub GetMonthWiseSanction_ListReportsReadTheirOwnViewAndFilterOnTheFileNumber()
-        Reset("vw_rptmonthwisesancation", "vw_printcell", "vw_recordlocation")
-        Insert("vw_recordlocation", "locationid, locationname, locationshortname", 4, "North", "N")
+        AddMonthSanctions()
         AddSanction("vw_rptmonthwisesancation", 11, New Date(2024, 1, 5), "BP", 1D)
-        AddSanction("vw_rptmonthwisesancation", 21, New Date(2024, 1, 6), "BP", 1D)
         AddSanction("vw_printcell", 12, New Date(2024, 1, 7), "BP", 1D)
 
-        Dim loIllegal = Rows(moReports.GetMonthWiseSanction(sBCPNO:="B1", iReportType:=Reports.ReportType.IllegalConstructionSummary))
+        Dim loIllegal = Rows(moReports.GetMonthWiseSanction(sBCPNO:="B11", iReportType:=Reports.ReportType.IllegalConstructionSummary))
         Dim loPrint = Rows(moReports.GetMonthWiseSanction(iReportType:=Reports.ReportType.PrintCellReport, psSortOnColumn:="BCPNo"))
 
         Assert.Equal("B11", loIllegal.Single()("BCPNo"))
@@ -95,18 +97,14 @@ Public Class Reports02To07Tests
 
     <Fact>
     Public Sub GetMonthWiseSanction_IMC_SumsPerAreaAndListsApprovedCases()
-        Reset("vw_rptmonthwisesancation", "vw_recordlocation")
-        Insert("vw_recordlocation", "locationid, locationname, locationshortname", 4, "North", "N")
-        AddSanction("vw_rptmonthwisesancation", 1, New Date(2024, 1, 5), "BP", 100D)
-        AddSanction("vw_rptmonthwisesancation", 2, New Date(2024, 2, 20), "BP", 50D)
-        AddSanction("vw_rptmonthwisesancation", 3, New Date(2023, 2, 2), "BP", 30D)
+        AddMonthSanctions()
 
         Dim loArea = Rows(moReports.GetMonthWiseSanction_IMC(iReportType:=Reports.ReportType.case4, pdtFromDate:=New Date(2024, 1, 1), pdtToDate:=New Date(2024, 12, 31), psSortOnColumn:="Area"))
         Dim loCases = Rows(moReports.GetMonthWiseSanction_IMC(iReportType:=Reports.ReportType.AllApprovedCaseReport, sCaseType:="2", piPlotArea:="<= 500", psSortOnColumn:="BCPNo"))
 
-        Assert.Equal(2, CInt(loArea.Single()("TotalSanctionedCase")))
+        Assert.Equal(3, CInt(loArea.Single()("TotalSanctionedCase")))
         Assert.Equal("North", loArea.Single()("LocationName"))
-        Assert.Equal({"B1", "B2", "B3"}, loCases.Select(Function(r) CStr(r("BCPNo"))).ToArray())
+        Assert.Equal({"B1", "B2", "B3", "B5"}, loCases.Select(Function(r) CStr(r("BCPNo"))).ToArray())
     End Sub
 
     <Fact>
