@@ -8,6 +8,15 @@ CREATE TABLE dbo.message (
 , msgsubclsid integer
 , msgtypid integer
 , msgsubtypid integer
+, msgcreatedt timestamp
+, currentdesignationid integer
+, state integer
+, startdate timestamp
+, billno integer
+, transactionarea numeric
+, billdate timestamp
+, billstatus integer
+, statechngebypostid integer
 );
 
 CREATE TABLE dbo.message$actionitem (
@@ -22,6 +31,8 @@ CREATE TABLE dbo.message_flow (
   flowid integer
 , msgid integer
 , remarks varchar(500)
+, inwarddate timestamp
+, targetdesignationid integer
 );
 
 CREATE TABLE dbo.bppmc_templateproposals (
@@ -48,15 +59,184 @@ CREATE TABLE dbo.bppmc_templateproposals (
 , casetype varchar(50)
 , proposaltype varchar(50)
 , plotarea numeric
+, wardid integer
+, ownerfname varchar(100)
+, ownerlname varchar(100)
+, architecttypename varchar(100)
+, approvaldate timestamp
+, sector integer
+, architectid integer
+, reservationid integer
+, proposalstatus integer
+, casesubtype integer
+, revno integer
+, proposedproject varchar(50)
+, parentproposalid integer
 );
 
 CREATE TABLE dbo.bppmc_templatesanctions (
   proposalid integer
 , ccno varchar(50)
+, tenaments integer
 );
 
 CREATE TABLE dbo.record$holiday (
   holidaydate timestamp
+);
+
+CREATE TABLE dbo.message_flow_target (
+  msgid integer
+, flowid integer
+, targetid integer
+, targetpostid integer
+, sentdate timestamp
+, responderactive integer
+);
+
+CREATE TABLE dbo.message$document (
+  docid integer
+, remarks varchar(500)
+, ischeckedout integer
+);
+
+CREATE TABLE dbo.person (
+  personid integer
+, name varchar(100)
+, postid integer
+, designid integer
+, deptid integer
+);
+
+CREATE TABLE dbo.designation (
+  designationid integer
+, designationname varchar(100)
+);
+
+CREATE TABLE dbo.bp_proposal_annexurea1 (
+  proposalid integer
+, subdivisionlayoutdate timestamp
+, fststreetexitingwidth numeric
+);
+
+CREATE TABLE dbo.bp_proposal_status (
+  proposalid integer
+, dwgsubstatus integer
+, dwgremark varchar(500)
+, remark varchar(500)
+, docreceivedate timestamp
+, isplotverified integer
+, docsubstatus integer
+, sitesubstatus integer
+);
+
+CREATE TABLE dbo.record$location (
+  locationid integer
+, locationname varchar(100)
+, locationshortname varchar(20)
+);
+
+CREATE TABLE dbo.bp_colony_plots (
+  plotid integer
+, colonyid integer
+, plotname varchar(100)
+, floorarearatio numeric
+, far numeric
+, builtuparea numeric
+, rear numeric
+, side1 numeric
+, side2 numeric
+, groundcoverage numeric
+, heightofbuildings numeric
+, areaofroad numeric
+, groundarea numeric
+, amenityarea numeric
+, meansofaccess numeric
+, netplotarea numeric
+, existingbuiltuparea numeric
+, plottype integer
+, landsubuse integer
+, landuse integer
+, verifiedflag integer
+, istypedesignplot integer
+, isadditionalparkingcheckreq integer
+);
+
+CREATE TABLE dbo.bp_colonymaster (
+  colonyid integer
+, colonyname varchar(100)
+);
+
+CREATE TABLE dbo.bppmc_prevsanctiondata (
+  prevsanctionid integer
+, proposalid integer
+, totalbuilduparea numeric
+, proposedfloorarea numeric
+, lastmodified timestamp
+, grossplotareamini numeric
+, existingfloorarea numeric
+, residentailfsiarea numeric
+, commercialfsiarea numeric
+, industrialfsiarea numeric
+, consumedfsi numeric
+, openparking numeric
+);
+
+CREATE TABLE dbo.bppmc_sanctionbuildingflr (
+  prevsanctionid integer
+, totalslab numeric
+);
+
+CREATE TABLE dbo.bp_proposal_annexurea2 (
+  proposalid integer
+, proposalfloorarea numeric
+);
+
+CREATE TABLE dbo.bptmc_challanbudgetdetails (
+  challanid integer
+, budgetid integer
+, amount numeric
+, area numeric
+);
+
+CREATE TABLE dbo.bptmc_budgetmaster (
+  id integer
+, description varchar(200)
+, parentid integer
+);
+
+CREATE TABLE dbo.bptmc_templatechallan (
+  challanid integer
+, proposalid integer
+, challanstatus integer
+, challantype integer
+, paymentmode integer
+, verificationdate timestamp
+);
+
+CREATE TABLE dbo.message_flow_attachments (
+  msgid integer
+, attachedon timestamp
+, attachedfilename varchar(200)
+);
+
+CREATE TABLE dbo.bp_sanctiondetails (
+  proposalid integer
+);
+
+CREATE TABLE dbo.message_flowgroupduration (
+  messageid integer
+, duration_days numeric
+);
+
+CREATE TABLE dbo.mst_post (
+  id integer
+, postname varchar(100)
+, sequenceno integer
+);
+
+CREATE TABLE dbo.bp_misc (
+  id integer
+, description varchar(200)
 );
 
 -- Views (plain tables).
@@ -85,6 +265,249 @@ CREATE TABLE dbo.vw_efficiency (
 , sanctiondate timestamp
 );
 
+CREATE TABLE dbo.vw_filestatus (
+  totalinward integer
+, dwgscrutinypending integer
+, documentpending integer
+, documentverifiedpending integer
+, sitevisitpending integer
+, drawingverifiedpending integer
+, areacode integer
+, wardid integer
+, casetype integer
+, proposaltype integer
+, casesubtype integer
+, inwarddate timestamp
+);
+
+CREATE TABLE dbo.vw_dcrcell (
+  totalinward integer
+, dwgnotattach integer
+, convesionpending integer
+, scrutinypending integer
+, dwgnotinformat integer
+, scrutinydone integer
+, dwgverified integer
+, failedinrules integer
+, verifiedbyofficer integer
+, scrutinynotdone integer
+, printingdone integer
+, conversionnotdone integer
+, printingverify integer
+, areacode integer
+, wardid integer
+, preformat integer
+, dwgsubstatus integer
+, casetype integer
+, proposaltype integer
+, casesubtype integer
+, reservationid integer
+, startdate timestamp
+, inwarddate timestamp
+);
+
+CREATE TABLE dbo.vwsancsummbeforeautorej (
+  totrec integer
+, passinrules integer
+, sancareapassinrules numeric
+, builtareapassinrules numeric
+, plotareapassinrules numeric
+, failedinrules integer
+, sancareafailedinrules numeric
+, builtareafailedinrules numeric
+, plotareafailedinrules numeric
+, scrdnnotverbyoff integer
+, sancareascrdnnotverbyoff numeric
+, builtareascrdnnotverbyoff numeric
+, plotareascrdnnotverbyoff numeric
+, scrpending integer
+, sancareascrpending numeric
+, builtareascrpending numeric
+, plotareascrpending numeric
+, scrupendingintime integer
+, scrupendingovertime integer
+, scrntdn integer
+, sancareascrntdn numeric
+, builtareascrntdn numeric
+, plotareascrntdn numeric
+, rejected integer
+, sancarearejected numeric
+, builtarearejected numeric
+, plotarearejected numeric
+, approved integer
+, sancareaapproved numeric
+, builtareaapproved numeric
+, plotareaapproved numeric
+, casesubtype integer
+, areacode integer
+, inwarddate timestamp
+, subdivisionlayoutdate timestamp
+, docreceivedate timestamp
+);
+
+CREATE TABLE dbo.vwsancsummafterautorej (
+  totrec integer
+, passinrules integer
+, sancareapassinrules numeric
+, builtareapassinrules numeric
+, plotareapassinrules numeric
+, failedinrules integer
+, sancareafailedinrules numeric
+, builtareafailedinrules numeric
+, plotareafailedinrules numeric
+, scrdnnotverbyoff integer
+, sancareascrdnnotverbyoff numeric
+, builtareascrdnnotverbyoff numeric
+, plotareascrdnnotverbyoff numeric
+, scrpending integer
+, sancareascrpending numeric
+, builtareascrpending numeric
+, plotareascrpending numeric
+, scrupendingintime integer
+, scrupendingovertime integer
+, scrntdn integer
+, sancareascrntdn numeric
+, builtareascrntdn numeric
+, plotareascrntdn numeric
+, rejected integer
+, sancarearejected numeric
+, builtarearejected numeric
+, plotarearejected numeric
+, approved integer
+, sancareaapproved numeric
+, builtareaapproved numeric
+, plotareaapproved numeric
+, casesubtype integer
+, areacode integer
+, inwarddate timestamp
+, subdivisionlayoutdate timestamp
+, docreceivedate timestamp
+);
+
+CREATE TABLE dbo.vwareapassinrules (
+  totrec integer
+, passinrules integer
+, sancareapassinrules numeric
+, builtareapassinrules numeric
+, plotareapassinrules numeric
+, totalslabpassinrule numeric
+, casesubtype integer
+, areacode integer
+, inwarddate timestamp
+);
+
+CREATE TABLE dbo.vwareaapproved (
+  totrec integer
+, approved integer
+, sancareaapproved numeric
+, builtareaapproved numeric
+, plotareaapproved numeric
+, totalslab numeric
+, casesubtype integer
+, areacode integer
+, inwarddate timestamp
+, approvaldate timestamp
+);
+
+CREATE TABLE dbo.vwareabupassinrules (
+  totrec integer
+, passinrules integer
+, sancareapassinrules numeric
+, builtareapassinrules numeric
+, plotareapassinrules numeric
+, totalslabpassinrule numeric
+, casesubtype integer
+, areacode integer
+, inwarddate timestamp
+);
+
+CREATE TABLE dbo.vwareabuapproved (
+  totrec integer
+, approved integer
+, sancareaapproved numeric
+, builtareaapproved numeric
+, plotareaapproved numeric
+, totalslab numeric
+, casesubtype integer
+, areacode integer
+, inwarddate timestamp
+, approvaldate timestamp
+);
+
+CREATE TABLE dbo.vwsummaryforauthority (
+  zoneid integer
+, zonename varchar(100)
+, zoneshortname varchar(20)
+, totrec integer
+, tot24hrs integer
+, tot30days integer
+, tot60days integer
+, overfor24hrs integer
+, overfor30days integer
+, overfor60days integer
+, warnfor24hrs integer
+, warnfor30days integer
+, warnfor60days integer
+, intimefor24hrs integer
+, intimefor30days integer
+, intimefor60days integer
+, casetype integer
+, proposaltype integer
+, casesubtype integer
+, wardid integer
+, preformatted integer
+, dwgsubstatus integer
+, proposalstatus integer
+, state integer
+, inwarddate timestamp
+, startdate timestamp
+);
+
+CREATE TABLE dbo.vw_gensummaryreport (
+  inwardyearint integer
+, monthyear varchar(20)
+, totalinward integer
+, totalsanctioned integer
+, totalinprocess integer
+, totalapproved integer
+, totalnotapproved integer
+, totccgen integer
+, totplinthgen integer
+, totcompcerti integer
+, totchallan integer
+, currentdesignationid integer
+, fromdate timestamp
+, todate timestamp
+, inwarddate timestamp
+);
+
+CREATE TABLE dbo.vwapplicationstatus (
+  monthyear varchar(20)
+, totinward integer
+, below2000 integer
+, above2000 integer
+, ccgen integer
+, plinthcerti integer
+, compcerti integer
+, totchallan integer
+, idate timestamp
+, inwarddate timestamp
+);
+
+CREATE TABLE dbo.vw_dayscount (
+  totalinward integer
+, totinprocess integer
+, totalin10days integer
+, totaln15days integer
+, totaln30days integer
+, totaln45days integer
+, totaln60days integer
+, totalnabove60days integer
+, docid integer
+, wardid integer
+, inwarddate timestamp
+);
+
 -- Functions.
 -- getHoliday: the number of holidays between the two dates, whichever comes first.
 CREATE FUNCTION dbo.getholiday(timestamp, timestamp) RETURNS integer LANGUAGE sql STABLE AS $$
@@ -95,3 +518,104 @@ CREATE FUNCTION dbo.getholiday(timestamp, timestamp) RETURNS integer LANGUAGE sq
 CREATE FUNCTION dbo.isworkingday(timestamp) RETURNS timestamp LANGUAGE sql STABLE AS $$
   SELECT min(d) FROM generate_series($1, $1 + interval '366 days', interval '1 day') d
   WHERE NOT EXISTS (SELECT 1 FROM dbo.record$holiday h WHERE h.holidaydate::date = d::date) $$;
+
+-- GetAllWeeksInMonth: per week of the month (days 1-7 are week 1) of the inward date, the files inwarded
+-- between the two dates (vw_DCRCell), those whose drawing was not in format and those pre-formatted.
+CREATE FUNCTION dbo.getallweeksinmonth(timestamp, timestamp)
+RETURNS TABLE (week integer, total integer, notcheck integer, correct integer) LANGUAGE sql STABLE AS $$
+  SELECT (extract(day FROM inwarddate)::int - 1) / 7 + 1, totalinward, dwgnotinformat,
+         CASE preformat WHEN 1 THEN totalinward ELSE 0 END
+  FROM dbo.vw_dcrcell WHERE inwarddate BETWEEN $1 AND $2 + interval '1 day' - interval '1 ms' $$;
+
+-- GetAllApprovalInMonth: per week of the month of the inward date, the files inwarded between the two dates
+-- (vwSancSummBeforeAutoRej): total, scrutiny not done, passed and failed in rules, scrutiny pending.
+CREATE FUNCTION dbo.getallapprovalinmonth(timestamp, timestamp)
+RETURNS TABLE (week integer, total integer, scrutinycannotdone integer, passinrules integer, failedinrules integer, scrutinypending integer)
+LANGUAGE sql STABLE AS $$
+  SELECT (extract(day FROM inwarddate)::int - 1) / 7 + 1, totrec, scrntdn, passinrules, failedinrules, scrpending
+  FROM dbo.vwsancsummbeforeautorej WHERE inwarddate BETWEEN $1 AND $2 + interval '1 day' - interval '1 ms' $$;
+
+-- LastAttacthedDwg: days from the last drawing (.DWG) attached to the message to its approval date, or to
+-- today while it is not approved (no date or 1900-01-01); NULL when no drawing is attached. The message
+-- subtype is the caller's message's and does not change the count.
+CREATE FUNCTION dbo.lastattacthedwg(integer, timestamp, integer) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT datediff('day', max(attachedon), coalesce(nullif($2, '1900-01-01'), getdate()))
+  FROM dbo.message_flow_attachments WHERE msgid = $1 AND upper(attachedfilename) LIKE '%.DWG' $$;
+
+-- getTotalBUArea: the total built-up area of the proposal's sanction data.
+CREATE FUNCTION dbo.gettotalbuarea(integer) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT coalesce(sum(totalbuilduparea), 0) FROM dbo.bppmc_prevsanctiondata WHERE proposalid = $1 $$;
+
+-- getNoOfTenaments: the number of tenements sanctioned for the proposal.
+CREATE FUNCTION dbo.getnooftenaments(integer) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT coalesce(sum(tenaments), 0)::int FROM dbo.bppmc_templatesanctions WHERE proposalid = $1 $$;
+
+-- MyFunc: the paid challan amounts of the twelve months of the given dates, one row a challan budget line
+-- with its proposal's filter columns; MonthYearN is the budget head's total in the month of date N,
+-- BudgetHead the parent head's description (the head's own at the top).
+CREATE FUNCTION dbo.myfunc(timestamp, timestamp, timestamp, timestamp, timestamp, timestamp,
+                           timestamp, timestamp, timestamp, timestamp, timestamp, timestamp)
+RETURNS TABLE (budgetid integer, description varchar, budgethead varchar, amount numeric,
+  monthyear1 numeric, monthyear2 numeric, monthyear3 numeric, monthyear4 numeric, monthyear5 numeric, monthyear6 numeric,
+  monthyear7 numeric, monthyear8 numeric, monthyear9 numeric, monthyear10 numeric, monthyear11 numeric, monthyear12 numeric,
+  proposedproject varchar, projecttype varchar, casetype varchar, proposaltype varchar, applicationtype varchar,
+  plotarea numeric, areacode integer, casetrack varchar)
+LANGUAGE sql STABLE AS $$
+  WITH m(n, d) AS (SELECT * FROM unnest(ARRAY[1,2,3,4,5,6,7,8,9,10,11,12], ARRAY[$1,$2,$3,$4,$5,$6,$7,$8,$9,$10,$11,$12])),
+  r AS (SELECT a.id, a.description, coalesce(h.description, a.description) AS head, cb.amount, p.*,
+               (SELECT min(m.n) FROM m WHERE date_trunc('month', m.d) = date_trunc('month', bt.verificationdate)) AS n
+        FROM dbo.bptmc_challanbudgetdetails cb
+        JOIN dbo.bptmc_budgetmaster a ON a.id = cb.budgetid
+        LEFT JOIN dbo.bptmc_budgetmaster h ON h.id = a.parentid
+        JOIN dbo.bptmc_templatechallan bt ON bt.challanid = cb.challanid AND bt.challanstatus = 1
+        LEFT JOIN dbo.bppmc_templateproposals p ON p.proposalid = bt.proposalid)
+  SELECT r.id, r.description, r.head, r.amount,
+    sum(CASE WHEN r.n = 1 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 2 THEN r.amount END) OVER w,
+    sum(CASE WHEN r.n = 3 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 4 THEN r.amount END) OVER w,
+    sum(CASE WHEN r.n = 5 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 6 THEN r.amount END) OVER w,
+    sum(CASE WHEN r.n = 7 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 8 THEN r.amount END) OVER w,
+    sum(CASE WHEN r.n = 9 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 10 THEN r.amount END) OVER w,
+    sum(CASE WHEN r.n = 11 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 12 THEN r.amount END) OVER w,
+    r.proposedproject, r.proposedproject, r.casetype, r.proposaltype, r.proposaltype, r.plotarea, r.areacode, r.casetrack
+  FROM r WHERE r.n IS NOT NULL WINDOW w AS (PARTITION BY r.id) $$;
+
+-- MyFuncForYear: as MyFunc, for the twelve years of the given dates (MonthYearN: the head's total in the
+-- year of date N).
+CREATE FUNCTION dbo.myfuncforyear(timestamp, timestamp, timestamp, timestamp, timestamp, timestamp,
+                                  timestamp, timestamp, timestamp, timestamp, timestamp, timestamp)
+RETURNS TABLE (budgetid integer, description varchar, budgethead varchar, amount numeric,
+  monthyear1 numeric, monthyear2 numeric, monthyear3 numeric, monthyear4 numeric, monthyear5 numeric, monthyear6 numeric,
+  monthyear7 numeric, monthyear8 numeric, monthyear9 numeric, monthyear10 numeric, monthyear11 numeric, monthyear12 numeric,
+  proposedproject varchar, projecttype varchar, casetype varchar, proposaltype varchar, applicationtype varchar,
+  plotarea numeric, areacode integer, casetrack varchar)
+LANGUAGE sql STABLE AS $$
+  WITH m(n, d) AS (SELECT * FROM unnest(ARRAY[1,2,3,4,5,6,7,8,9,10,11,12], ARRAY[$1,$2,$3,$4,$5,$6,$7,$8,$9,$10,$11,$12])),
+  r AS (SELECT a.id, a.description, coalesce(h.description, a.description) AS head, cb.amount, p.*,
+               (SELECT min(m.n) FROM m WHERE date_trunc('year', m.d) = date_trunc('year', bt.verificationdate)) AS n
+        FROM dbo.bptmc_challanbudgetdetails cb
+        JOIN dbo.bptmc_budgetmaster a ON a.id = cb.budgetid
+        LEFT JOIN dbo.bptmc_budgetmaster h ON h.id = a.parentid
+        JOIN dbo.bptmc_templatechallan bt ON bt.challanid = cb.challanid AND bt.challanstatus = 1
+        LEFT JOIN dbo.bppmc_templateproposals p ON p.proposalid = bt.proposalid)
+  SELECT r.id, r.description, r.head, r.amount,
+    sum(CASE WHEN r.n = 1 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 2 THEN r.amount END) OVER w,
+    sum(CASE WHEN r.n = 3 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 4 THEN r.amount END) OVER w,
+    sum(CASE WHEN r.n = 5 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 6 THEN r.amount END) OVER w,
+    sum(CASE WHEN r.n = 7 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 8 THEN r.amount END) OVER w,
+    sum(CASE WHEN r.n = 9 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 10 THEN r.amount END) OVER w,
+    sum(CASE WHEN r.n = 11 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 12 THEN r.amount END) OVER w,
+    r.proposedproject, r.proposedproject, r.casetype, r.proposaltype, r.proposaltype, r.plotarea, r.areacode, r.casetrack
+  FROM r WHERE r.n IS NOT NULL WINDOW w AS (PARTITION BY r.id) $$;
+
+-- Procedures (set-returning functions).
+-- sp_FileStatus: the proposals inwarded between the two dates (to the end of the second day) with the given
+-- proposal status (0: all), with their case number, status and approval date.
+CREATE FUNCTION dbo.sp_filestatus(timestamp, timestamp, integer)
+RETURNS TABLE (proposalid integer, caseno varchar, inwarddate timestamp, proposalstatus integer, status varchar, approvaldate timestamp)
+LANGUAGE sql STABLE AS $$
+  SELECT p.proposalid, coalesce(nullif(p.bcpno, ''), p.tempno), p.inwarddate, p.proposalstatus,
+         (CASE p.proposalstatus WHEN 1 THEN 'In Process' WHEN 2 THEN 'Rejected' WHEN 3 THEN 'Approved' ELSE '-' END)::varchar,
+         p.approvaldate
+  FROM dbo.bppmc_templateproposals p
+  WHERE p.inwarddate >= $1 AND p.inwarddate < date_trunc('day', $2) + interval '1 day' AND ($3 = 0 OR p.proposalstatus = $3)
+  ORDER BY p.inwarddate, p.proposalid $$;

@@ -12,7 +12,7 @@ Partial Public Class Reports
     ''***************************************************************************************************************''
 
     Public Function GetFileScrDetailInwardBU(Optional ByVal pdtFromDate As Date = #1/1/2004#, Optional ByVal _
-               pdtToDate As Date = #1/1/1900#, Optional ByVal psSortOnColumn As String = " MonthYear ", _
+               pdtToDate As Date = #1/1/1900#, Optional ByVal psSortOnColumn As String = " InwardDate ", _
                Optional ByVal SortBy As SortOrd = SortOrd.ASCENDING, Optional ByVal psCaseType As String = "ALL", _
                Optional ByVal psProposalType As String = "ALL", Optional ByVal psSactionedType As String = "ALL", _
                Optional ByVal psZone As String = "ALL", Optional ByVal psWard As String = "ALL", _

@@ -3,7 +3,7 @@ Imports RALNETEC.DataAccess
 
 Partial Public Class Reports
 
-    Public Function GetTransactionFileDetail(Optional ByVal pdtFromDate As DateTime = #1/1/2004#, Optional ByVal pdtToDate As DateTime = #1/1/1900#, Optional ByVal psSortOnColumn As String = " MonthYear ", Optional ByVal SortBy As SortOrd = SortOrd.ASCENDING, Optional ByVal psCaseType As String = "ALL", Optional ByVal psProposalType As String = "ALL", Optional ByVal psSactionedType As String = "ALL", Optional ByVal psZone As String = "ALL", Optional ByVal psWard As String = "ALL", Optional ByVal psPropStatus As String = "ALL", Optional ByVal psStatus As String = "ALL", Optional ByVal psDwgSubStatus As String = "ALL",
+    Public Function GetTransactionFileDetail(Optional ByVal pdtFromDate As DateTime = #1/1/2004#, Optional ByVal pdtToDate As DateTime = #1/1/1900#, Optional ByVal psSortOnColumn As String = " InwardDate ", Optional ByVal SortBy As SortOrd = SortOrd.ASCENDING, Optional ByVal psCaseType As String = "ALL", Optional ByVal psProposalType As String = "ALL", Optional ByVal psSactionedType As String = "ALL", Optional ByVal psZone As String = "ALL", Optional ByVal psWard As String = "ALL", Optional ByVal psPropStatus As String = "ALL", Optional ByVal psStatus As String = "ALL", Optional ByVal psDwgSubStatus As String = "ALL",
     Optional ByVal psDocSubStatus As String = "ALL", Optional ByVal psSiteSubStatus As String = "ALL", _
      Optional ByVal piCurrentDesig As String = "-1", Optional ByVal psMsgState As String = "ALL", _
     Optional ByVal psArcID As String = "ALL", Optional ByVal psSancTypeForInOut As String = "0", Optional ByVal psNorReSub As String = "0", Optional ByVal psOffType As String = "1", Optional ByVal PreFormat As String = "ALL", _
@@ -192,7 +192,7 @@ Partial Public Class Reports
         End Try
     End Function
 
-    Public Function GetFileApprovedDetail(Optional ByVal pdtFromDate As DateTime = #1/1/2004#, Optional ByVal pdtToDate As DateTime = #1/1/1900#, Optional ByVal psSortOnColumn As String = " MonthYear ", Optional ByVal SortBy As SortOrd = SortOrd.ASCENDING, Optional ByVal psCaseType As String = "ALL", Optional ByVal psProposalType As String = "ALL", Optional ByVal psSactionedType As String = "ALL", Optional ByVal psZone As String = "ALL", Optional ByVal psWard As String = "ALL", Optional ByVal psPropStatus As String = "ALL", Optional ByVal psStatus As String = "ALL", Optional ByVal psDwgSubStatus As String = "ALL",
+    Public Function GetFileApprovedDetail(Optional ByVal pdtFromDate As DateTime = #1/1/2004#, Optional ByVal pdtToDate As DateTime = #1/1/1900#, Optional ByVal psSortOnColumn As String = " InwardDate ", Optional ByVal SortBy As SortOrd = SortOrd.ASCENDING, Optional ByVal psCaseType As String = "ALL", Optional ByVal psProposalType As String = "ALL", Optional ByVal psSactionedType As String = "ALL", Optional ByVal psZone As String = "ALL", Optional ByVal psWard As String = "ALL", Optional ByVal psPropStatus As String = "ALL", Optional ByVal psStatus As String = "ALL", Optional ByVal psDwgSubStatus As String = "ALL",
 Optional ByVal psDocSubStatus As String = "ALL", Optional ByVal psSiteSubStatus As String = "ALL", _
   Optional ByVal piCurrentDesig As String = "-1", Optional ByVal psMsgState As String = "ALL", _
  Optional ByVal psArcID As String = "ALL", Optional ByVal psSancTypeForInOut As String = "0", Optional ByVal psNorReSub As String = "0", Optional ByVal psOffType As String = "1", Optional ByVal PreFormat As String = "ALL", _

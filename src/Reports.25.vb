@@ -173,7 +173,7 @@ Partial Public Class Reports
 
             lsCommand.Append(" Group by Convert(varchar,InwardDate,103)  ")
 
-            lsCommand.Append(" order by FileDate DESC")
+            lsCommand.Append(" order by max(InwardDate) DESC")
 
             Return clsDataAccessFunctions.GetData(lsCommand.ToString(), "", Nothing, "TCDataSource")
 
@@ -264,8 +264,8 @@ Partial Public Class Reports
                 End If
             End If
 
-            ldtTbl1.TableName = "Tbl1"
             ldtTbl1 = clsDataAccessFunctions.GetData(lsCommand.ToString(), "", Nothing, "TCDataSource").Tables(0)
+            ldtTbl1.TableName = "Tbl1"
 
             lsCommand1.Append(" select isnull(Sum(TotRec),0) as TotRec, " & vbCrLf & _
                            " isnull(sum(PassInRules),0) as PassInRules, " & vbCrLf & _

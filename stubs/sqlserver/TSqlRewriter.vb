@@ -1,5 +1,5 @@
 ' Part of the SQL Server stand-in: rewrites, before a statement runs on PostgreSQL, the T-SQL that no
-' PostgreSQL definition can bridge (TOP n, CONVERT, unit words, [names], EXEC, alias = expr).
+' PostgreSQL definition can bridge (TOP n, CONVERT, unit words, [names], EXEC, alias = expr, CASE THEN '').
 ' What a definition can do is in the .sql files beside this one.
 Imports System.Text.RegularExpressions
 
@@ -19,6 +19,8 @@ Namespace RALNETEC.DataAccess
             s = Regex.Replace(s, "\[([^\]]+)\]", Function(m) """" & m.Groups(1).Value.ToLowerInvariant() & """")
             s = Regex.Replace(s, "^\s*EXEC(?:UTE)?\s+([\w.]+)\s*(.*?)\s*;?\s*$", "SELECT * FROM $1($2)", Opts)
             s = Regex.Replace(s, "\b(datediff|dateadd|datepart|datename)\s*\(\s*([a-z]+)\s*,", "$1('$2',", Opts)
+            ' CASE … THEN '' ELSE x END: T-SQL turns the '' into x's type (1900-01-01 for a date, 0 for a number).
+            s = Regex.Replace(s, "\bthen\s+" & ChrW(1) & "(\d+)" & ChrW(2) & "\s+else\s+([\w.]+)\s+end\b", Function(m) If(loLiterals(CInt(m.Groups(1).Value)) = "''", "then tsql_empty(" & m.Groups(2).Value & ") else " & m.Groups(2).Value & " end", m.Value), Opts)
             s = RewriteConvert(s)
             s = RewriteTop(s)
             s = RewriteAliasAssignments(s)

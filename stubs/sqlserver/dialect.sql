@@ -73,3 +73,22 @@ BEGIN
   END IF;
   RETURN $2::text;
 END $$;
+
+-- ISNULL of a bigint (count, sum of integers), numeric or integer with a number keeps the first type.
+CREATE FUNCTION public.isnull(bigint, integer) RETURNS bigint LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
+CREATE FUNCTION public.isnull(numeric, integer) RETURNS numeric LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
+CREATE FUNCTION public.isnull(integer, integer) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
+
+-- Text compared with an integer is turned into an integer, as T-SQL does (int outranks varchar).
+CREATE FUNCTION public.tsql_text_eq_int(text, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1::integer = $2';
+CREATE FUNCTION public.tsql_int_eq_text(integer, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 = $2::integer';
+CREATE OPERATOR public.= (LEFTARG = text, RIGHTARG = integer, FUNCTION = tsql_text_eq_int);
+CREATE OPERATOR public.= (LEFTARG = integer, RIGHTARG = text, FUNCTION = tsql_int_eq_text);
+
+-- The value T-SQL makes of '' where the type of x is wanted: 1900-01-01 for a date, 0 for a number.
+CREATE FUNCTION public.tsql_empty(anyelement) RETURNS anyelement LANGUAGE plpgsql IMMUTABLE AS $$
+BEGIN
+  IF pg_typeof($1) IN ('timestamp without time zone'::regtype, 'date'::regtype) THEN RETURN '1900-01-01'; END IF;
+  IF pg_typeof($1) IN ('integer'::regtype, 'bigint'::regtype, 'numeric'::regtype, 'double precision'::regtype) THEN RETURN 0; END IF;
+  RETURN '';
+END $$;
