@@ -538,7 +538,7 @@ LANGUAGE sql STABLE AS $$
 -- LastAttacthedDwg: days from the last drawing (.DWG) attached to the message to its approval date, or to
 -- today while it is not approved (no date or 1900-01-01); NULL when no drawing is attached. The message
 -- subtype is the caller's message's and does not change the count.
-CREATE FUNCTION dbo.lastattacthedwg(integer, timestamp, integer) RETURNS integer LANGUAGE sql STABLE AS $$
+CREATE FUNCTION dbo.lastattactheddwg(integer, timestamp, integer) RETURNS integer LANGUAGE sql STABLE AS $$
   SELECT datediff('day', max(attachedon), coalesce(nullif($2, '1900-01-01'), getdate()))
   FROM dbo.message_flow_attachments WHERE msgid = $1 AND upper(attachedfilename) LIKE '%.DWG' $$;
 

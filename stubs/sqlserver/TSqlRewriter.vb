@@ -76,7 +76,7 @@ Namespace RALNETEC.DataAccess
                 Dim lsType As String = PgType(loArgs(0))
                 Dim lsNew As String
                 If loArgs.Count > 2 Then
-                    lsNew = "CAST(dbo.tsql_convert('" & lsType & "', (" & loArgs(1) & ")," & loArgs(2) & ") AS " & lsType & ")"
+                    lsNew = "CAST(tsql_convert('" & lsType & "', (" & loArgs(1) & ")," & loArgs(2) & ") AS " & lsType & ")"
                 Else
                     lsNew = "CAST((" & loArgs(1) & ") AS " & lsType & ")"
                 End If
