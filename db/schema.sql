@@ -71,19 +71,10 @@ CREATE TABLE dbo.bppmc_templateproposals (
 , approvaldate timestamp
 , wardid integer
 , proposedproject varchar(50)
-, currentdesignationid integer
-, wardid integer
-, ownerfname varchar(100)
-, ownerlname varchar(100)
-, architecttypename varchar(100)
-, approvaldate timestamp
 , sector integer
 , architectid integer
 , reservationid integer
-, proposalstatus integer
-, casesubtype integer
 , revno integer
-, proposedproject varchar(50)
 , parentproposalid integer
 );
 
@@ -125,6 +116,12 @@ CREATE TABLE dbo.designation (
 , designationname varchar(100)
 );
 
+CREATE TABLE dbo.record$location (
+  locationid integer
+, locationname varchar(100)
+, locationshortname varchar(20)
+);
+
 CREATE TABLE dbo.bp_proposal_annexurea1 (
   proposalid integer
 , subdivisionlayoutdate timestamp
@@ -142,74 +139,11 @@ CREATE TABLE dbo.bp_proposal_status (
 , sitesubstatus integer
 );
 
-CREATE TABLE dbo.record$location (
-  locationid integer
-, locationname varchar(100)
-, locationshortname varchar(20)
-);
-
-CREATE TABLE dbo.bp_proposal_annexurea1 (
-  proposalid integer
-, subdivisionlayoutdate timestamp
-CREATE TABLE dbo.bp_colony_plots (
-  plotid integer
-, colonyid integer
-, plotname varchar(100)
-, floorarearatio numeric
-, far numeric
-, builtuparea numeric
-, rear numeric
-, side1 numeric
-, side2 numeric
-, groundcoverage numeric
-, heightofbuildings numeric
-, areaofroad numeric
-, groundarea numeric
-, amenityarea numeric
-, meansofaccess numeric
-, netplotarea numeric
-, existingbuiltuparea numeric
-, plottype integer
-, landsubuse integer
-, landuse integer
-, verifiedflag integer
-, istypedesignplot integer
-, isadditionalparkingcheckreq integer
-);
-
-CREATE TABLE dbo.bp_colonymaster (
-  colonyid integer
-, colonyname varchar(100)
-);
-
-CREATE TABLE dbo.bppmc_prevsanctiondata (
-  prevsanctionid integer
-, proposalid integer
-, totalbuilduparea numeric
-, proposedfloorarea numeric
-, lastmodified timestamp
-, grossplotareamini numeric
-, existingfloorarea numeric
-, residentailfsiarea numeric
-, commercialfsiarea numeric
-, industrialfsiarea numeric
-, consumedfsi numeric
-, openparking numeric
-);
-
-CREATE TABLE dbo.bppmc_sanctionbuildingflr (
-  prevsanctionid integer
-, totalslab numeric
-);
-
 CREATE TABLE dbo.bp_proposal_annexurea2 (
   proposalid integer
 , proposalfloorarea numeric
 );
 
-CREATE TABLE dbo.bp_colony_plots (
-  plotid integer
-, landuse integer
 CREATE TABLE dbo.bptmc_challanbudgetdetails (
   challanid integer
 , budgetid integer
@@ -253,9 +187,61 @@ CREATE TABLE dbo.mst_post (
 , sequenceno integer
 );
 
+CREATE TABLE dbo.bp_colony_plots (
+  plotid integer
+, landuse integer
+, colonyid integer
+, plotname varchar(100)
+, floorarearatio numeric
+, far numeric
+, builtuparea numeric
+, rear numeric
+, side1 numeric
+, side2 numeric
+, groundcoverage numeric
+, heightofbuildings numeric
+, areaofroad numeric
+, groundarea numeric
+, amenityarea numeric
+, meansofaccess numeric
+, netplotarea numeric
+, existingbuiltuparea numeric
+, plottype integer
+, landsubuse integer
+, verifiedflag integer
+, istypedesignplot integer
+, isadditionalparkingcheckreq integer
+);
+
+CREATE TABLE dbo.bp_colonymaster (
+  colonyid integer
+, colonyname varchar(100)
+);
+
+CREATE TABLE dbo.bppmc_prevsanctiondata (
+  prevsanctionid integer
+, proposalid integer
+, totalbuilduparea numeric
+, proposedfloorarea numeric
+, lastmodified timestamp
+, grossplotareamini numeric
+, existingfloorarea numeric
+, residentailfsiarea numeric
+, commercialfsiarea numeric
+, industrialfsiarea numeric
+, consumedfsi numeric
+, openparking numeric
+);
+
+CREATE TABLE dbo.bppmc_sanctionbuildingflr (
+  prevsanctionid integer
+, totalslab numeric
+);
+
 CREATE TABLE dbo.bp_misc (
   id integer
 , parentid integer
+, description varchar(200)
 );
 
 CREATE TABLE dbo.bppmc_reconcilchallan (
@@ -271,7 +257,6 @@ CREATE TABLE dbo.bppmc_reconcilchallan (
 , paymentdate timestamp
 , reconciledate timestamp
 , depttype varchar(20)
-, description varchar(200)
 );
 
 -- Views (plain tables).
@@ -300,228 +285,6 @@ CREATE TABLE dbo.vw_efficiency (
 , sanctiondate timestamp
 );
 
-CREATE TABLE dbo.vw_rptmonthwisesancation (
-  monthyear varchar(20)
-, sanctionyearint integer
-, sanactioncase integer
-, proposalid integer
-, ccno varchar(50)
-, sanctiondate timestamp
-, bcpno varchar(50)
-, casetype integer
-, proposaldate timestamp
-, approveddate timestamp
-, area integer
-, ownername varchar(200)
-, architectname varchar(200)
-, surveyno varchar(50)
-, plotno varchar(50)
-, hissano varchar(50)
-, ctsno varchar(50)
-, finalplotno varchar(50)
-, societyname varchar(200)
-, plotarea numeric
-, biid integer
-, biname varchar(100)
-, aeid integer
-, aename varchar(100)
-, autodcrkey varchar(50)
-, noofsheet integer
-, fsi numeric
-, tenaments integer
-, residentialarea numeric
-, nonresidentialarea numeric
-, profoffices integer
-, offices integer
-, shops integer
-, units integer
-, buildingheight numeric
-, casedept varchar(20)
-, proposedproject varchar(50)
-, casetrack varchar(20)
-, proposaltype varchar(50)
-, wardid integer
-, zoneid integer
-, casesubtype integer
-, colonyid integer
-, builduparea numeric
-, carpetarea numeric
-);
-
-CREATE TABLE dbo.vw_printcell (
-  proposalid integer
-, ccno varchar(50)
-, sanctiondate timestamp
-, bcpno varchar(50)
-, casetype integer
-, proposaldate timestamp
-, approveddate timestamp
-, area integer
-, ownername varchar(200)
-, architectname varchar(200)
-, surveyno varchar(50)
-, plotno varchar(50)
-, hissano varchar(50)
-, ctsno varchar(50)
-, finalplotno varchar(50)
-, societyname varchar(200)
-, plotarea numeric
-, biid integer
-, biname varchar(100)
-, aeid integer
-, aename varchar(100)
-, autodcrkey varchar(50)
-, noofsheet integer
-, fsi numeric
-, tenaments integer
-, residentialarea numeric
-, nonresidentialarea numeric
-, profoffices integer
-, offices integer
-, shops integer
-, units integer
-, buildingheight numeric
-, casedept varchar(20)
-, proposedproject varchar(50)
-, casetrack varchar(20)
-, proposaltype varchar(50)
-);
-
-CREATE TABLE dbo.vw_challanreport (
-  area integer
-, bcpno varchar(50)
-, casedept varchar(20)
-, proposedproject varchar(50)
-, casetrack varchar(20)
-, casetype varchar(50)
-, proposaltype varchar(50)
-, wardid integer
-, biid integer
-, aeid integer
-, paymentstatusint integer
-, plotarea numeric
-, challanamount numeric
-, radarodaamount numeric
-, approveddate timestamp
-, inwarddate timestamp
-, sanctiondate timestamp
-, challandate timestamp
-, paymentdate timestamp
-);
-
-CREATE TABLE dbo.vw_summeryreport (
-  totalinward integer
-, totalnotapproved integer
-, totalsendtolpa integer
-, totalapproved integer
-, totalinprocess integer
-, totalsanctioned integer
-, totalnotinformat integer
-, totalonhold integer
-, inwarddate timestamp
-, msgsubtypid integer
-, casetrack varchar(20)
-, plotarea numeric
-, casesubtype integer
-, wardid integer
-, casedept varchar(20)
-, proposedproject varchar(50)
-);
-
-CREATE TABLE dbo.vw_revenuereport (
-  monthyear varchar(20)
-, monthyearint integer
-, casedept varchar(20)
-, proposedproject varchar(50)
-, plotarea numeric
-, casetrack varchar(20)
-, casetype varchar(50)
-, areacode integer
-, proposaltype varchar(50)
-, approvaldate timestamp
-, inwarddate timestamp
-, ccdate timestamp
-, ccno varchar(50)
-, challandate timestamp
-, paymentdate timestamp
-, certifyfees numeric
-, compoundfees numeric
-, controlcabin numeric
-, premium numeric
-, coveragepremium numeric
-, deposit numeric
-, developementint numeric
-, fire numeric
-, itpremium numeric
-, licensedengineer numeric
-, malmasala numeric
-, pmccharges numeric
-, renewalfees numeric
-, tadjodfees numeric
-, tenamentpremium numeric
-, towerpremium numeric
-, zonecertificatefees numeric
-, zoneconversion numeric
-, securitydeposit numeric
-, sparepremium numeric
-, structualengineer numeric
-, terracepremium numeric
-, rightinfofee numeric
-, other numeric
-, challanlatefee numeric
-, basementstore numeric
-, internalroad numeric
-, landdevelopment numeric
-, columnexcavation numeric
-, basementlowlevelpermanant numeric
-, mrtpfee numeric
-, conversioncharges numeric
-, zonedemarcationfees numeric
-, dpsiteplan numeric
-, tdrutilization numeric
-, bformfee numeric
-, tpsiteplan numeric
-, planningunit numeric
-, dpplanset numeric
-, dpreport numeric
-, listofreservation numeric
-, tdrscrutiny numeric
-, dcrule numeric
-, clubhouse numeric
-, gunthewariscrutinyfee numeric
-, gunthewarilanddevelopment numeric
-, gunthewaribuildingdevelopment numeric
-, gunthewaricompoundfee numeric
-, gunthewariscrutinyfeeg numeric
-, gunthewarilanddevelopmentg numeric
-, gunthewaribuildingdevelopmentg numeric
-, gunthewaricompoundfeeg numeric
-, tdrinfrastructuralcharges numeric
-, tdrinfrastructuralchargesg numeric
-, waterlinedvpcharges numeric
-, waterlinedvpchargesg numeric
-, bettermentchargesg numeric
-, bettermentcharges numeric
-, premiumforaddtnlfsieducational numeric
-, premiumforaddtnlfsimedical numeric
-, premiumforaddtnlfsistarhotel numeric
-, premiumforaddtnlfsieducationalg numeric
-, premiumforaddtnlfsimedicalg numeric
-, premiumforaddtnlfsistarhotelg numeric
-, digitalsignaturefee numeric
-, upakarg numeric
-, upakar numeric
-, scrutinyamount numeric
-, developmentcharges numeric
-, balconycharges numeric
-, staircasecharges numeric
-, passagecharges numeric
-, hardshipcharges numeric
-, liftmachineroomcharges numeric
-, radarodachrges numeric
-, basementchrges numeric
-, challanamount numeric
-, totalradarodacharges numeric
 CREATE TABLE dbo.vw_filestatus (
   totalinward integer
 , dwgscrutinypending integer
@@ -763,6 +526,230 @@ CREATE TABLE dbo.vw_dayscount (
 , docid integer
 , wardid integer
 , inwarddate timestamp
+);
+
+CREATE TABLE dbo.vw_rptmonthwisesancation (
+  monthyear varchar(20)
+, sanctionyearint integer
+, sanactioncase integer
+, proposalid integer
+, ccno varchar(50)
+, sanctiondate timestamp
+, bcpno varchar(50)
+, casetype integer
+, proposaldate timestamp
+, approveddate timestamp
+, area integer
+, ownername varchar(200)
+, architectname varchar(200)
+, surveyno varchar(50)
+, plotno varchar(50)
+, hissano varchar(50)
+, ctsno varchar(50)
+, finalplotno varchar(50)
+, societyname varchar(200)
+, plotarea numeric
+, biid integer
+, biname varchar(100)
+, aeid integer
+, aename varchar(100)
+, autodcrkey varchar(50)
+, noofsheet integer
+, fsi numeric
+, tenaments integer
+, residentialarea numeric
+, nonresidentialarea numeric
+, profoffices integer
+, offices integer
+, shops integer
+, units integer
+, buildingheight numeric
+, casedept varchar(20)
+, proposedproject varchar(50)
+, casetrack varchar(20)
+, proposaltype varchar(50)
+, wardid integer
+, zoneid integer
+, casesubtype integer
+, colonyid integer
+, builduparea numeric
+, carpetarea numeric
+);
+
+CREATE TABLE dbo.vw_printcell (
+  proposalid integer
+, ccno varchar(50)
+, sanctiondate timestamp
+, bcpno varchar(50)
+, casetype integer
+, proposaldate timestamp
+, approveddate timestamp
+, area integer
+, ownername varchar(200)
+, architectname varchar(200)
+, surveyno varchar(50)
+, plotno varchar(50)
+, hissano varchar(50)
+, ctsno varchar(50)
+, finalplotno varchar(50)
+, societyname varchar(200)
+, plotarea numeric
+, biid integer
+, biname varchar(100)
+, aeid integer
+, aename varchar(100)
+, autodcrkey varchar(50)
+, noofsheet integer
+, fsi numeric
+, tenaments integer
+, residentialarea numeric
+, nonresidentialarea numeric
+, profoffices integer
+, offices integer
+, shops integer
+, units integer
+, buildingheight numeric
+, casedept varchar(20)
+, proposedproject varchar(50)
+, casetrack varchar(20)
+, proposaltype varchar(50)
+);
+
+CREATE TABLE dbo.vw_challanreport (
+  area integer
+, bcpno varchar(50)
+, casedept varchar(20)
+, proposedproject varchar(50)
+, casetrack varchar(20)
+, casetype varchar(50)
+, proposaltype varchar(50)
+, wardid integer
+, biid integer
+, aeid integer
+, paymentstatusint integer
+, plotarea numeric
+, challanamount numeric
+, radarodaamount numeric
+, approveddate timestamp
+, inwarddate timestamp
+, sanctiondate timestamp
+, challandate timestamp
+, paymentdate timestamp
+);
+
+CREATE TABLE dbo.vw_summeryreport (
+  totalinward integer
+, totalnotapproved integer
+, totalsendtolpa integer
+, totalapproved integer
+, totalinprocess integer
+, totalsanctioned integer
+, totalnotinformat integer
+, totalonhold integer
+, inwarddate timestamp
+, msgsubtypid integer
+, casetrack varchar(20)
+, plotarea numeric
+, casesubtype integer
+, wardid integer
+, casedept varchar(20)
+, proposedproject varchar(50)
+);
+
+CREATE TABLE dbo.vw_revenuereport (
+  monthyear varchar(20)
+, monthyearint integer
+, casedept varchar(20)
+, proposedproject varchar(50)
+, plotarea numeric
+, casetrack varchar(20)
+, casetype varchar(50)
+, areacode integer
+, proposaltype varchar(50)
+, approvaldate timestamp
+, inwarddate timestamp
+, ccdate timestamp
+, ccno varchar(50)
+, challandate timestamp
+, paymentdate timestamp
+, certifyfees numeric
+, compoundfees numeric
+, controlcabin numeric
+, premium numeric
+, coveragepremium numeric
+, deposit numeric
+, developementint numeric
+, fire numeric
+, itpremium numeric
+, licensedengineer numeric
+, malmasala numeric
+, pmccharges numeric
+, renewalfees numeric
+, tadjodfees numeric
+, tenamentpremium numeric
+, towerpremium numeric
+, zonecertificatefees numeric
+, zoneconversion numeric
+, securitydeposit numeric
+, sparepremium numeric
+, structualengineer numeric
+, terracepremium numeric
+, rightinfofee numeric
+, other numeric
+, challanlatefee numeric
+, basementstore numeric
+, internalroad numeric
+, landdevelopment numeric
+, columnexcavation numeric
+, basementlowlevelpermanant numeric
+, mrtpfee numeric
+, conversioncharges numeric
+, zonedemarcationfees numeric
+, dpsiteplan numeric
+, tdrutilization numeric
+, bformfee numeric
+, tpsiteplan numeric
+, planningunit numeric
+, dpplanset numeric
+, dpreport numeric
+, listofreservation numeric
+, tdrscrutiny numeric
+, dcrule numeric
+, clubhouse numeric
+, gunthewariscrutinyfee numeric
+, gunthewarilanddevelopment numeric
+, gunthewaribuildingdevelopment numeric
+, gunthewaricompoundfee numeric
+, gunthewariscrutinyfeeg numeric
+, gunthewarilanddevelopmentg numeric
+, gunthewaribuildingdevelopmentg numeric
+, gunthewaricompoundfeeg numeric
+, tdrinfrastructuralcharges numeric
+, tdrinfrastructuralchargesg numeric
+, waterlinedvpcharges numeric
+, waterlinedvpchargesg numeric
+, bettermentchargesg numeric
+, bettermentcharges numeric
+, premiumforaddtnlfsieducational numeric
+, premiumforaddtnlfsimedical numeric
+, premiumforaddtnlfsistarhotel numeric
+, premiumforaddtnlfsieducationalg numeric
+, premiumforaddtnlfsimedicalg numeric
+, premiumforaddtnlfsistarhotelg numeric
+, digitalsignaturefee numeric
+, upakarg numeric
+, upakar numeric
+, scrutinyamount numeric
+, developmentcharges numeric
+, balconycharges numeric
+, staircasecharges numeric
+, passagecharges numeric
+, hardshipcharges numeric
+, liftmachineroomcharges numeric
+, radarodachrges numeric
+, basementchrges numeric
+, challanamount numeric
+, totalradarodacharges numeric
 );
 
 -- Functions.

@@ -45,9 +45,9 @@ Public Class Reports02To07Tests
     End Sub
 
     Private Shared Sub AddInward(ByVal piId As Integer, ByVal psBcp As String, ByVal pdtInward As Date, ByVal pdFloorArea As Decimal, ByVal piDesignation As Integer)
-        Insert("bppmc_templateproposals", "proposalid, docid, bcpno, tempno, inwarddate, areacode, casedept, casetrack, ownerfname, ownermname, ownerlname, applicantname, currentdesignationid, approvaldate",
-               piId, 100 + piId, psBcp, "T" & piId, pdtInward, 4, "BP", "RT", "Ravi", "K", "Rao" & piId, "App", piDesignation, pdtInward.AddDays(9))
-        Insert("message", "msgid, msgsubtypid, statusreason", 100 + piId, 0, "Reason" & piId)
+        Insert("bppmc_templateproposals", "proposalid, docid, bcpno, tempno, inwarddate, areacode, casedept, casetrack, ownerfname, ownermname, ownerlname, applicantname, approvaldate",
+               piId, 100 + piId, psBcp, "T" & piId, pdtInward, 4, "BP", "RT", "Ravi", "K", "Rao" & piId, "App", pdtInward.AddDays(9))
+        Insert("message", "msgid, msgsubtypid, statusreason, currentdesignationid", 100 + piId, 0, "Reason" & piId, piDesignation)
         Insert("bp_proposal_annexurea1", "proposalid, subdivisionlayoutdate", piId, pdtInward.AddDays(2))
         Insert("bp_proposal_annexurea2", "proposalid, proposalfloorarea", piId, pdFloorArea)
     End Sub
