@@ -437,6 +437,7 @@ Partial Public Class Reports
  Where MFT.FLOWID IN  
  (select Top 1 (FlowID) From Message_Flow_Target MT Where MT.MSGID=msg.MSGID Order By FlowID DESC) 
  AND RL.LocationID=BP.AreaCode ")
+            If pdtToDate = #1/1/1900# Then pdtToDate = Now
             objStr.Append(GetDateRangeFilteration(pdtFromDate, pdtToDate, psDateFilter, " AND ", " BETWEEN "))
 
             If psCaseType <> "ALL" Then

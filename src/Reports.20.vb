@@ -203,6 +203,7 @@ Partial Public Class Reports
 
                 End If
 
+                If pdtToDate = #1/1/1900# Then pdtToDate = Now
                 Select Case msFilterOn
 
                     Case DateType.ApprovalDate

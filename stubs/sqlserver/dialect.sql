@@ -73,3 +73,9 @@ BEGIN
   END IF;
   RETURN $2::text;
 END $$;
+
+-- A string compared with a number: T-SQL converts the string to the number's type.
+CREATE FUNCTION public.tsql_eq(text, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1::integer = $2';
+CREATE FUNCTION public.tsql_eq(integer, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 = $2::integer';
+CREATE OPERATOR public.= (LEFTARG = text, RIGHTARG = integer, FUNCTION = tsql_eq, COMMUTATOR = OPERATOR(public.=));
+CREATE OPERATOR public.= (LEFTARG = integer, RIGHTARG = text, FUNCTION = tsql_eq, COMMUTATOR = OPERATOR(public.=));
