@@ -75,10 +75,10 @@ Partial Public Class Reports
                     End If
                 End If
                 If (UCase(sDeptNm) <> "ALL") Then
-                    ' Quotes are doubled before GetComma builds the IN list. Without a comma, the
+                    ' GetComma doubles quotes and builds the IN list. Without a comma, the
                     ' value is compared with a single equality.
                     If (InStr(1, sDeptNm, ",") > 0) Then
-                        sDeptNm = GetComma(Replace(sDeptNm, "'", "''"))
+                        sDeptNm = GetComma(sDeptNm)
                         loStrBuilder.Append(" AND PROP.CaseDept in (").Append(sDeptNm).Append(")")
                     Else
                         loStrBuilder.Append(" AND PROP.CaseDept ='").Append(Replace(sDeptNm, "'", "''")).Append("'")
@@ -86,7 +86,7 @@ Partial Public Class Reports
                 End If
                 If (UCase(psProposedProject) <> "ALL") Then
                     If (InStr(1, psProposedProject, ",") > 0) Then
-                        psProposedProject = GetComma(Replace(psProposedProject, "'", "''"))
+                        psProposedProject = GetComma(psProposedProject)
                         loStrBuilder.Append(" AND PROP.ProposedProject in (").Append(psProposedProject).Append(")")
                     Else
                         loStrBuilder.Append(" AND PROP.ProposedProject ='").Append(Replace(psProposedProject, "'", "''")).Append("'")
@@ -94,7 +94,7 @@ Partial Public Class Reports
                 End If
                 If (UCase(sCaseTrack) <> "ALL") Then
                     If (InStr(1, sCaseTrack, ",") > 0) Then
-                        sCaseTrack = GetComma(Replace(sCaseTrack, "'", "''"))
+                        sCaseTrack = GetComma(sCaseTrack)
                         loStrBuilder.Append(" AND PROP.CaseTrack in (").Append(sCaseTrack).Append(")")
                     Else
                         loStrBuilder.Append(" AND PROP.CaseTrack ='").Append(Replace(sCaseTrack, "'", "''")).Append("'")
@@ -103,7 +103,7 @@ Partial Public Class Reports
 
                 If (UCase(sArea) <> "ALL") Then
                     If (InStr(1, sArea, ",") > 0) Then
-                        sArea = GetComma(Replace(sArea, "'", "''"))
+                        sArea = GetComma(sArea)
                         loStrBuilder.Append(" AND PROP.Area in (").Append(sArea).Append(")")
                     Else
                         loStrBuilder.Append(" AND PROP.Area ='").Append(Replace(sArea, "'", "''")).Append("'")
@@ -115,7 +115,7 @@ Partial Public Class Reports
                 If (lAEIID <> 0 And lAEIID <> -1) Then loStrBuilder.Append(" AND PROP.AEID=").Append(lAEIID)
                 If (UCase(sPropTyp) <> "ALL") Then
                     If (InStr(1, sPropTyp, ",") > 0) Then
-                        sPropTyp = GetComma(Replace(sPropTyp, "'", "''"))
+                        sPropTyp = GetComma(sPropTyp)
                         loStrBuilder.Append(" AND PROP.ProposalType  in (").Append(sPropTyp).Append(")")
                     Else
                         loStrBuilder.Append(" AND PROP.ProposalType ='").Append(Replace(sPropTyp, "'", "''")).Append("'")
@@ -124,7 +124,7 @@ Partial Public Class Reports
 
                 If (UCase(sCaseType) <> "ALL") Then
                     If (InStr(1, sCaseType, ",") > 0) Then
-                        sCaseType = GetComma(Replace(sCaseType, "'", "''"))
+                        sCaseType = GetComma(sCaseType)
                         loStrBuilder.Append(" AND PROP.CaseType  in (").Append(sCaseType).Append(")")
                     Else
                         loStrBuilder.Append(" AND PROP.CaseType ='").Append(Replace(sCaseType, "'", "''")).Append("'")

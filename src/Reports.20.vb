@@ -75,6 +75,7 @@ Partial Public Class Reports
 
         Try
             sDataSource = UCase(GetDataSourceType())
+            If pdtToDate = #1/1/1900# Then pdtToDate = Now
 
             If (sDataSource = "SQL") Then
                 If miQueryType = 1 Then
@@ -203,7 +204,6 @@ Partial Public Class Reports
 
                 End If
 
-                If pdtToDate = #1/1/1900# Then pdtToDate = Now
                 Select Case msFilterOn
 
                     Case DateType.ApprovalDate
