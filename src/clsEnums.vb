@@ -52,7 +52,7 @@ Public Class clsEnums
                 If pdtStartDate <> #1/1/1900# Or pdtEndDate <> #1/1/1900# Then
                     lsWhereCriteria &= " " & psOperator & psDatabaseFieldName & " " & psRangeOperator & " " _
                             & GetQuote(IIf(pdtStartDate = pdtDefaultMinValue, " 1-1-1900", pdtStartDate.ToString("MM-dd-yyyy 00:00:00.000"))) & " AND " _
-                            & IIf(pdtEndDate = pdtDefaultMinValue, " Date(GetDate()) ", GetQuote(pdtEndDate.ToString("MM-dd-yyyy 23:59:59.000"))) & vbNewLine
+                            & IIf(pdtEndDate = pdtDefaultMinValue, " GetDate() ", GetQuote(pdtEndDate.ToString("MM-dd-yyyy 23:59:59.000"))) & vbNewLine
                 End If
         End Select
 

@@ -793,8 +793,8 @@ Public Class clsReports
 
         Try
 
+            ssql.Append(" Select MonthYear,MonthYearInt, ")
             If psbudgethead <> "NA" Then
-                ssql.Append(" Select MonthYear,MonthYearInt, ")
                 Dim ar As Object = Split(psbudgethead, ",")
                 For i As Integer = 0 To UBound(ar)
                     Select Case CStr(ar(i))
@@ -1291,7 +1291,7 @@ Public Class clsReports
                     ssql.Append(" AND PROP.Pahpeth ='").Append(sIndusAreaID).Append("'")
                 End If
             End If
-            If UCase(msProposalStatusID) <> "0" Then
+            If UCase(msProposalStatusID) <> "ALL" Then
                 If InStr(1, msProposalStatusID, ",") > 0 Then
                     msProposalStatusID = GetComma(msProposalStatusID)
                     ssql.Append(" AND PROP.ProposalStatus in (").Append(msProposalStatusID).Append(")")
@@ -1953,7 +1953,7 @@ Public Class clsReports
         End If
 
         clsDataAccessFunctions.UpdateData(ssql.ToString, "TCDataSource")
-        Return sql
+        Return ssql.ToString
     End Function
 
 

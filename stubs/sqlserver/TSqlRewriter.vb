@@ -1,5 +1,5 @@
 ' Part of the SQL Server stand-in: rewrites, before a statement runs on PostgreSQL, the T-SQL that no
-' PostgreSQL definition can bridge (TOP n, CONVERT, unit words, [names], EXEC, alias = expr).
+' PostgreSQL definition can bridge (TOP n, CONVERT, unit words, [names], EXEC, ALTER VIEW, alias = expr).
 ' What a definition can do is in the .sql files beside this one.
 Imports System.Text.RegularExpressions
 
@@ -18,6 +18,7 @@ Namespace RALNETEC.DataAccess
                                                                       End Function)
             s = Regex.Replace(s, "\[([^\]]+)\]", Function(m) """" & m.Groups(1).Value.ToLowerInvariant() & """")
             s = Regex.Replace(s, "^\s*EXEC(?:UTE)?\s+([\w.]+)\s*(.*?)\s*;?\s*$", "SELECT * FROM $1($2)", Opts)
+            s = Regex.Replace(s, "^\s*ALTER\s+VIEW\b", "CREATE OR REPLACE VIEW", Opts)
             s = Regex.Replace(s, "\b(datediff|dateadd|datepart|datename)\s*\(\s*([a-z]+)\s*,", "$1('$2',", Opts)
             s = RewriteConvert(s)
             s = RewriteTop(s)
