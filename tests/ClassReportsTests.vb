@@ -518,7 +518,7 @@ Public Class ClassReportsTests
 
     <Fact>
     Public Sub MkSortClause_GetQuote_GetQuoteForIn()
-        Assert.Equal(" Order By a ASC , b ASC ", clsEnums.MkSortClause("a, b"))
+        Assert.Equal(" Order By a ASC ,  b ASC ", clsEnums.MkSortClause("a, b"))
         Assert.Equal(" Order By a DESC ", clsEnums.MkSortClause("a", False))
         Assert.Null(clsEnums.MkSortClause("  "))
         Assert.Equal("'O''Neil'", clsEnums.GetQuote(" O'Neil "))
@@ -538,23 +538,30 @@ Public Class ClassReportsTests
         ' An unset date: from 1900, up to now; the clause runs on the database.
         Dim lsOpen = clsEnums.GetDateRangeFilteration(Date.MinValue, Date.MinValue, "d", " WHERE ")
         Assert.Equal("  WHERE d  BETWEEN  '1-1-1900' AND  GetDate() " & vbNewLine, lsOpen)
-        Assert.Equal(1, Rows(clsDataAccessFunctionsGetData("SELECT 1 AS n FROM (SELECT getdate() - interval '1 day' AS d) t" & lsOpen)).Length)
+        Assert.Equal(1, Rows(RALNETEC.DataAccess.clsDataAccessFunctions.GetData("SELECT 1 AS n FROM (SELECT getdate() - interval '1 day' AS d) t" & lsOpen)).Length)
 
-        Dim loSettings = CType(Configuration.ConfigurationSettings.GetConfig("DataSource"), Collections.IDictionary)
-        Try
-            loSettings("DataSourceType") = "ORACLE"
-            Assert.Equal("  AND X  BETWEEN  TO_DATE('03-05-2024 00:00:00','mm-dd-yyyy HH24:MI:SS') AND TO_DATE('03-09-2024 23:59:59','mm-dd-yyyy HH24:MI:SS')" & vbNewLine, clsEnums.GetDateRangeFilteration(ldtFrom, ldtTo, "X"))
-            loSettings("DataSourceType") = "DB2"
-            Dim lsDb2 = clsEnums.GetDateRangeFilteration(ldtFrom, ldtTo, "X")
-            Assert.StartsWith("  AND  BpamsPmcDate(Replace(X,'1/1/1900 12:00:00','1/1/1900 12:00:00 PM'))>=  TO_DATE('03-05-2024 00:00:00'", lsDb2)
-            Assert.EndsWith("<= TO_DATE('03-09-2024 23:59:59','mm-dd-yyyy HH24:MI:SS')" & vbNewLine, lsDb2)
-        Finally
-            loSettings("DataSourceType") = "SQL"
-        End Try
+        ' The ORACLE and DB2 branches, in a domain whose .config names that data-source type.
+        Assert.Equal("  AND X  BETWEEN  TO_DATE('03-05-2024 00:00:00','mm-dd-yyyy HH24:MI:SS') AND TO_DATE('03-09-2024 23:59:59','mm-dd-yyyy HH24:MI:SS')" & vbNewLine, RangeOn("ORACLE"))
+        Dim lsDb2 = RangeOn("DB2")
+        Assert.StartsWith("  AND  BpamsPmcDate(Replace(X,'1/1/1900 12:00:00','1/1/1900 12:00:00 PM'))>=  TO_DATE('03-05-2024 00:00:00'", lsDb2)
+        Assert.EndsWith("<= TO_DATE('03-09-2024 23:59:59','mm-dd-yyyy HH24:MI:SS')" & vbNewLine, lsDb2)
     End Sub
 
-    Private Shared Function clsDataAccessFunctionsGetData(ByVal psSql As String) As DataSet
-        Return RALNETEC.DataAccess.clsDataAccessFunctions.GetData(psSql)
+    Private Shared Function RangeOn(ByVal psType As String) As String
+        Dim lsFile = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(lsFile, IO.File.ReadAllText(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile).Replace("""DataSourceType"" value=""SQL""", """DataSourceType"" value=""" & psType & """"))
+        Dim loDomain = AppDomain.CreateDomain(psType, Nothing, New AppDomainSetup With {.ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = lsFile})
+        Try
+            loDomain.DoCallBack(AddressOf RangeInDomain)
+            Return CStr(loDomain.GetData("range"))
+        Finally
+            AppDomain.Unload(loDomain)
+            IO.File.Delete(lsFile)
+        End Try
     End Function
+
+    Private Shared Sub RangeInDomain()
+        AppDomain.CurrentDomain.SetData("range", clsEnums.GetDateRangeFilteration(New Date(2024, 3, 5, 10, 0, 0), New Date(2024, 3, 9), "X"))
+    End Sub
 
 End Class

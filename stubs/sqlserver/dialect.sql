@@ -3,8 +3,9 @@
 
 CREATE FUNCTION public.getdate() RETURNS timestamp LANGUAGE sql STABLE AS 'SELECT localtimestamp(3)';
 
--- ISNULL(a, b) keeps the type of a; T-SQL turns '' into 0 or 1900-01-01 where a is a number or a date.
-CREATE FUNCTION public.isnull(anyelement, anyelement) RETURNS anyelement LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
+-- ISNULL(a, b) keeps the type of a (b of another number type, as in isnull(sum(x), 0), is converted); T-SQL
+-- turns '' into 0 or 1900-01-01 where a is a number or a date.
+CREATE FUNCTION public.isnull(anycompatible, anycompatible) RETURNS anycompatible LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
 CREATE FUNCTION public.isnull(integer, text) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, nullif($2, '''')::integer, 0)';
 CREATE FUNCTION public.isnull(numeric, text) RETURNS numeric LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, nullif($2, '''')::numeric, 0)';
 CREATE FUNCTION public.isnull(timestamp, text) RETURNS timestamp LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, coalesce(nullif($2, ''''), ''1900-01-01'')::timestamp)';
