@@ -18,6 +18,8 @@ CREATE TABLE dbo.message (
 , billdate timestamp
 , billstatus integer
 , statechngebypostid integer
+, lastmodified timestamp
+, statusdate timestamp
 );
 
 CREATE TABLE dbo.message$actionitem (
@@ -80,6 +82,8 @@ CREATE TABLE dbo.bppmc_templateproposals (
 , developername varchar(100)
 , isthisforselfuse integer
 , licenseno varchar(50)
+, pahlname varchar(100)
+, applicantaddress varchar(200)
 );
 
 CREATE TABLE dbo.bppmc_templatesanctions (
@@ -131,6 +135,8 @@ CREATE TABLE dbo.person (
 , postid integer
 , designid integer
 , deptid integer
+, email varchar(100)
+, mobile varchar(20)
 );
 
 CREATE TABLE dbo.designation (
@@ -161,6 +167,32 @@ CREATE TABLE dbo.bp_proposal_status (
 , docsubstatus integer
 , sitesubstatus integer
 , dwgstatus integer
+, docstatus integer
+);
+
+CREATE TABLE dbo.b_colony_plots (
+  proposalid integer
+, plotarea numeric
+);
+
+CREATE TABLE dbo.b_project_annexurea1 (
+  proposalid integer
+);
+
+CREATE TABLE dbo.b_sanctionplots (
+  proposalid integer
+, plotid integer
+, plotsubuse varchar(100)
+, grossplotarea numeric
+, netplotarea numeric
+, ischeckby integer
+);
+
+CREATE TABLE dbo.b_siteinformation (
+  proposalid integer
+, field2 varchar(100)
+, field3 varchar(100)
+, field6 varchar(100)
 );
 
 CREATE TABLE dbo.bptmc_reconcilchallan (
@@ -169,6 +201,30 @@ CREATE TABLE dbo.bptmc_reconcilchallan (
 , reconciledate timestamp
 , challanamount numeric
 , paymentmode integer
+, challanid integer
+);
+
+CREATE TABLE dbo.b_projectdetails (
+  proposalid integer
+, docid integer
+, title varchar(200)
+, revisionno integer
+, fileno varchar(50)
+, tempno varchar(50)
+, proposaldate timestamp
+, approvedon timestamp
+, approvedbyid integer
+, createdofficeid integer
+, developername varchar(100)
+, developeraddress varchar(200)
+, ownername varchar(100)
+, owneraddress varchar(200)
+, applicantid integer
+, casetype varchar(50)
+, applicationtype varchar(50)
+, projecttype varchar(50)
+, proposaltype integer
+, casetrack varchar(20)
 );
 
 CREATE TABLE dbo.bp_proposal_annexurea2 (
@@ -187,6 +243,42 @@ CREATE TABLE dbo.bptmc_budgetmaster (
   id integer
 , description varchar(200)
 , parentid integer
+, budgetcode integer
+);
+
+CREATE TABLE dbo.c_casedetails (
+  caseid integer
+, caseno varchar(50)
+, casetype varchar(50)
+, petitionertype varchar(50)
+, petitionerid integer
+, petitionername varchar(100)
+, respondenttype varchar(50)
+, respondentid integer
+, respondentname varchar(100)
+, reason varchar(500)
+, filedon timestamp
+, demandtype varchar(50)
+, amount numeric
+, caseagainst varchar(100)
+, caseonofficeid integer
+, workname varchar(200)
+, empid integer
+, financialyear varchar(20)
+, status varchar(50)
+, remarks varchar(500)
+, createdofficeid integer
+);
+
+CREATE TABLE dbo.bp_flatdetails (
+  proposalid integer
+, flatno varchar(50)
+, flatarea numeric
+);
+
+CREATE TABLE dbo.bp_proposalmessages (
+  messageid integer
+, proposalid integer
 );
 
 CREATE TABLE dbo.bptmc_templatechallan (
@@ -309,6 +401,19 @@ CREATE TABLE dbo.bp_misc (
   id integer
 , parentid integer
 , description varchar(200)
+, type integer
+, code integer
+);
+
+CREATE TABLE dbo.bptmc_buildinghead (
+  buildingheadid integer
+, proposalid integer
+);
+
+CREATE TABLE dbo.bptmc_buildingdetails (
+  buildingheadid integer
+, buildinguse integer
+, buildingsubuse integer
 );
 
 CREATE TABLE dbo.bppmc_reconcilchallan (
@@ -851,6 +956,130 @@ CREATE TABLE dbo.vw_gensummaryreport (
 , fromdate timestamp
 , todate timestamp
 , inwarddate timestamp
+, proposalid integer
+, ward varchar(100)
+, timespend integer
+);
+
+CREATE TABLE dbo.vw_weeklyreport (
+  wardid integer
+, areacode integer
+, inwarddate timestamp
+, totalinward integer
+, totalinprocess integer
+, totalrejected integer
+, totalscrutinized integer
+, totalapproved integer
+, totalresubmit integer
+, totalnotinformat integer
+);
+
+CREATE TABLE dbo.vw_resubmissionreport (
+  wardid integer
+, areacode integer
+, inwarddate timestamp
+, totalinward integer
+, totalinprocess integer
+, totalrejected integer
+, totalscrutinized integer
+, totalapproved integer
+, totalresubmit integer
+, totalnotinformat integer
+);
+
+CREATE TABLE dbo.vw_revenuesummaryreport (
+  monthyear varchar(20)
+, monthyearint integer
+, id1 numeric
+, id2 numeric
+, id3 numeric
+, id4 numeric
+, id5 numeric
+, receiptgenerated varchar(50)
+, casetype varchar(50)
+, proposaltype varchar(50)
+, proposedproject varchar(50)
+, sector integer
+, wardid integer
+, verificationdate timestamp
+);
+
+CREATE TABLE dbo.vw_abstractreport (
+  monthyear varchar(20)
+, monthyearint integer
+, id1 numeric
+, id2 numeric
+, id3 numeric
+, id7 numeric
+, id12 numeric
+, id17 numeric
+, id22 numeric
+, receiptgenerated varchar(50)
+, casetype varchar(50)
+, proposaltype varchar(50)
+, proposedproject varchar(50)
+, sector integer
+, wardid integer
+, verificationdate timestamp
+);
+
+CREATE TABLE dbo.vw_efficencyreport (
+  msgid integer
+, msgcreatedt timestamp
+, inwarddate timestamp
+, outwarddate timestamp
+, targetdesignationid integer
+, targetid integer
+, timetakenindays integer
+, flowsequenceno integer
+, inwardno varchar(50)
+);
+
+CREATE TABLE dbo.vw_proposalinfo (
+  docid integer
+, bcpno varchar(50)
+, casetype varchar(50)
+, revno integer
+, proposalstatus varchar(50)
+, proposaltype varchar(50)
+, proposedproject varchar(50)
+, sector integer
+, wardid integer
+, proposalinwarddate timestamp
+);
+
+CREATE TABLE dbo.vw_gisreport (
+  proposalid integer
+, vpno varchar(50)
+, docid integer
+, casetype varchar(50)
+, revno integer
+, inwarddate timestamp
+, areacode integer
+, areaname varchar(100)
+, wardname varchar(100)
+, dpaname varchar(100)
+, totalnooftenements integer
+, heightofbuilding numeric
+, plotno varchar(50)
+, finalplotno varchar(50)
+, hissano varchar(50)
+, ctsno varchar(50)
+, tikano varchar(50)
+, gutno varchar(50)
+, ownername varchar(100)
+, pahlname varchar(100)
+, architectname varchar(100)
+, plotarea numeric
+, totalbuilduparea numeric
+, buildingusegroup varchar(100)
+, permissiblefsi numeric
+, plintharea numeric
+, proposaltype varchar(50)
+, proposedproject varchar(50)
+, wardid integer
+, sector integer
+, ccdate timestamp
 );
 
 CREATE TABLE dbo.vwapplicationstatus (
@@ -987,6 +1216,77 @@ CREATE TABLE dbo.vw_challanreport (
 , sanctiondate timestamp
 , challandate timestamp
 , paymentdate timestamp
+, challanno varchar(50)
+, receiptno varchar(50)
+, reconciledate timestamp
+, plotno varchar(50)
+, finalplotno varchar(50)
+, hissano varchar(50)
+, ctsno varchar(50)
+, tikano varchar(50)
+, gutno varchar(50)
+, ownername varchar(100)
+, ownerfname varchar(100)
+, pahlname varchar(100)
+, architectname varchar(100)
+, paidamount numeric
+, challanstatus integer
+, verificationdate timestamp
+, sector integer
+, casesubtype integer
+);
+
+CREATE TABLE dbo.vw_genrptsectorwise (
+  proposalid integer
+, docid integer
+, vpno varchar(50)
+, bcpno varchar(50)
+, plotno varchar(50)
+, finalplotno varchar(50)
+, hissano varchar(50)
+, ctsno varchar(50)
+, tikano varchar(50)
+, gutno integer
+, casetype integer
+, casesubtype integer
+, sanctiontype integer
+, revno integer
+, architectname varchar(100)
+, architecttypename varchar(100)
+, ownername varchar(100)
+, pahlname varchar(100)
+, pahfname varchar(100)
+, applicantname varchar(100)
+, applicantaddress varchar(200)
+, sector integer
+, wardid integer
+, areacode integer
+, pahpeth varchar(50)
+, district varchar(100)
+, spa varchar(100)
+, indusarea varchar(100)
+, sectorvillage varchar(100)
+, locatedat varchar(100)
+, ccno varchar(50)
+, ccdate timestamp
+, no_of_daysccdate integer
+, approveddate timestamp
+, inwarddate timestamp
+, cc_pemit_flag integer
+, proposaltype varchar(50)
+, proposedproject varchar(50)
+, proposalstatus integer
+, sanactioncase integer
+, totalresi_nonresi numeric
+, fsiresidential numeric
+, fsinonresidential numeric
+, resitenaments integer
+, nonresioffices integer
+, nonresishops integer
+, nonresiunits integer
+, plintharea numeric
+, openspacearea numeric
+, plotarea numeric
 );
 
 CREATE TABLE dbo.vw_summeryreport (
@@ -1008,6 +1308,7 @@ CREATE TABLE dbo.vw_summeryreport (
 , proposedproject varchar(50)
 );
 
+-- vw_RevenueReport is read in two shapes: by head names (Reports.7.vb) and by head ids (clsReports.vb).
 CREATE TABLE dbo.vw_revenuereport (
   monthyear varchar(20)
 , monthyearint integer
@@ -1102,6 +1403,76 @@ CREATE TABLE dbo.vw_revenuereport (
 , basementchrges numeric
 , challanamount numeric
 , totalradarodacharges numeric
+, challanid integer
+, sector integer
+, wardid integer
+, gutno varchar(50)
+, id1 numeric
+, id2 numeric
+, id3 numeric
+, id4 numeric
+, id5 numeric
+, id6 numeric
+, id7 numeric
+, id8 numeric
+, id9 numeric
+, id10 numeric
+, id11 numeric
+, id12 numeric
+, id13 numeric
+, id14 numeric
+, id15 numeric
+, id16 numeric
+, id17 numeric
+, id18 numeric
+, id19 numeric
+, id20 numeric
+, id21 numeric
+, id22 numeric
+, id23 numeric
+, id24 numeric
+, id25 numeric
+, id26 numeric
+, id27 numeric
+, id28 numeric
+, id29 numeric
+, id30 numeric
+, id31 numeric
+, id32 numeric
+, id33 numeric
+, id34 numeric
+, id35 numeric
+, id36 numeric
+, id37 numeric
+, id38 numeric
+, id39 numeric
+, id40 numeric
+, id41 numeric
+, id42 numeric
+, id43 numeric
+, id44 numeric
+, id45 numeric
+, id46 numeric
+, id47 numeric
+, id48 numeric
+, id49 numeric
+, id50 numeric
+, id51 numeric
+, id52 numeric
+, id53 numeric
+, id54 numeric
+, id55 numeric
+, id56 numeric
+, id57 numeric
+, id58 numeric
+, id59 numeric
+, id60 numeric
+, id61 numeric
+, id62 numeric
+, verificationdate timestamp
+, receiptno varchar(50)
+, reconciledate timestamp
+, receiptgenerated varchar(50)
 );
 
 -- Functions.
@@ -1115,20 +1486,110 @@ CREATE FUNCTION dbo.isworkingday(timestamp) RETURNS timestamp LANGUAGE sql STABL
   SELECT min(d) FROM generate_series($1, $1 + interval '366 days', interval '1 day') d
   WHERE NOT EXISTS (SELECT 1 FROM dbo.record$holiday h WHERE h.holidaydate::date = d::date) $$;
 
--- getPropertyAddress: the proposal's plot numbers and the name of its area, joined by commas.
+-- getPropertyAddress: the site's address lines of a project, else the plot numbers and area of the template proposal.
 CREATE FUNCTION dbo.getpropertyaddress(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
-  SELECT concat_ws(', ', nullif(p.plotno, ''), nullif(p.ctsno, ''), nullif(p.finalplotno, ''), l.locationname)::varchar
-  FROM dbo.bppmc_templateproposals p LEFT JOIN dbo.record$location l ON l.locationid = p.areacode
-  WHERE p.proposalid = $1 LIMIT 1 $$;
+  SELECT coalesce((SELECT nullif(concat_ws(', ', field2, field3, field6), '') FROM dbo.b_siteinformation WHERE proposalid = $1 LIMIT 1),
+                  (SELECT concat_ws(', ', nullif(p.plotno, ''), nullif(p.ctsno, ''), nullif(p.finalplotno, ''), l.locationname)::varchar
+                   FROM dbo.bppmc_templateproposals p LEFT JOIN dbo.record$location l ON l.locationid = p.areacode
+                   WHERE p.proposalid = $1 LIMIT 1)) $$;
 
--- getCaseType: the proposal's case type.
+-- getPlotUse: the description of the plot's land use.
+CREATE FUNCTION dbo.getplotuse(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
+  SELECT m.description FROM dbo.bp_colony_plots c JOIN dbo.bp_misc m ON m.id = c.landuse WHERE c.plotid = $1 $$;
+
+-- PendinDaysCount(working days?, state, start, to): days an in-process (state 1) message has waited up to the
+-- date, less the holidays between when the first argument is 1.
+CREATE FUNCTION dbo.pendindayscount(integer, integer, timestamp, timestamp) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT CASE WHEN $2 = 1 THEN $4::date - $3::date - CASE WHEN $1 = 1 THEN dbo.getholiday($3, $4) ELSE 0 END ELSE 0 END $$;
+
+-- ReferbackMailFile: how often the proposal's messages started in the period went back to its architect.
+CREATE FUNCTION dbo.referbackmailfile(integer, timestamp, timestamp) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT count(*)::int FROM dbo.bp_proposalmessages bpm JOIN dbo.message m ON m.msgid = bpm.messageid
+  JOIN dbo.message_flow mf ON mf.msgid = m.msgid JOIN dbo.message_flow_target mft ON mft.flowid = mf.flowid
+  JOIN dbo.bppmc_templateproposals bp ON bp.proposalid = bpm.proposalid
+  WHERE bpm.proposalid = $1 AND mft.targetid = bp.architectid AND m.startdate BETWEEN $2 AND $3 $$;
+
+-- ReferbackProcess: how many of those messages (processes) went back to the architect at least once.
+CREATE FUNCTION dbo.referbackprocess(integer, timestamp, timestamp) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT count(DISTINCT m.msgid)::int FROM dbo.bp_proposalmessages bpm JOIN dbo.message m ON m.msgid = bpm.messageid
+  JOIN dbo.message_flow mf ON mf.msgid = m.msgid JOIN dbo.message_flow_target mft ON mft.flowid = mf.flowid
+  JOIN dbo.bppmc_templateproposals bp ON bp.proposalid = bpm.proposalid
+  WHERE bpm.proposalid = $1 AND mft.targetid = bp.architectid AND m.startdate BETWEEN $2 AND $3 $$;
+
+-- Procedures.
+-- Pro_ProposalSummary(location, from, to[, proposal type (-1 all)][, case track ('' all)]): the location's
+-- proposals of the period by the state of their message. A fourth argument in quotes is the case track.
+CREATE FUNCTION dbo.pro_proposalsummary(integer, timestamp, timestamp, integer DEFAULT -1, text DEFAULT '')
+RETURNS TABLE(locationid integer, locationname varchar, totalproposals integer, inprocess integer, approved integer, rejected integer)
+LANGUAGE sql STABLE AS $$
+  SELECT rl.locationid, rl.locationname, count(*)::int, (count(*) FILTER (WHERE m.state = 1))::int
+       , (count(*) FILTER (WHERE m.state = 3))::int, (count(*) FILTER (WHERE m.state = 2))::int
+  FROM dbo.b_projectdetails bp JOIN dbo.message m ON m.msgid = bp.docid
+  JOIN dbo.record$location rl ON rl.locationid = bp.createdofficeid
+  WHERE bp.createdofficeid = $1 AND bp.proposaldate BETWEEN $2 AND $3
+    AND ($4 = -1 OR bp.proposaltype = $4) AND ($5 = '' OR bp.casetrack = $5)
+  GROUP BY rl.locationid, rl.locationname $$;
+
+CREATE FUNCTION dbo.pro_proposalsummary(integer, timestamp, timestamp, text)
+RETURNS TABLE(locationid integer, locationname varchar, totalproposals integer, inprocess integer, approved integer, rejected integer)
+LANGUAGE sql STABLE AS 'SELECT * FROM dbo.pro_proposalsummary($1, $2, $3, -1, $4)';
+
+-- Pro_AreaWisePendency(location, from, to[, proposal type (-1 all)][, case track ('' all)]): the location's
+-- proposals of the period still in process (state 1) and the longest wait in days.
+CREATE FUNCTION dbo.pro_areawisependency(integer, timestamp, timestamp, integer DEFAULT -1, text DEFAULT '')
+RETURNS TABLE(locationid integer, locationname varchar, pendingcases integer, maxpendingdays integer)
+LANGUAGE sql STABLE AS $$
+  SELECT rl.locationid, rl.locationname, count(*)::int, max(localtimestamp::date - m.startdate::date)
+  FROM dbo.b_projectdetails bp JOIN dbo.message m ON m.msgid = bp.docid
+  JOIN dbo.record$location rl ON rl.locationid = bp.createdofficeid
+  WHERE bp.createdofficeid = $1 AND bp.proposaldate BETWEEN $2 AND $3 AND m.state = 1
+    AND ($4 = -1 OR bp.proposaltype = $4) AND ($5 = '' OR bp.casetrack = $5)
+  GROUP BY rl.locationid, rl.locationname $$;
+
+-- PendencyAbstract_Pro(days, location type, 'id,id,...'): for each listed location of that type, its proposals
+-- in process (state 1) and how many of them have waited longer than the days.
+CREATE FUNCTION dbo.pendencyabstract_pro(integer, integer, text)
+RETURNS TABLE(locationid integer, locationname varchar, pendingcases integer, pendingbeyond integer)
+LANGUAGE sql STABLE AS $$
+  SELECT rl.locationid, rl.locationname, count(m.msgid)::int
+       , (count(m.msgid) FILTER (WHERE localtimestamp::date - m.startdate::date > $1))::int
+  FROM dbo.record$location rl
+  LEFT JOIN dbo.b_projectdetails bp ON bp.createdofficeid = rl.locationid
+  LEFT JOIN dbo.message m ON m.msgid = bp.docid AND m.state = 1
+  WHERE rl.locationtype = $2 AND rl.locationid = ANY (string_to_array($3, ',')::int[])
+  GROUP BY rl.locationid, rl.locationname ORDER BY rl.locationid $$;
+
+-- GetCaseType: the case type of the proposal, of a project (B_ tables) or of a template proposal.
 CREATE FUNCTION dbo.getcasetype(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
-  SELECT casetype FROM dbo.bppmc_templateproposals WHERE proposalid = $1 LIMIT 1 $$;
+  SELECT coalesce((SELECT casetype::varchar FROM dbo.b_projectdetails WHERE proposalid = $1 LIMIT 1),
+                  (SELECT casetype FROM dbo.bppmc_templateproposals WHERE proposalid = $1 LIMIT 1)) $$;
 
--- getProposalStatus: the name of the proposal's status (1 In Process, 2 Rejected, 3 Approved).
+CREATE FUNCTION dbo.getapplicationtype(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
+  SELECT applicationtype FROM dbo.b_projectdetails WHERE proposalid = $1 $$;
+
+CREATE FUNCTION dbo.getprojecttype(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
+  SELECT projecttype FROM dbo.b_projectdetails WHERE proposalid = $1 $$;
+
+-- GetProposalStatus: the status of the proposal as words, from the project's message state or the template proposal.
 CREATE FUNCTION dbo.getproposalstatus(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
-  SELECT (CASE proposalstatus WHEN 1 THEN 'In Process' WHEN 2 THEN 'Rejected' WHEN 3 THEN 'Approved' END)::varchar
-  FROM dbo.bppmc_templateproposals WHERE proposalid = $1 LIMIT 1 $$;
+  SELECT coalesce((SELECT CASE m.state WHEN 1 THEN 'In Process' WHEN 2 THEN 'Rejected' WHEN 3 THEN 'Approved' ELSE '--' END
+                   FROM dbo.b_projectdetails bp JOIN dbo.message m ON m.msgid = bp.docid WHERE bp.proposalid = $1 LIMIT 1),
+                  (SELECT (CASE proposalstatus WHEN 1 THEN 'In Process' WHEN 2 THEN 'Rejected' WHEN 3 THEN 'Approved' END)::varchar
+                   FROM dbo.bppmc_templateproposals WHERE proposalid = $1 LIMIT 1)) $$;
+
+-- getProposalEnteredDate: when the proposal's message (its DocId) was created.
+CREATE FUNCTION dbo.getproposalentereddate(integer) RETURNS timestamp LANGUAGE sql STABLE AS $$
+  SELECT msgcreatedt FROM dbo.message WHERE msgid = $1 $$;
+
+-- getTotalPendingDaysByMsgId: days from the message's start to its approval or rejection, or to today while in process.
+CREATE FUNCTION dbo.gettotalpendingdaysbymsgid(integer) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT CASE WHEN state IN (2, 3) THEN statusdate ELSE localtimestamp END::date - startdate::date
+  FROM dbo.message WHERE msgid = $1 $$;
+
+-- ProposalPendingConsole: the person whom the message's latest flow went to.
+CREATE FUNCTION dbo.proposalpendingconsole(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
+  SELECT p.name FROM dbo.message_flow mf JOIN dbo.message_flow_target mft ON mft.flowid = mf.flowid
+  JOIN dbo.person p ON p.personid = mft.targetid WHERE mf.msgid = $1 ORDER BY mf.flowid DESC LIMIT 1 $$;
 
 -- getNoOfFloors: the number of floors above ground (floor number 0 and up) of the proposal's sanctioned buildings.
 CREATE FUNCTION dbo.getnooffloors(integer) RETURNS integer LANGUAGE sql STABLE AS $$

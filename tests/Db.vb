@@ -11,13 +11,16 @@ Public Module Db
         Return loConnection
     End Function
 
-    ' Empties the named tables.
+    Private msLastTest As String
+
+    ' Empties the named tables; the first call of a test empties every table, so that no other test's rows remain.
     Public Sub Reset(ParamArray psTables As String())
-        Using loConnection As NpgsqlConnection = Open()
-            Using loCommand As New NpgsqlCommand("TRUNCATE " & String.Join(", ", psTables.Select(Function(t) "dbo." & t)), loConnection)
-                loCommand.ExecuteNonQuery()
-            End Using
-        End Using
+        Dim loTest = New Diagnostics.StackTrace().GetFrames().Select(Function(f) f.GetMethod()).First(Function(m) m.IsDefined(GetType(FactAttribute), False))
+        If loTest.Name <> msLastTest Then
+            msLastTest = loTest.Name
+            Execute("DO $$ BEGIN EXECUTE (SELECT 'TRUNCATE ' || string_agg('dbo.' || quote_ident(tablename), ', ') FROM pg_tables WHERE schemaname = 'dbo'); END $$")
+        End If
+        Execute("TRUNCATE " & String.Join(", ", psTables.Select(Function(t) "dbo." & t)))
     End Sub
 
     ' Runs a statement of the test's own.
