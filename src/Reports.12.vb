@@ -155,7 +155,7 @@ Partial Public Class Reports
 
             lstrsqlQuery.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "InwardDate", " AND ", " BETWEEN "))
 
-            lstrsqlQuery.Append(" Order By LocationName ,MP.Status ")
+            lstrsqlQuery.Append(" Order By LocationName ,Status ")
 
             Return clsDataAccessFunctions.GetData(lstrsqlQuery.ToString, "", Nothing, "TCDataSource")
 

@@ -44,7 +44,7 @@ Partial Public Class Reports
         Dim ldsList As DataSet
         Try
             lsbSQL.Append(" select  " & vbCrLf & _
-   " BP.ProposalID, Msg.MsgCreatedt, BCPNo, TempNo, OwnerFName, OwnerAddrress, ProposalStatus, PlotNo, FinalPlotNo" & vbCrLf & _
+   " BP.ProposalID, Msg.MsgCreatedt, BCPNo, TempNo, OwnerFName, OwnerAddrress, ProposalStatus, PlotNo, FinalPlotNo," & vbCrLf & _
    " HissaNo, CTSNo, GutNo, TikaNo, ArchitectTypeName, CaseTrack, ApprovalDate,SubDivisionLayoutDate, LastModified From BPPMC_TemplateProposals BP " & vbCrLf & _
    " Inner Join " & msDataBaseName & "." & DBUser & "Message Msg On Msg.MsgID=BP.DocID " & vbCrLf & _
    " Inner Join BP_Proposal_AnnexureA1 A On BP.ProposalID=A.ProposalID Where 1=1 ")

@@ -18,10 +18,11 @@ Namespace RALNETEC.DataAccess
                                                                       End Function)
             s = Regex.Replace(s, "\[([^\]]+)\]", Function(m) """" & m.Groups(1).Value.ToLowerInvariant() & """")
             s = Regex.Replace(s, "^\s*EXEC(?:UTE)?\s+([\w.]+)\s*(.*?)\s*;?\s*$", "SELECT * FROM $1($2)", Opts)
-            s = Regex.Replace(s, "\b(datediff|dateadd|datepart|datename)\s*\(\s*([a-z]+)\s*,", "$1('$2',", Opts)
+            s = Regex.Replace(s, "\b(datediff|dateadd|datepart|datename)\s*\(\s*""?([a-z]+)""?\s*,", "$1('$2',", Opts)
             s = RewriteConvert(s)
             s = RewriteTop(s)
             s = RewriteAliasAssignments(s)
+            s = RewriteUnionOrderBy(s)
             Return Regex.Replace(s, ChrW(1) & "(\d+)" & ChrW(2), Function(m) loLiterals(CInt(m.Groups(1).Value)))
         End Function
 
@@ -123,6 +124,39 @@ Namespace RALNETEC.DataAccess
                 If lbChanged Then s = s.Substring(0, liStart) & String.Join(",", loItems) & s.Substring(liEnd)
             Next
             Return s
+        End Function
+
+        ' The matches of the pattern that stand outside parentheses.
+        Private Shared Function TopLevel(ByVal s As String, ByVal psPattern As String) As List(Of Match)
+            Dim loMatches As New List(Of Match)
+            For Each m As Match In Regex.Matches(s, psPattern, Opts)
+                If s.Substring(0, m.Index).Split("("c).Length = s.Substring(0, m.Index).Split(")"c).Length Then loMatches.Add(m)
+            Next
+            Return loMatches
+        End Function
+
+        ' ORDER BY after a UNION may name an expression of the first SELECT (RL.LocationName); such
+        ' an item becomes the position of that column, as PostgreSQL orders a UNION only by output.
+        Private Shared Function RewriteUnionOrderBy(ByVal s As String) As String
+            Dim loUnions As List(Of Match) = TopLevel(s, "\bunion\b")
+            Dim loOrders As List(Of Match) = TopLevel(s, "\border\s+by\b")
+            Dim loSelects As List(Of Match) = TopLevel(s, "\bselect(\s+distinct)?\s")
+            Dim loFroms As List(Of Match) = TopLevel(s, "\bfrom\b")
+            If loUnions.Count = 0 OrElse loOrders.Count = 0 OrElse loSelects.Count = 0 OrElse loFroms.Count = 0 Then Return s
+            Dim loOrder As Match = loOrders(loOrders.Count - 1)
+            If loOrder.Index < loUnions(loUnions.Count - 1).Index Then Return s
+            Dim liStart As Integer = loSelects(0).Index + loSelects(0).Length
+            Dim loExprs As New List(Of String)
+            For Each lsItem As String In SplitTopLevel(s.Substring(liStart, loFroms(0).Index - liStart))
+                loExprs.Add(Regex.Replace(Regex.Replace(lsItem.Trim(), "^(.+?)\s+as\s+\S+$", "$1", Opts), "\s+", " ").ToLowerInvariant())
+            Next
+            Dim loItems As List(Of String) = SplitTopLevel(s.Substring(loOrder.Index + loOrder.Length))
+            For i As Integer = 0 To loItems.Count - 1
+                Dim a As Match = Regex.Match(loItems(i), "^\s*(.+?)(\s+(asc|desc))?\s*$", Opts)
+                Dim liPos As Integer = loExprs.IndexOf(Regex.Replace(a.Groups(1).Value, "\s+", " ").ToLowerInvariant())
+                If a.Success AndAlso liPos >= 0 Then loItems(i) = " " & (liPos + 1) & a.Groups(2).Value & " "
+            Next
+            Return s.Substring(0, loOrder.Index + loOrder.Length) & String.Join(",", loItems)
         End Function
 
     End Class

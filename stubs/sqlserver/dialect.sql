@@ -73,3 +73,8 @@ BEGIN
   END IF;
   RETURN $2::text;
 END $$;
+
+-- ISNULL(a, 0) on a number keeps the type of a (sum() gives bigint or numeric).
+CREATE FUNCTION public.isnull(integer, integer) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
+CREATE FUNCTION public.isnull(bigint, integer) RETURNS bigint LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
+CREATE FUNCTION public.isnull(numeric, integer) RETURNS numeric LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
