@@ -19,6 +19,8 @@ Namespace RALNETEC.DataAccess
             s = Regex.Replace(s, "\[([^\]]+)\]", Function(m) """" & m.Groups(1).Value.ToLowerInvariant() & """")
             s = Regex.Replace(s, "^\s*EXEC(?:UTE)?\s+([\w.]+)\s*(.*?)\s*;?\s*$", "SELECT * FROM $1($2)", Opts)
             s = Regex.Replace(s, "\b(datediff|dateadd|datepart|datename)\s*\(\s*""?([a-z]+)""?\s*,", "$1('$2',", Opts)
+            ' LIKE compares without case, as under SQL Server's default collation.
+            s = Regex.Replace(s, "\blike\b", "ILIKE", Opts)
             s = RewriteConvert(s)
             s = RewriteTop(s)
             s = RewriteAliasAssignments(s)
@@ -65,7 +67,7 @@ Namespace RALNETEC.DataAccess
             Return t
         End Function
 
-        ' CONVERT(type, x) becomes CAST(x AS type); with a style, dbo.tsql_convert does the formatting.
+        ' CONVERT(type, x) becomes CAST(x AS type); with a style, tsql_convert does the formatting.
         Private Shared Function RewriteConvert(ByVal s As String) As String
             Dim loMatches As MatchCollection = Regex.Matches(s, "\bconvert\s*\(", Opts)
             For liIndex As Integer = loMatches.Count - 1 To 0 Step -1
@@ -75,7 +77,7 @@ Namespace RALNETEC.DataAccess
                 Dim lsType As String = PgType(loArgs(0))
                 Dim lsNew As String
                 If loArgs.Count > 2 Then
-                    lsNew = "CAST(dbo.tsql_convert('" & lsType & "', (" & loArgs(1) & ")," & loArgs(2) & ") AS " & lsType & ")"
+                    lsNew = "CAST(tsql_convert('" & lsType & "', (" & loArgs(1) & ")," & loArgs(2) & ") AS " & lsType & ")"
                 Else
                     lsNew = "CAST((" & loArgs(1) & ") AS " & lsType & ")"
                 End If
