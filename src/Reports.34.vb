@@ -197,7 +197,7 @@ Partial Public Class Reports
                     Case DateType.PaymentDate
                         mstrSQL = mstrSQL & clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "PaymentDate", " AND ", " BETWEEN ")
                 End Select
-                mstrSQL = mstrSQL & " Group By BCPNO,TEMPNO, RevNo,InwardDate,PLOTNO, TIKANO, HISSANO, CTSNO, FINALPLOTNO, GUTNO, ArchitectTypeName,OWNERFNAME,APPLICANTNAME,Sector,PlotNo, WardId,ChallanNo , Prop.AreaCode,ChallanDate,TotalAmountBySystem,TotalAmountByAuthority,ChallanStatus,PLOTAREA,Prop.ProposalID,TC.ChallanID,Mst1.Id,PaymentMode,RC.PaymentDate "
+                mstrSQL = mstrSQL & " Group By BCPNO,TEMPNO, RevNo,InwardDate,PLOTNO, TIKANO, HISSANO, CTSNO, FINALPLOTNO, GUTNO, ArchitectTypeName,OWNERFNAME,OWNERMNAME,OWNERLNAME,APPLICANTNAME,Sector,PlotNo, WardId,ChallanNo , Prop.AreaCode,ChallanDate,TotalAmountBySystem,TotalAmountByAuthority,ChallanStatus,PLOTAREA,Prop.ProposalID,TC.ChallanID,Mst1.Id,PaymentMode,RC.PaymentDate "
 
                 If Len(Trim(psSortOnColumn)) = 0 Then
                     psSortOnColumn = " "
@@ -231,7 +231,7 @@ Partial Public Class Reports
 
             If menBudgetHeadType = BudgetHeadType.WithChild Then
                 mstrSQL = "Select BCPNO,Challandate,ChallanNo ,TotalAmountBySystem, InwardDate, PaymentStatus,DBO.getChallanType(ChallanId) as ChallanType, "
-                mstrSQL = mstrSQL + msQueryString
+                mstrSQL = (mstrSQL + msQueryString).TrimEnd(", ".ToCharArray)
                 mstrSQL = mstrSQL + " From vw_PivotRevenueReport Where 1 = 1 "
                 If Trim(msColumns) <> "" Then mstrSQL = mstrSQL + " And (" + msColumns + ") > 0 "
                 If Len(Trim(pdtPaymentFromDate)) = 0 Then
@@ -248,7 +248,7 @@ Partial Public Class Reports
                 End If
             Else
                 mstrSQL = "Select BCPNO,Challandate,ChallanNo ,TotalAmountBySystem, InwardDate, PaymentStatus, DBO.getChallanType(ChallanId) as ChallanType, "
-                mstrSQL = mstrSQL + msQueryString
+                mstrSQL = (mstrSQL + msQueryString).TrimEnd(", ".ToCharArray)
                 mstrSQL = mstrSQL + " From vw_PivotRevenueReportWithParent Where 1 = 1 "
                 If Trim(msColumns) <> "" Then mstrSQL = mstrSQL + " And (" + msColumns + ") > 0 "
                 If Len(Trim(pdtPaymentFromDate)) = 0 Then

@@ -20,7 +20,7 @@ Partial Public Class Reports
 
             If (menBudgetHeadType = BudgetHeadType.WithChild) Then
                 ssql = "Select FileNo,Challandate,ChallanNo ,TotalAmountBySystem, ProposalDate as InwardDate, PaymentStatus,ChallanType,ProposalType , "
-                ssql = ssql & msQueryString
+                ssql = (ssql & msQueryString).TrimEnd(", ".ToCharArray)
 
                 ssql = ssql + " From vw_PivotRevenueReport Where 1 = 1 "
 
@@ -50,7 +50,7 @@ Partial Public Class Reports
             Else
 
                 ssql = "Select FileNo,Challandate,ChallanNo ,TotalAmountBySystem, proposaldate as InwardDate, PaymentStatus,ChallanType, ProposalType ,"
-                ssql = ssql & msQueryString
+                ssql = (ssql & msQueryString).TrimEnd(", ".ToCharArray)
 
                 ssql = ssql + " From vw_PivotRevenueReportWithParent Where 1 = 1 "
 

@@ -79,7 +79,7 @@ Partial Public Class Reports
                 Case DateType.InwardDate
                     lsSql = lsSql & clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "INWARDDATE", " AND ", " BETWEEN ")
             End Select
-            lsSql = lsSql & " order by INWARDDATE ASC "
+            lsSql = lsSql & " order by PROP.INWARDDATE ASC "
             Return clsDataAccessFunctions.GetData(lsSql.ToString(), "", Nothing, "TCDataSource")
 
         Catch ex As Exception
@@ -130,7 +130,7 @@ Partial Public Class Reports
                 Case DateType.InwardDate
                     lsSql = lsSql & clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "INWARDDATE", " AND ", " BETWEEN ")
             End Select
-            lsSql = lsSql & " order by INWARDDATE ASC "
+            lsSql = lsSql & " order by PROP.INWARDDATE ASC "
             Return clsDataAccessFunctions.GetData(lsSql.ToString(), "", Nothing, "TCDataSource")
 
         Catch ex As Exception

@@ -73,3 +73,7 @@ BEGIN
   END IF;
   RETURN $2::text;
 END $$;
+
+-- ISNULL(number, 0): the whole-number replacement takes the type of the first argument.
+CREATE FUNCTION public.isnull(numeric, integer) RETURNS numeric LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
+CREATE FUNCTION public.isnull(integer, integer) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
