@@ -41,7 +41,7 @@ Public Class Reports34To40Tests
         Reset("bppmc_templateproposals")
         Dim lsCols = "proposalid, docid, bcpno, tempno, autodcrrunkey, revno, inwarddate, approvaldate, areacode, casetype, proposaltype, proposedproject, applicationtype, proposalstatus, casesubtype, ownerfname, ownermname, ownerlname, applicantname, plotno, ctsno, gutno, sector, wardid, plotarea, architectid, owneraddrress, dename, eename, casetrack"
         Insert("bppmc_templateproposals", lsCols, 1, 11, "B1", "T1", "K1", 0, New Date(2024, 2, 5), New Date(2024, 3, 1), 4, "New", "R", "Flats", 1, 1, 0, "Asha", "B", "Rao", "Applicant1", "P7", "CTS9", "other", 7, 3, 500D, 51, "Lane 1", "De", "Ee", "RT")
-        Insert("bppmc_templateproposals", lsCols, 2, 12, "", "T2", "K2", 1, New Date(2024, 1, 20), New Date(2023, 3, 1), 5, "Revised", "C", "Shop", 2, 1, 1, "", "", "", "Applicant2", "P8", "", "55", 8, 3, 1500D, 52, "Lane 2", "De", "Ee", "RT")
+        Insert("bppmc_templateproposals", lsCols, 2, 12, "", "T2", "K2", 1, New Date(2024, 1, 20), New Date(2023, 3, 1), 5, "Revised", "C", "Shop", 2, 3, 1, "", "", "", "Applicant2", "P8", "", "55", 8, 3, 1500D, 51, "Lane 2", "De", "Ee", "RT")
     End Sub
 
     ' Proposal 1: plot 1 with buildings 1 (use 1, two floors) and 2 (use 2, one floor). Proposal 2: plot 2.
@@ -68,7 +68,7 @@ Public Class Reports34To40Tests
 
     ' Proposals 1 and 2 of B_ProjectDetails, with messages 11 (state 1) and 12 (state 3).
     Private Shared Sub Projects()
-        Reset("b_projectdetails", "message")
+        Reset("b_projectdetails", "message", "bppmc_templateproposals")
         Dim lsCols = "proposalid, docid, title, revisionno, tempno, fileno, proposaldate, approvedon, createdofficeid, locationid, developername, ownername, applicantid, applicationtype, casetype, projecttype"
         Insert("b_projectdetails", lsCols, 1, 11, "House", 0, "T1", "F1", New Date(2024, 1, 10), New Date(2024, 3, 1), 4, 5, "Dev", "Owner1", 61, 1, 1, 2)
         Insert("b_projectdetails", lsCols, 2, 12, "Mall", 0, "T2", "", New Date(2024, 1, 11), New Date(2023, 3, 1), 4, 5, "Dev", "Owner2", 61, 2, 2, 1)
@@ -401,7 +401,7 @@ Public Class Reports34To40Tests
         Assert.Equal("", loRows(0)("FileNo"))
         Assert.Equal("Commercial", loRows(0)("BuildingUse"))
         Assert.Equal(6, CInt(loRows(0)("UnitNo")))
-        Assert.Equal("In Process", loRows(0)("ProposalStatus"))
+        Assert.Equal("Approved", loRows(0)("ProposalStatus"))
     End Sub
 
     <Fact>

@@ -19,6 +19,8 @@ Namespace RALNETEC.DataAccess
             s = Regex.Replace(s, "\[([^\]]+)\]", Function(m) """" & m.Groups(1).Value.ToLowerInvariant() & """")
             s = Regex.Replace(s, "^\s*EXEC(?:UTE)?\s+([\w.]+)\s*(.*?)\s*;?\s*$", "SELECT * FROM $1($2)", Opts)
             s = Regex.Replace(s, "\b(datediff|dateadd|datepart|datename)\s*\(\s*([a-z]+)\s*,", "$1('$2',", Opts)
+            ' CASE x WHEN '' compares as T-SQL does: trailing spaces ignored, '' as a date is 1/1/1900.
+            s = Regex.Replace(s, "\bCASE\s+((?!WHEN\b)(?:[^()\s]+|\([^()]*\))+)\s+WHEN\s+(" & ChrW(1) & "(\d+)" & ChrW(2) & ")", Function(m) If(loLiterals(CInt(m.Groups(3).Value)) = "''", "CASE tsql_cmpkey(" & m.Groups(1).Value & ") WHEN " & m.Groups(2).Value, m.Value), Opts)
             s = RewriteConvert(s)
             s = RewriteTop(s)
             s = RewriteAliasAssignments(s)
@@ -74,7 +76,7 @@ Namespace RALNETEC.DataAccess
                 Dim lsType As String = PgType(loArgs(0))
                 Dim lsNew As String
                 If loArgs.Count > 2 Then
-                    lsNew = "CAST(dbo.tsql_convert('" & lsType & "', (" & loArgs(1) & ")," & loArgs(2) & ") AS " & lsType & ")"
+                    lsNew = "CAST(tsql_convert('" & lsType & "', (" & loArgs(1) & ")," & loArgs(2) & ") AS " & lsType & ")"
                 Else
                     lsNew = "CAST((" & loArgs(1) & ") AS " & lsType & ")"
                 End If

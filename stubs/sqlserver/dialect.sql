@@ -77,3 +77,9 @@ END $$;
 -- ISNULL(number, 0): the whole-number replacement takes the type of the first argument.
 CREATE FUNCTION public.isnull(numeric, integer) RETURNS numeric LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
 CREATE FUNCTION public.isnull(integer, integer) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
+
+-- The key by which T-SQL compares a value with '': trailing spaces do not count, and '' as a date is
+-- 1900-01-01. TSqlRewriter puts it round x in CASE x WHEN ''.
+CREATE FUNCTION public.tsql_cmpkey(anyelement) RETURNS text LANGUAGE sql IMMUTABLE AS $$
+  SELECT CASE WHEN pg_typeof($1) IN ('timestamp'::regtype, 'date'::regtype) AND $1::text IN ('1900-01-01 00:00:00', '1900-01-01')
+    THEN '' ELSE rtrim($1::text) END $$;
