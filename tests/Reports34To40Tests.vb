@@ -101,14 +101,15 @@ Public Class Reports34To40Tests
 
     <Fact>
     Public Sub GetBudgetDetailsNew_FiltersOnCaseTypePlotAreaStatusAndDateType()
-        Challans() : Proposals()
+        Challans() : Proposals() : Locations()
         ' A single case type, plot area up to 1000, paid challans, by challan date.
         Dim loRows = Rows(moReports.GetBudgetDetailsNew(sCaseType:="New", piPlotArea:=1, piPlotSize:=1000, iPaymentStatus:=Reports.ChallanPaymentStatus.PAID, pdtFromDate:=New Date(2024, 1, 1), pdtToDate:=New Date(2024, 2, 29), psSortOnColumn:="BudgetID", SortBy:=Reports.SortOrd.DESCENDING, msFilterOn:=Reports.DateType.ChallanDate))
         Assert.Equal({"11", "10"}, Col(loRows, "BudgetID"))
-        ' The unpaid challan 400 comes back without a payment filter; by inward date, proposal 2 alone.
+        ' The unpaid challan 400 comes back without a payment filter.
         loRows = Rows(moReports.GetBudgetDetailsNew(sBCPNO:="T1", pdtFromDate:=New Date(2024, 2, 5), pdtToDate:=New Date(2024, 2, 5), psSortOnColumn:="ChallanNo", msFilterOn:=Reports.DateType.ChallanDate))
         Assert.Equal({"C400"}, Col(loRows, "ChallanNo"))
-        loRows = Rows(moReports.GetBudgetDetailsNew(psBudgetID:="20", pdtFromDate:=New Date(2024, 1, 1), pdtToDate:=New Date(2024, 1, 31), msFilterOn:=Reports.DateType.InwardDate))
+        ' By inward date, in the zone of area 5.
+        loRows = Rows(moReports.GetBudgetDetailsNew(psBudgetID:="20", pdtFromDate:=New Date(2024, 1, 1), pdtToDate:=New Date(2024, 1, 31), msFilterOn:=Reports.DateType.InwardDate, msOrgShortName:="LORRETOR", msZoneId:="2"))
         Assert.Equal({"C200"}, Col(loRows, "ChallanNo"))
     End Sub
 
@@ -363,7 +364,7 @@ Public Class Reports34To40Tests
         Dim lfRows = Function(piType As Reports.enFilterType) Rows(moReports.B_GetSanctionFileDetails(msQueryString:="BP.ProposalID in (1,2)", miFilterTyp:=piType))
 
         Dim loRows = lfRows(Reports.enFilterType.ProposalData)
-        Assert.Equal({"F1", "T1"}.Take(1).ToArray(), Col(loRows, "FileNo").Take(1).ToArray())
+        Assert.Equal({"F1", ""}, Col(loRows, "FileNo"))
         Assert.Equal({"05/03/2024", ""}, Col(loRows, "CCDate"))
         Assert.Equal("Approved", loRows(1)("ProposalStatus"))
         loRows = lfRows(Reports.enFilterType.PlotData)
