@@ -505,7 +505,7 @@ CREATE FUNCTION dbo.myfunc(text, text, text, text, text, text, text, text, text,
 RETURNS TABLE(budgetid integer, description varchar, amount numeric, monthyear1 numeric, monthyear2 numeric, monthyear3 numeric
             , monthyear4 numeric, monthyear5 numeric, monthyear6 numeric, budgethead varchar, projecttype integer, casetype integer, applicationtype integer)
 LANGUAGE sql STABLE AS $$
-  SELECT a.id, a.description, sum(x.amt) FILTER (WHERE x.n IS NOT NULL)
+  SELECT a.id, a.description, sum(x.amt)
        , sum(x.amt) FILTER (WHERE x.n = 1), sum(x.amt) FILTER (WHERE x.n = 2), sum(x.amt) FILTER (WHERE x.n = 3)
        , sum(x.amt) FILTER (WHERE x.n = 4), sum(x.amt) FILTER (WHERE x.n = 5), sum(x.amt) FILTER (WHERE x.n = 6)
        , coalesce(h.description, a.description), d.projecttype, d.casetype, d.applicationtype
