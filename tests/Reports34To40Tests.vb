@@ -246,6 +246,13 @@ Public Class Reports34To40Tests
         Insert("b_proposalchallans", "challanid, proposalid, challantype, paymentstatus", 9, 2, 1, 0)
         loRows = Rows(moReports.GetInwardDetailNGMC(pdtFromDate:=New Date(2024, 2, 8), pdtToDate:=New Date(2024, 2, 8), psOffType:="0", menDateBetween:=Reports.enFiterDateType.Document_receive_in_corporation, menFilterBy:=Reports.enFiterType.DocReceiveDate, blWithPayment:=True))
         Assert.Equal({"T2"}, Col(loRows, "TempNO"))
+        ' 24-hour cases within their sanction time (started today), inner chowk of at least 500.
+        Reset("message")
+        Insert("message", "msgid, msgsubtypid, state, startdate", 11, 2, 1, Date.Today)
+        Insert("message", "msgid, msgsubtypid, state, startdate", 12, 2, 1, Date.Today.AddDays(-5))
+        Insert("bp_proposal_annexurea2", "proposalid, depthofinnerchowk", 1, 600D)
+        loRows = Rows(moReports.GetInwardDetailNGMC(pdtFromDate:=New Date(2024, 1, 1), pdtToDate:=New Date(2024, 2, 29), psOffType:="0", psSactionedType:="0", psSancTypeForInOut:="1", psZone:="-1"))
+        Assert.Equal({"T1"}, Col(loRows, "TempNO"))
     End Sub
 
     <Fact>
