@@ -1,6 +1,9 @@
 -- The database of the permission system that the reports read, in its plainest working form for
 -- PostgreSQL (schema dbo). Views whose definition the code does not show are plain tables of their columns.
 
+-- Functions may call functions defined further down.
+SET check_function_bodies = off;
+
 -- Tables (one column a line, leading commas).
 CREATE TABLE dbo.message (
   msgid integer
@@ -88,6 +91,22 @@ CREATE TABLE dbo.bppmc_templateproposals (
 , pahlname varchar(100)
 , applicantaddress varchar(200)
 , totalfsi numeric
+, title varchar(200)
+, architecttype integer
+, ownerpeth varchar(100)
+, pahfname varchar(100)
+, pahmname varchar(100)
+, pahaddress varchar(500)
+, pahpeth varchar(100)
+, proposalremarks varchar(500)
+, biaecheck integer
+, proposalothertype integer
+, printingflag integer
+, currentstageid integer
+, propuniqueid varchar(50)
+, foldername varchar(200)
+, pincode1 varchar(10)
+, pincode2 varchar(10)
 );
 
 CREATE TABLE dbo.bppmc_templatesanctions (
@@ -166,6 +185,45 @@ CREATE TABLE dbo.record$location (
 , parentlocationid integer
 );
 
+CREATE TABLE dbo.b_mstbudgetheads (
+  id integer
+, parentid integer
+, description varchar(200)
+, sortid integer
+);
+
+CREATE TABLE dbo.b_proposalchallans (
+  challanid integer
+, proposalid integer
+, challanno varchar(50)
+, challandate timestamp
+, challantype integer
+, totalamountbysystem numeric
+, totalamountbyauthority numeric
+, challanstatus integer
+, paymentstatus integer
+, paymentmode varchar(20)
+);
+
+CREATE TABLE dbo.b_proposalchallanheads (
+  challanid integer
+, budgetid integer
+, amountbysystem numeric
+, amountbyauthority numeric
+);
+
+CREATE TABLE dbo.b_proposalchallanreceipt (
+  challanid integer
+, paymentdate timestamp
+);
+
+CREATE TABLE dbo.mst_proposalmaster (
+  id integer
+, enumtype integer
+, enumid integer
+, name varchar(100)
+);
+
 CREATE TABLE dbo.ellano_templateproposals (
   proposalid integer
 , bcpno varchar(50)
@@ -202,6 +260,7 @@ CREATE TABLE dbo.bp_proposal_status (
 , sitesubstatus integer
 , dwgstatus integer
 , docstatus integer
+, sanctionstatus integer
 );
 
 CREATE TABLE dbo.b_colony_plots (
@@ -216,10 +275,73 @@ CREATE TABLE dbo.b_project_annexurea1 (
 CREATE TABLE dbo.b_sanctionplots (
   proposalid integer
 , plotid integer
-, plotsubuse varchar(100)
+, plotsubuse integer
 , grossplotarea numeric
 , netplotarea numeric
 , ischeckby integer
+, plotno varchar(50)
+, plotuse varchar(100)
+, netplotarea_plus_addition numeric
+, average_plotwidth numeric
+, average_plotdepth numeric
+, internal_roadarea numeric
+, excess_coverage numeric
+, excess_tenement numeric
+, clubhouse_area numeric
+, slum_tdrarea numeric
+, amenity_tdrarea numeric
+, amenity_area numeric
+, openspace_area numeric
+, existing_structurearea numeric
+, surrendered_area numeric
+, temporaryconstarea numeric
+, extrafsi numeric
+, additionalfsi numeric
+, substructure_no integer
+, substructure_area numeric
+, podium numeric
+, indunit_no integer
+, readyrecknorrate numeric
+, isthereanybasement integer
+, radarodacolumn numeric
+, radarodabasement numeric
+, balanceplotarea numeric
+, excess_balacony numeric
+, totalcoverage numeric
+, scrutinydate timestamp
+);
+
+CREATE TABLE dbo.b_sanctionbuildings (
+  plotid integer
+, buildingid integer
+, name varchar(100)
+, frontmargin numeric
+, rearmargin numeric
+, side1margin numeric
+, side2margin numeric
+, buildingheight numeric
+, resi_fsi numeric
+, comm_fsi numeric
+, ind_fsi numeric
+, prof_off numeric
+, special_fsi numeric
+);
+
+CREATE TABLE dbo.b_sanctionbuildinguse (
+  buildingid integer
+, buildinguseid integer
+, buildinguse varchar(100)
+, buildingsubuse varchar(100)
+, fsi numeric
+);
+
+CREATE TABLE dbo.b_sanctionfloors (
+  buildinguseid integer
+, buildingid integer
+, floorid integer
+, floorname varchar(50)
+, slabarea numeric
+, noofunits integer
 );
 
 CREATE TABLE dbo.b_siteinformation (
@@ -259,11 +381,14 @@ CREATE TABLE dbo.b_projectdetails (
 , projecttype varchar(50)
 , proposaltype integer
 , casetrack varchar(20)
+, locationid integer
+, parentproposalid integer
 );
 
 CREATE TABLE dbo.bp_proposal_annexurea2 (
   proposalid integer
 , proposalfloorarea numeric
+, depthofinnerchowk numeric
 );
 
 CREATE TABLE dbo.bptmc_challanbudgetdetails (
@@ -504,6 +629,76 @@ CREATE TABLE dbo.vw_efficiency (
 , approveddate timestamp
 , proposalinwarddate timestamp
 , sanctiondate timestamp
+);
+
+CREATE TABLE dbo.vw_pivotrevenuereport (
+  challanid integer
+, bcpno varchar(50)
+, fileno varchar(50)
+, challanno varchar(50)
+, challandate timestamp
+, challantype integer
+, proposaltype varchar(50)
+, inwarddate timestamp
+, proposaldate timestamp
+, totalamountbysystem numeric
+, paymentstatus integer
+, paymentdate timestamp
+, "scrutiny fee" numeric
+, "development charges" numeric
+);
+
+CREATE TABLE dbo.vw_pivotrevenuereportwithparent (
+  challanid integer
+, bcpno varchar(50)
+, fileno varchar(50)
+, challanno varchar(50)
+, challandate timestamp
+, challantype integer
+, proposaltype varchar(50)
+, inwarddate timestamp
+, proposaldate timestamp
+, totalamountbysystem numeric
+, paymentstatus integer
+, paymentdate timestamp
+, "scrutiny fee" numeric
+, "development charges" numeric
+);
+
+CREATE TABLE dbo.vw_areapendency (
+  areacode integer
+, targetpostid integer
+, casetype varchar(50)
+, inwarddate timestamp
+, totalinward integer
+, dcrcellpending integer
+, inprocess integer
+, planapprove integer
+, approved integer
+, rejectedbybi integer
+, rejectedbydcrcell integer
+);
+
+CREATE TABLE dbo.vw_areapendencypcc (
+  areacode integer
+, targetpostid integer
+, casetype varchar(50)
+, inwarddate timestamp
+, totalinward integer
+, inprocess integer
+, rejected integer
+, approved integer
+);
+
+CREATE TABLE dbo.vw_areapendencyocc (
+  areacode integer
+, targetpostid integer
+, casetype varchar(50)
+, inwarddate timestamp
+, totalinward integer
+, inprocess integer
+, rejected integer
+, approved integer
 );
 
 CREATE TABLE dbo.vw_challanrevenuereport (
@@ -1744,12 +1939,17 @@ CREATE FUNCTION dbo.isworkingday(timestamp) RETURNS timestamp LANGUAGE sql STABL
   SELECT min(d) FROM generate_series($1, $1 + interval '366 days', interval '1 day') d
   WHERE NOT EXISTS (SELECT 1 FROM dbo.record$holiday h WHERE h.holidaydate::date = d::date) $$;
 
--- getPropertyAddress: the site's address lines of a project, else the plot numbers and area of the template proposal.
+-- getPropertyAddress: the site's address lines of a project, else the plot numbers and area of the template proposal,
+-- else the numbers of the project's sanctioned plots.
 CREATE FUNCTION dbo.getpropertyaddress(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
   SELECT coalesce((SELECT nullif(concat_ws(', ', field2, field3, field6), '') FROM dbo.b_siteinformation WHERE proposalid = $1 LIMIT 1),
                   (SELECT concat_ws(', ', nullif(p.plotno, ''), nullif(p.ctsno, ''), nullif(p.finalplotno, ''), l.locationname)::varchar
                    FROM dbo.bppmc_templateproposals p LEFT JOIN dbo.record$location l ON l.locationid = p.areacode
-                   WHERE p.proposalid = $1 LIMIT 1)) $$;
+                   WHERE p.proposalid = $1 LIMIT 1),
+                  (SELECT string_agg(plotno, ', ' ORDER BY plotid) FROM dbo.b_sanctionplots WHERE proposalid = $1)) $$;
+
+CREATE FUNCTION dbo.getchallantype(integer) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT challantype FROM dbo.b_proposalchallans WHERE challanid = $1 LIMIT 1 $$;
 
 -- Procedures (set-returning functions). Date arguments are strings (month/day/year); NULL or '' is open.
 -- USP_TempJESummaryReport(@PersonID, @Areacode, @frmDt, @ToDt): per area (one code, a comma list, or ''
@@ -1788,9 +1988,17 @@ LANGUAGE sql STABLE AS $$
   FROM dbo.usp_getnocpendencyreport($1, $2) r
   GROUP BY r.areacode, r.locationname ORDER BY r.locationname $$;
 
--- getPlotUse: the description of the plot's land use.
+-- GetPlotUse: the use of a sanctioned plot (B_SanctionPlots), else the land use of a colony plot.
 CREATE FUNCTION dbo.getplotuse(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
-  SELECT m.description FROM dbo.bp_colony_plots c JOIN dbo.bp_misc m ON m.id = c.landuse WHERE c.plotid = $1 $$;
+  SELECT coalesce((SELECT plotuse::varchar FROM dbo.b_sanctionplots WHERE plotid = $1 LIMIT 1),
+                  (SELECT m.description FROM dbo.bp_colony_plots c JOIN dbo.bp_misc m ON m.id = c.landuse WHERE c.plotid = $1::varchar LIMIT 1)) $$;
+
+CREATE FUNCTION dbo.getbuildinguse(integer) RETURNS text LANGUAGE sql STABLE AS $$
+  SELECT buildinguse FROM dbo.b_sanctionbuildinguse WHERE buildinguseid = $1 LIMIT 1 $$;
+
+CREATE FUNCTION dbo.buildingfsi(integer) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT sum(u.fsi) FROM dbo.b_sanctionplots p JOIN dbo.b_sanctionbuildings b ON b.plotid = p.plotid
+  JOIN dbo.b_sanctionbuildinguse u ON u.buildingid = b.buildingid WHERE p.proposalid = $1 $$;
 
 -- PendinDaysCount(working days?, state, start, to): days an in-process (state 1) message has waited up to the
 -- date, less the holidays between when the first argument is 1.
@@ -1859,6 +2067,12 @@ CREATE FUNCTION dbo.getcasetype(integer) RETURNS varchar LANGUAGE sql STABLE AS 
   SELECT coalesce((SELECT casetype::varchar FROM dbo.b_projectdetails WHERE proposalid = $1 LIMIT 1),
                   (SELECT casetype FROM dbo.bppmc_templateproposals WHERE proposalid = $1 LIMIT 1)) $$;
 
+CREATE FUNCTION dbo.getproposaltype(integer) RETURNS text LANGUAGE sql STABLE AS $$
+  SELECT proposaltype FROM dbo.bppmc_templateproposals WHERE proposalid = $1 LIMIT 1 $$;
+
+CREATE FUNCTION dbo.getproposedproject(integer) RETURNS text LANGUAGE sql STABLE AS $$
+  SELECT proposedproject FROM dbo.bppmc_templateproposals WHERE proposalid = $1 LIMIT 1 $$;
+
 CREATE FUNCTION dbo.getapplicationtype(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
   SELECT applicationtype FROM dbo.b_projectdetails WHERE proposalid = $1 $$;
 
@@ -1886,11 +2100,82 @@ CREATE FUNCTION dbo.proposalpendingconsole(integer) RETURNS varchar LANGUAGE sql
   SELECT p.name FROM dbo.message_flow mf JOIN dbo.message_flow_target mft ON mft.flowid = mf.flowid
   JOIN dbo.person p ON p.personid = mft.targetid WHERE mf.msgid = $1 ORDER BY mf.flowid DESC LIMIT 1 $$;
 
--- getNoOfFloors: the number of floors above ground (floor number 0 and up) of the proposal's sanctioned buildings.
+-- getNoOfFloors: the number of floors above ground of the proposal's sanctioned buildings, else its B_ floors.
 CREATE FUNCTION dbo.getnooffloors(integer) RETURNS integer LANGUAGE sql STABLE AS $$
-  SELECT count(DISTINCT (f.unitid, f.floorno))::int FROM dbo.bppmc_prevsanctiondata s
-  JOIN dbo.bppmc_sanctionbuildingflr f ON f.prevsanctionid = s.prevsanctionid
-  WHERE s.proposalid = $1 AND f.floorno >= 0 $$;
+  SELECT coalesce(nullif((SELECT count(DISTINCT (f.unitid, f.floorno))::int FROM dbo.bppmc_prevsanctiondata s
+                          JOIN dbo.bppmc_sanctionbuildingflr f ON f.prevsanctionid = s.prevsanctionid
+                          WHERE s.proposalid = $1 AND f.floorno >= 0), 0), dbo.getnooffloorscount($1)) $$;
+
+CREATE FUNCTION dbo.getflatscount(integer) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT sum(f.noofunits)::int FROM dbo.b_sanctionplots p JOIN dbo.b_sanctionbuildings b ON b.plotid = p.plotid
+  JOIN dbo.b_sanctionbuildinguse u ON u.buildingid = b.buildingid JOIN dbo.b_sanctionfloors f ON f.buildinguseid = u.buildinguseid
+  WHERE p.proposalid = $1 $$;
+
+CREATE FUNCTION dbo.getnoofflats(integer) RETURNS integer LANGUAGE sql STABLE AS 'SELECT dbo.getflatscount($1)';
+
+CREATE FUNCTION dbo.getflatdetail(integer) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT sum(noofunits)::int FROM dbo.b_sanctionfloors WHERE floorid = $1 $$;
+
+CREATE FUNCTION dbo.getfloorarea(integer) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT sum(f.slabarea) FROM dbo.b_sanctionplots p JOIN dbo.b_sanctionbuildings b ON b.plotid = p.plotid
+  JOIN dbo.b_sanctionbuildinguse u ON u.buildingid = b.buildingid JOIN dbo.b_sanctionfloors f ON f.buildinguseid = u.buildinguseid
+  WHERE p.proposalid = $1 $$;
+
+-- MyFunc: the paid challan amounts per budget head, of template proposals (BPTMC) and of projects (B_), in six
+-- periods given as (from, to) date pairs: one row a paid line of the periods, with its Amount, the head's sum in
+-- each period (MonthYearN), BudgetHead the parent head's description (the head's own at the top) and the
+-- proposal's filter columns.
+CREATE FUNCTION dbo.myfunc(timestamp, timestamp, timestamp, timestamp, timestamp, timestamp,
+                           timestamp, timestamp, timestamp, timestamp, timestamp, timestamp)
+RETURNS TABLE (budgetid integer, description varchar, amount numeric, monthyear1 numeric, monthyear2 numeric,
+  monthyear3 numeric, monthyear4 numeric, monthyear5 numeric, monthyear6 numeric, budgethead varchar,
+  proposedproject varchar, projecttype varchar, casetype varchar, proposaltype varchar, applicationtype varchar,
+  plotarea numeric, areacode integer, casetrack varchar)
+LANGUAGE sql STABLE AS $$
+  WITH paid AS (
+    SELECT a.id, a.description, coalesce(h.description, a.description) AS head, cb.amount, bt.verificationdate AS paidon,
+           p.proposedproject, NULL::varchar AS projecttype, p.casetype, p.proposaltype, NULL::varchar AS applicationtype,
+           p.plotarea, p.areacode, p.casetrack
+    FROM dbo.bptmc_challanbudgetdetails cb
+    JOIN dbo.bptmc_budgetmaster a ON a.id = cb.budgetid
+    LEFT JOIN dbo.bptmc_budgetmaster h ON h.id = a.parentid
+    JOIN dbo.bptmc_templatechallan bt ON bt.challanid = cb.challanid AND bt.challanstatus = 1
+    LEFT JOIN dbo.bppmc_templateproposals p ON p.proposalid = bt.proposalid
+    UNION ALL
+    SELECT a.id, a.description, coalesce(h.description, a.description), ch.amountbyauthority, r.paymentdate,
+           NULL, d.projecttype, d.casetype, NULL, d.applicationtype, NULL, NULL, NULL
+    FROM dbo.b_proposalchallanheads ch
+    JOIN dbo.b_mstbudgetheads a ON a.id = ch.budgetid
+    LEFT JOIN dbo.b_mstbudgetheads h ON h.id = a.parentid
+    JOIN dbo.b_proposalchallans c ON c.challanid = ch.challanid AND c.paymentstatus = 1
+    JOIN dbo.b_proposalchallanreceipt r ON r.challanid = c.challanid
+    LEFT JOIN dbo.b_projectdetails d ON d.proposalid = c.proposalid),
+  x AS (SELECT paid.*, CASE
+      WHEN paidon::date BETWEEN $1::date AND $2::date THEN 1 WHEN paidon::date BETWEEN $3::date AND $4::date THEN 2
+      WHEN paidon::date BETWEEN $5::date AND $6::date THEN 3 WHEN paidon::date BETWEEN $7::date AND $8::date THEN 4
+      WHEN paidon::date BETWEEN $9::date AND $10::date THEN 5 WHEN paidon::date BETWEEN $11::date AND $12::date THEN 6 END AS n
+    FROM paid)
+  SELECT id, description, amount, sum(amount) FILTER (WHERE n = 1) OVER w, sum(amount) FILTER (WHERE n = 2) OVER w,
+         sum(amount) FILTER (WHERE n = 3) OVER w, sum(amount) FILTER (WHERE n = 4) OVER w, sum(amount) FILTER (WHERE n = 5) OVER w,
+         sum(amount) FILTER (WHERE n = 6) OVER w, head, proposedproject, projecttype, casetype, proposaltype, applicationtype,
+         plotarea, areacode, casetrack
+  FROM x WHERE n IS NOT NULL WINDOW w AS (PARTITION BY id) $$;
+
+-- MyFuncForYear: as MyFunc, each period widened to the whole years from its from-date to its to-date.
+CREATE FUNCTION dbo.myfuncforyear(timestamp, timestamp, timestamp, timestamp, timestamp, timestamp,
+                                  timestamp, timestamp, timestamp, timestamp, timestamp, timestamp)
+RETURNS TABLE (budgetid integer, description varchar, amount numeric, monthyear1 numeric, monthyear2 numeric,
+  monthyear3 numeric, monthyear4 numeric, monthyear5 numeric, monthyear6 numeric, budgethead varchar,
+  proposedproject varchar, projecttype varchar, casetype varchar, proposaltype varchar, applicationtype varchar,
+  plotarea numeric, areacode integer, casetrack varchar)
+LANGUAGE sql STABLE AS $$
+  SELECT * FROM dbo.myfunc(
+    date_trunc('year', $1), date_trunc('year', $2) + interval '1 year - 1 day',
+    date_trunc('year', $3), date_trunc('year', $4) + interval '1 year - 1 day',
+    date_trunc('year', $5), date_trunc('year', $6) + interval '1 year - 1 day',
+    date_trunc('year', $7), date_trunc('year', $8) + interval '1 year - 1 day',
+    date_trunc('year', $9), date_trunc('year', $10) + interval '1 year - 1 day',
+    date_trunc('year', $11), date_trunc('year', $12) + interval '1 year - 1 day') $$;
 
 -- getBasment: 1 when a sanctioned building of the proposal has a floor below ground (a negative floor number), else 0.
 CREATE FUNCTION dbo.getbasment(integer) RETURNS integer LANGUAGE sql STABLE AS $$
@@ -1898,11 +2183,17 @@ CREATE FUNCTION dbo.getbasment(integer) RETURNS integer LANGUAGE sql STABLE AS $
     JOIN dbo.bppmc_sanctionbuildingflr f ON f.prevsanctionid = s.prevsanctionid
     WHERE s.proposalid = $1 AND f.floorno < 0) THEN 1 ELSE 0 END $$;
 
--- getMaxBuldHeight: the greatest building height among the proposal's sanctioned buildings.
+-- getMaxBuldHeight: the greatest height among the proposal's sanctioned buildings (template sanction data or B_ tables).
 CREATE FUNCTION dbo.getmaxbuldheight(integer) RETURNS numeric LANGUAGE sql STABLE AS $$
-  SELECT max(f.buildingheight) FROM dbo.bppmc_prevsanctiondata s
-  JOIN dbo.bppmc_sanctionbuildingflr f ON f.prevsanctionid = s.prevsanctionid
-  WHERE s.proposalid = $1 $$;
+  SELECT coalesce((SELECT max(f.buildingheight) FROM dbo.bppmc_prevsanctiondata s
+                   JOIN dbo.bppmc_sanctionbuildingflr f ON f.prevsanctionid = s.prevsanctionid WHERE s.proposalid = $1),
+                  (SELECT max(b.buildingheight) FROM dbo.b_sanctionplots p JOIN dbo.b_sanctionbuildings b ON b.plotid = p.plotid
+                   WHERE p.proposalid = $1)) $$;
+
+CREATE FUNCTION dbo.getnooffloorscount(integer) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT count(f.floorid)::int FROM dbo.b_sanctionplots p JOIN dbo.b_sanctionbuildings b ON b.plotid = p.plotid
+  JOIN dbo.b_sanctionbuildinguse u ON u.buildingid = b.buildingid JOIN dbo.b_sanctionfloors f ON f.buildinguseid = u.buildinguseid
+  WHERE p.proposalid = $1 $$;
 
 -- getTotalSlabArea: the slab areas of all floors of one building (unit) added up.
 CREATE FUNCTION dbo.gettotalslabarea(integer) RETURNS numeric LANGUAGE sql STABLE AS $$
@@ -1938,63 +2229,6 @@ CREATE FUNCTION dbo.gettotalbuarea(integer) RETURNS numeric LANGUAGE sql STABLE 
 -- getNoOfTenaments: the number of tenements sanctioned for the proposal.
 CREATE FUNCTION dbo.getnooftenaments(integer) RETURNS integer LANGUAGE sql STABLE AS $$
   SELECT coalesce(sum(tenaments), 0)::int FROM dbo.bppmc_templatesanctions WHERE proposalid = $1 $$;
-
--- MyFunc: the paid challan amounts of the twelve months of the given dates, one row a challan budget line
--- with its proposal's filter columns; MonthYearN is the budget head's total in the month of date N,
--- BudgetHead the parent head's description (the head's own at the top).
-CREATE FUNCTION dbo.myfunc(timestamp, timestamp, timestamp, timestamp, timestamp, timestamp,
-                           timestamp, timestamp, timestamp, timestamp, timestamp, timestamp)
-RETURNS TABLE (budgetid integer, description varchar, budgethead varchar, amount numeric,
-  monthyear1 numeric, monthyear2 numeric, monthyear3 numeric, monthyear4 numeric, monthyear5 numeric, monthyear6 numeric,
-  monthyear7 numeric, monthyear8 numeric, monthyear9 numeric, monthyear10 numeric, monthyear11 numeric, monthyear12 numeric,
-  proposedproject varchar, projecttype varchar, casetype varchar, proposaltype varchar, applicationtype varchar,
-  plotarea numeric, areacode integer, casetrack varchar)
-LANGUAGE sql STABLE AS $$
-  WITH m(n, d) AS (SELECT * FROM unnest(ARRAY[1,2,3,4,5,6,7,8,9,10,11,12], ARRAY[$1,$2,$3,$4,$5,$6,$7,$8,$9,$10,$11,$12])),
-  r AS (SELECT a.id, a.description, coalesce(h.description, a.description) AS head, cb.amount, p.*,
-               (SELECT min(m.n) FROM m WHERE date_trunc('month', m.d) = date_trunc('month', bt.verificationdate)) AS n
-        FROM dbo.bptmc_challanbudgetdetails cb
-        JOIN dbo.bptmc_budgetmaster a ON a.id = cb.budgetid
-        LEFT JOIN dbo.bptmc_budgetmaster h ON h.id = a.parentid
-        JOIN dbo.bptmc_templatechallan bt ON bt.challanid = cb.challanid AND bt.challanstatus = 1
-        LEFT JOIN dbo.bppmc_templateproposals p ON p.proposalid = bt.proposalid)
-  SELECT r.id, r.description, r.head, r.amount,
-    sum(CASE WHEN r.n = 1 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 2 THEN r.amount END) OVER w,
-    sum(CASE WHEN r.n = 3 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 4 THEN r.amount END) OVER w,
-    sum(CASE WHEN r.n = 5 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 6 THEN r.amount END) OVER w,
-    sum(CASE WHEN r.n = 7 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 8 THEN r.amount END) OVER w,
-    sum(CASE WHEN r.n = 9 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 10 THEN r.amount END) OVER w,
-    sum(CASE WHEN r.n = 11 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 12 THEN r.amount END) OVER w,
-    r.proposedproject, r.proposedproject, r.casetype, r.proposaltype, r.proposaltype, r.plotarea, r.areacode, r.casetrack
-  FROM r WHERE r.n IS NOT NULL WINDOW w AS (PARTITION BY r.id) $$;
-
--- MyFuncForYear: as MyFunc, for the twelve years of the given dates (MonthYearN: the head's total in the
--- year of date N).
-CREATE FUNCTION dbo.myfuncforyear(timestamp, timestamp, timestamp, timestamp, timestamp, timestamp,
-                                  timestamp, timestamp, timestamp, timestamp, timestamp, timestamp)
-RETURNS TABLE (budgetid integer, description varchar, budgethead varchar, amount numeric,
-  monthyear1 numeric, monthyear2 numeric, monthyear3 numeric, monthyear4 numeric, monthyear5 numeric, monthyear6 numeric,
-  monthyear7 numeric, monthyear8 numeric, monthyear9 numeric, monthyear10 numeric, monthyear11 numeric, monthyear12 numeric,
-  proposedproject varchar, projecttype varchar, casetype varchar, proposaltype varchar, applicationtype varchar,
-  plotarea numeric, areacode integer, casetrack varchar)
-LANGUAGE sql STABLE AS $$
-  WITH m(n, d) AS (SELECT * FROM unnest(ARRAY[1,2,3,4,5,6,7,8,9,10,11,12], ARRAY[$1,$2,$3,$4,$5,$6,$7,$8,$9,$10,$11,$12])),
-  r AS (SELECT a.id, a.description, coalesce(h.description, a.description) AS head, cb.amount, p.*,
-               (SELECT min(m.n) FROM m WHERE date_trunc('year', m.d) = date_trunc('year', bt.verificationdate)) AS n
-        FROM dbo.bptmc_challanbudgetdetails cb
-        JOIN dbo.bptmc_budgetmaster a ON a.id = cb.budgetid
-        LEFT JOIN dbo.bptmc_budgetmaster h ON h.id = a.parentid
-        JOIN dbo.bptmc_templatechallan bt ON bt.challanid = cb.challanid AND bt.challanstatus = 1
-        LEFT JOIN dbo.bppmc_templateproposals p ON p.proposalid = bt.proposalid)
-  SELECT r.id, r.description, r.head, r.amount,
-    sum(CASE WHEN r.n = 1 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 2 THEN r.amount END) OVER w,
-    sum(CASE WHEN r.n = 3 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 4 THEN r.amount END) OVER w,
-    sum(CASE WHEN r.n = 5 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 6 THEN r.amount END) OVER w,
-    sum(CASE WHEN r.n = 7 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 8 THEN r.amount END) OVER w,
-    sum(CASE WHEN r.n = 9 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 10 THEN r.amount END) OVER w,
-    sum(CASE WHEN r.n = 11 THEN r.amount END) OVER w, sum(CASE WHEN r.n = 12 THEN r.amount END) OVER w,
-    r.proposedproject, r.proposedproject, r.casetype, r.proposaltype, r.proposaltype, r.plotarea, r.areacode, r.casetrack
-  FROM r WHERE r.n IS NOT NULL WINDOW w AS (PARTITION BY r.id) $$;
 
 -- Procedures (set-returning functions).
 -- sp_FileStatus: the proposals inwarded between the two dates (to the end of the second day) with the given

@@ -369,7 +369,7 @@ Public Class ClassReportsTests
             Insert("message", "msgid, state, startdate, statusdate, msgcreatedt", 10 + liId, If(liId = 2, 3, 1), Date.Today.AddDays(-10 * liId), Date.Today.AddDays(-1), New Date(2024, 3, liId))
             Insert("bp_proposal_status", "proposalid, docstatus, docreceivedate, docsubstatus, remark", liId, 1, New Date(2024, 3, 20), 1, "ok " & liId)
             Insert("b_colony_plots", "proposalid, plotarea", liId, 100D * liId)
-            Insert("b_sanctionplots", "proposalid, plotid, plotsubuse, grossplotarea, netplotarea, ischeckby", liId, 30 + liId, "Sub" & liId, 200D * liId, Nothing, If(liId = 1, 0, 1))
+            Insert("b_sanctionplots", "proposalid, plotid, plotsubuse, grossplotarea, netplotarea, ischeckby", liId, 30 + liId, liId, 200D * liId, Nothing, If(liId = 1, 0, 1))
             Insert("bp_colony_plots", "plotid, landuse", 30 + liId, 20)
             Insert("b_siteinformation", "proposalid, field2, field3, field6", liId, "P" & liId, Nothing, "C" & liId)
         Next
@@ -421,7 +421,7 @@ Public Class ClassReportsTests
 
         Assert.Equal({"2", "4"}, Col(loRows, "ProposalID"))
         Assert.Equal("Residential", loRows(0)("PlotUse"))
-        Assert.Equal("Sub2", loRows(0)("PlotSubUse"))
+        Assert.Equal(2, CInt(loRows(0)("PlotSubUse")))
         Assert.Equal("-", loRows(0)("ServeyNo"))
         Assert.Equal("C2", loRows(0)("CTSNo"))
         Assert.Equal(400D, CDec(loRows(0)("GrossPlotArea")))

@@ -543,7 +543,7 @@ Public Class Reports21To27Tests
     End Sub
 
     Private Function MonthwiseRevenue(ByVal psRptType As String, ByVal psCaseType As String) As DataRow()
-        Dim ldt As Date() = Enumerable.Range(1, 12).Select(Function(m) D(m, 1)).ToArray()
+        Dim ldt As Date() = Enumerable.Range(1, 6).SelectMany(Function(m) {D(m, 1), D(m + 1, 1).AddDays(-1)}).ToArray()
         Return Rows(moReports.GetMonthwiseRevenue(ldt(0), ldt(1), ldt(2), ldt(3), ldt(4), ldt(5), ldt(6), ldt(7), ldt(8), ldt(9), ldt(10), ldt(11), 1, CaseType:=psCaseType, RptType:=psRptType))
     End Function
 
@@ -559,7 +559,7 @@ Public Class Reports21To27Tests
         Assert.Equal(30D, CDec(loRow("MonthYear2")))
         Assert.Equal(0D, CDec(loRow("MonthYear3")))
 
-        ' Case type filter; the year variant (all twelve dates in 2024 fall in the first).
+        ' Case type filter; the year variant (all six periods widen to 2024, so the first takes all).
         Assert.Equal(30D, CDec(MonthwiseRevenue("1", "2").Single()("Amount")))
         loRow = MonthwiseRevenue("2", "ALL").Single()
         Assert.Equal(130D, CDec(loRow("MonthYear1")))

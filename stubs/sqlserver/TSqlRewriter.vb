@@ -1,5 +1,5 @@
 ' Part of the SQL Server stand-in: rewrites, before a statement runs on PostgreSQL, the T-SQL that no
-' PostgreSQL definition can bridge (TOP n, CONVERT, unit words, [names], EXEC, alias = expr, CASE THEN '').
+' PostgreSQL definition can bridge (TOP n, CONVERT, unit words, [names], EXEC, alias = expr, CASE … '').
 ' What a definition can do is in the .sql files beside this one.
 Imports System.Text.RegularExpressions
 
@@ -23,6 +23,8 @@ Namespace RALNETEC.DataAccess
             s = Regex.Replace(s, "\bthen\s+" & ChrW(1) & "(\d+)" & ChrW(2) & "\s+else\s+([\w.]+)\s+end\b", Function(m) If(loLiterals(CInt(m.Groups(1).Value)) = "''", "then tsql_empty(" & m.Groups(2).Value & ") else " & m.Groups(2).Value & " end", m.Value), Opts)
             ' LIKE compares without case, as under SQL Server's default collation.
             s = Regex.Replace(s, "\blike\b", "ILIKE", Opts)
+            ' CASE x WHEN '' compares as T-SQL does: trailing spaces ignored, '' as a date is 1/1/1900.
+            s = Regex.Replace(s, "\bCASE\s+((?!WHEN\b)(?:[^()\s]+|\([^()]*\))+)\s+WHEN\s+(" & ChrW(1) & "(\d+)" & ChrW(2) & ")", Function(m) If(loLiterals(CInt(m.Groups(3).Value)) = "''", "CASE tsql_cmpkey(" & m.Groups(1).Value & ") WHEN " & m.Groups(2).Value, m.Value), Opts)
             s = RewriteConvert(s)
             s = RewriteTop(s)
             s = RewriteAliasAssignments(s)

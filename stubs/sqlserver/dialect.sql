@@ -5,9 +5,9 @@ CREATE FUNCTION public.getdate() RETURNS timestamp LANGUAGE sql STABLE AS 'SELEC
 
 -- ISNULL(a, b) keeps the type of a; T-SQL turns '' into 0 or 1900-01-01 where a is a number or a date.
 CREATE FUNCTION public.isnull(anycompatible, anycompatible) RETURNS anycompatible LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
-CREATE FUNCTION public.isnull(integer, text) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, nullif($2, '''')::integer, 0)';
-CREATE FUNCTION public.isnull(numeric, text) RETURNS numeric LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, nullif($2, '''')::numeric, 0)';
-CREATE FUNCTION public.isnull(timestamp, text) RETURNS timestamp LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, coalesce(nullif($2, ''''), ''1900-01-01'')::timestamp)';
+CREATE FUNCTION public.isnull(integer, text) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, nullif(trim($2), '''')::integer, 0)';
+CREATE FUNCTION public.isnull(numeric, text) RETURNS numeric LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, nullif(trim($2), '''')::numeric, 0)';
+CREATE FUNCTION public.isnull(timestamp, text) RETURNS timestamp LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, coalesce(nullif(trim($2), ''''), ''1900-01-01'')::timestamp)';
 
 CREATE FUNCTION public.len(text) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT length(rtrim($1))';
 
@@ -78,6 +78,12 @@ END $$;
 CREATE FUNCTION public.isnull(bigint, integer) RETURNS bigint LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
 CREATE FUNCTION public.isnull(numeric, integer) RETURNS numeric LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
 CREATE FUNCTION public.isnull(integer, integer) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
+
+-- The key by which T-SQL compares a value with '': trailing spaces do not count, and '' as a date is
+-- 1900-01-01. TSqlRewriter puts it round x in CASE x WHEN ''.
+CREATE FUNCTION public.tsql_cmpkey(anyelement) RETURNS text LANGUAGE sql IMMUTABLE AS $$
+  SELECT CASE WHEN pg_typeof($1) IN ('timestamp'::regtype, 'date'::regtype) AND $1::text IN ('1900-01-01 00:00:00', '1900-01-01')
+    THEN '' ELSE rtrim($1::text) END $$;
 
 -- Text compared with an integer is turned into an integer, as T-SQL does (int outranks varchar).
 CREATE FUNCTION public.tsql_text_eq_int(text, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1::integer = $2';
