@@ -36,7 +36,7 @@ Partial Public Class Reports
                     lsSQL = lsSQL & GetDateRangeFilteration(pdtFromDate, pdtToDate, psDateFilter, " AND ", " BETWEEN ")
                 End If
                 If Trim(msOrderBy) = "" Then
-                    lsSQL = lsSQL & " Order By BP.BCPNO ASC "
+                    lsSQL = lsSQL & " Order By BCPNO ASC "
                 Else
                     lsSQL = lsSQL & msOrderBy
                 End If
@@ -163,7 +163,7 @@ Partial Public Class Reports
 
             If menBillType = enBillType.WithoutBill Then
 
-                lsSQL.Append("  Select  AreaCode as ZoneID, LocationName, LocationShortName,  SUM(Isnull(ToTRec,0)) as TotalFiles,  SUM(Isnull(Approved,0)), SUM(Isnull(TotalBuildUpArea,0)) as TotalBuildUpArea, " & vbCrLf & _
+                lsSQL.Append("  Select  AreaCode as ZoneID, LocationName, LocationShortName,  SUM(Isnull(ToTRec,0)) as TotalFiles,  SUM(Isnull(Approved,0)) as Approved, SUM(Isnull(TotalBuildUpArea,0)) as TotalBuildUpArea, " & vbCrLf & _
                              " SUM(Isnull(ExistingFloorArea,0)) as ExistingFloorArea, " & vbCrLf & _
                              " Sum(Isnull(ProposedFloorArea,0)) as ProposedFloorArea, Sum(Isnull(GrossPlotAreaMini,0)) as GrossPlotAreaMini, " & vbCrLf & _
                              " SUM(Isnull(ProposalFloorArea,0)) as ProposalFloorArea  " & vbCrLf & _
@@ -199,7 +199,7 @@ Partial Public Class Reports
 
             Else
 
-                lsSQL.Append("  Select  AreaCode as ZoneID, LocationName, LocationShortName,  SUM(Isnull(ToTRec,0)) as TotalFiles,  SUM(Isnull(Approved,0)), SUM(Isnull(TotalBuildUpArea,0)) as TotalBuildUpArea, " & vbCrLf & _
+                lsSQL.Append("  Select  AreaCode as ZoneID, LocationName, LocationShortName,  SUM(Isnull(ToTRec,0)) as TotalFiles,  SUM(Isnull(Approved,0)) as Approved, SUM(Isnull(TotalBuildUpArea,0)) as TotalBuildUpArea, " & vbCrLf & _
                              " SUM(Isnull(ExistingFloorArea,0)) as ExistingFloorArea, " & vbCrLf & _
                              " Sum(Isnull(ProposedFloorArea,0)) as ProposedFloorArea, Sum(Isnull(GrossPlotAreaMini,0)) as GrossPlotAreaMini, " & vbCrLf & _
                              " SUM(Isnull(ProposalFloorArea,0)) as ProposalFloorArea  " & vbCrLf & _
@@ -211,7 +211,7 @@ Partial Public Class Reports
                 If msZone <> "ALL" Then
                     lsSQL.Append(" AND AreaCode in(").Append(msZone).Append(")")
                 End If
-                lsSQL.Append(GetDateRangeFilteration(pdtFromDate, pdtToDate, " ApprovalDate", " AND ", " BETWEEN "))
+                lsSQL.Append(GetDateRangeFilteration(pdtFromDate, pdtToDate, " BillDate", " AND ", " BETWEEN "))
                 lsSQL.Append(" Group By LocationName, LocationShortName, AreaCode ")
 
                 lsSQL.Append(" Union Select Zoneid, ZoneName as LocationName, WardName as LocationShortName, 0 as TotalFiles, 0 as Approved, 0 as TotalBuildUpArea, ")
@@ -239,7 +239,7 @@ Partial Public Class Reports
 
             If menBillType = enBillType.WithoutBill Then
 
-                lsSQL.Append(" Select   SUM(ToTRec) as TotalFiles,  SUM(Isnull(Approved,0)), SUM(Isnull(TotalBuildUpArea,0)) as TotalBuildUpArea, " & vbCrLf & _
+                lsSQL.Append(" Select   SUM(ToTRec) as TotalFiles,  SUM(Isnull(Approved,0)) as Approved, SUM(Isnull(TotalBuildUpArea,0)) as TotalBuildUpArea, " & vbCrLf & _
                              " SUM(Isnull(ExistingFloorArea,0)) as ExistingFloorArea, " & vbCrLf & _
                              " Sum(Isnull(ProposedFloorArea,0)) as ProposedFloorArea, Sum(Isnull(GrossPlotAreaMini,0)) as GrossPlotAreaMini, " & vbCrLf & _
                              " SUM(Isnull(ProposalFloorArea,0)) as ProposalFloorArea  " & vbCrLf & _
@@ -252,7 +252,7 @@ Partial Public Class Reports
 
             Else
 
-                lsSQL.Append(" Select   SUM(ToTRec) as TotalFiles,  SUM(Isnull(Approved,0)), SUM(Isnull(TotalBuildUpArea,0)) as TotalBuildUpArea, " & vbCrLf & _
+                lsSQL.Append(" Select   SUM(ToTRec) as TotalFiles,  SUM(Isnull(Approved,0)) as Approved, SUM(Isnull(TotalBuildUpArea,0)) as TotalBuildUpArea, " & vbCrLf & _
                              " SUM(Isnull(ExistingFloorArea,0)) as ExistingFloorArea, " & vbCrLf & _
                              " Sum(Isnull(ProposedFloorArea,0)) as ProposedFloorArea, Sum(Isnull(GrossPlotAreaMini,0)) as GrossPlotAreaMini, " & vbCrLf & _
                              " SUM(Isnull(ProposalFloorArea,0)) as ProposalFloorArea  " & vbCrLf & _
