@@ -42,8 +42,8 @@ Public Class Reports41To44Tests
               "b_sanctionplots", "b_sanctionbuildings", "b_sanctionbuildinguse", "b_sanctionfloors", "record$holiday", "bppmc_plintcertificate", "bppmc_templatesanctions")
     End Sub
 
-    <Fact>
-    Public Sub ArewiseDetailReport_ListsCommencementProposalsWithTheirLastTwoOfficers()
+    ' Proposals 1 to 3 for commencement, 4 for plinth, 5 for occupancy, each with three steps.
+    Private Shared Sub AreaProposals()
         ResetProposals()
         Wards()
         Officer(10, "Old$Officer", 5, "JE")
@@ -53,13 +53,19 @@ Public Class Reports41To44Tests
         Proposal(2, "B2", New Date(2024, 4, 5), 0)
         Proposal(3, "B3", New Date(2024, 3, 6), 0)
         Proposal(4, "B4", New Date(2024, 3, 7), 1)
-        For Each liId As Integer In {1, 2, 3, 4}
+        Proposal(5, "B5", New Date(2024, 3, 8), 2)
+        For Each liId As Integer In {1, 2, 3, 4, 5}
             Insert("bp_proposal_status", "proposalid, dwgsubstatus, sanctionstatus", liId, If(liId = 3, 2, 1), 1)
             Target(liId, liId * 10 + 1, 10)
             Target(liId, liId * 10 + 2, 20)
             Target(liId, liId * 10 + 3, 30)
         Next
         Target(1, 14, 10, 0)
+    End Sub
+
+    <Fact>
+    Public Sub ArewiseDetailReport_ListsCommencementProposalsWithTheirLastTwoOfficers()
+        AreaProposals()
 
         Dim loRows = Rows(moReports.ArewiseDetailReport(D1, D31, Reports.DateType.InwardDate, msWardId:="3", piDwgSubStatus:="1", piSanctionStatus:="1", msCaseType:="'New'"))
 
@@ -72,6 +78,15 @@ Public Class Reports41To44Tests
         Assert.Equal("In Process", loRows(0)("ProposalStatus"))
         Assert.Equal("P1, Ward Three", loRows(0)("PropertyAddress"))
         Assert.Equal("Ward Three", loRows(0)("LOCATIONNAME"))
+    End Sub
+
+    <Fact>
+    Public Sub ArewiseDetailReport_PlinthAndOccupancyTakeTheirOwnMessages()
+        AreaProposals()
+
+        Assert.Equal({"B4", "B4"}, Col(Rows(moReports.ArewiseDetailReport(D1, D31, SanctionType:=Reports.enSanctionType.Plinth, piPostId:="20,30")), "BCPNO"))
+        Assert.Equal({"B5"}, Col(Rows(moReports.ArewiseDetailReport(D1, D31, SanctionType:=Reports.enSanctionType.Occupency, piPostId:="30", msWardId:="3")), "BCPNO"))
+        Assert.Empty(Rows(moReports.ArewiseDetailReport(D1, New Date(2024, 3, 7), SanctionType:=Reports.enSanctionType.Occupency)))
     End Sub
 
     <Fact>
@@ -134,6 +149,8 @@ Public Class Reports41To44Tests
         Assert.Equal(500D, CDec(loRows(0)("GrossPlotArea")))
         Assert.Equal("", loRows(1)("FileNO"))
         Assert.Equal(0D, CDec(loRows(1)("GrossPlotArea")))
+        ' By inward date, certificates not yet numbered.
+        Assert.Equal({"B3"}, Col(Rows(moReports.getPlinthAndOccupancy("1", D1, D31, piIsCCGenerated:=0)), "BCPNO"))
     End Sub
 
     <Fact>
@@ -154,6 +171,7 @@ Public Class Reports41To44Tests
         Assert.Equal({"C1", "C2"}, Col(loRows, "ChallanNo"))
         Assert.Equal({100D, 200D}, loRows.Select(Function(r) CDec(r("AmountbyAuthority"))).ToArray())
         Assert.Equal("Scrutiny fee", loRows(0)("Description"))
+        Assert.Equal({"C2", "C2"}, Col(Rows(moReports.GetFeeCollection(D1, D31, msFilterOn:=Reports.DateType.ChallanDate, psDeptType:="TP")), "ChallanNo"))
     End Sub
 
     <Fact>
@@ -209,6 +227,7 @@ Public Class Reports41To44Tests
         Assert.Equal("New", loRows(0)("CaseType"))
         Assert.Equal(2, CInt(loRows(0)("getNoOfFloorsCount")))
         Assert.Equal(ldReceived.ToString("dd/MM/yyyy"), loRows(0)("ReceivedDate"))
+        Assert.Empty(Rows(moReports.GetOfficerDetails(ldReceived.AddDays(-1), Date.Today, miAuthorutyFlag:=2)))
     End Sub
 
     <Fact>
@@ -296,6 +315,20 @@ Public Class Reports41To44Tests
     End Sub
 
     <Fact>
+    Public Sub GetCommonPandencyReport_OldProjectsComeFromTheTemplateProposals()
+        PendingTemplates()
+
+        Dim loRows = Rows(moReports.GetCommonPandencyReport(D1, D31, "BPS.DocReceiveDate", msFilter:="BP.ProposalId <> 2", menProjectType:=Reports.ProjectType.OldProject))
+
+        Assert.Equal({"T1", "B3", "B4"}, Col(loRows, "BCPNO"))
+        Assert.Equal("12", loRows(0)("TotalDays"))
+        Assert.Equal("28/02/2024", loRows(0)("SubDivisionLayoutDate"))
+        Assert.Equal("P1, Ward Three", loRows(0)("Address"))
+        Assert.Equal("Rejected", loRows(1)("FileStatus"))
+        Assert.Equal({"Green Park", "Plot 12", "2", "15.5", "120", "AE"}, {"ColonyName", "PlotName", "RejectedByOrganisation", "MaxBuildHeight", "TotalBuildUpArea", "DesignationName"}.Select(Function(c) CStr(loRows(2)(c))).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub GetCommonPandencyReportMP_ListsPendingProposalsByFileNumber()
         PendingTemplates()
 
@@ -348,9 +381,9 @@ Public Class Reports41To44Tests
         Reset("vwapprovebillarea", "vwapprovebillareasubmitted", "templocation")
         Insert("templocation", "zoneid, zonename, wardname", 1, "East", "E")
         Insert("templocation", "zoneid, zonename, wardname", 2, "West", "W")
-        For Each r In {({1, 5, 2, "New"}), ({1, 9, 3, "New"}), ({1, 9, 30, "Old"}), ({2, 40, 50, "New"})}
+        For Each r In {({1, 5, 2, "New"}), ({1, 12, 3, "New"}), ({1, 9, 30, "Old"}), ({2, 40, 50, "New"})}
             Insert(psView, "areacode, locationname, locationshortname, casetype, approvaldate, totrec, approved, totalbuilduparea, proposalfloorarea" & If(psView.EndsWith("submitted"), ", billdate", ""),
-                   {r(0), If(CInt(r(0)) = 1, "East", "West"), If(CInt(r(0)) = 1, "E", "W"), r(3), D1.AddDays(CInt(r(1))), 1, 1, CDec(r(2)), 1D, New Date(2024, 3, 1).AddDays(CInt(r(1)))}.Take(If(psView.EndsWith("submitted"), 10, 9)).ToArray())
+                   {r(0), If(CInt(r(0)) = 1, "East", "West"), If(CInt(r(0)) = 1, "E", "W"), r(3), D1.AddDays(CInt(r(1))), 1, 1, CDec(r(2)), 1D, D1.AddDays(CInt(r(1)) + 20)}.Take(If(psView.EndsWith("submitted"), 10, 9)).ToArray())
         Next
     End Sub
 
@@ -363,6 +396,21 @@ Public Class Reports41To44Tests
         Assert.Equal({"West", "East"}, Col(loRows, "LocationName"))
         Assert.Equal({"0", "2"}, Col(loRows, "Approved"))
         Assert.Equal({0D, 5D}, loRows.Select(Function(r) CDec(r("TotalBuildUpArea"))).ToArray())
+        Dim loAll = Rows(moReports.GetApprovedBillArea(D1, D31, "'New'", 0)).Single()
+        Assert.Equal({2D, 2D, 5D}, {"TotalFiles", "Approved", "TotalBuildUpArea"}.Select(Function(c) CDec(loAll(c))).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub GetApprovedBillArea_WithBillFiltersTheBillDate()
+        BillAreas("vwapprovebillareasubmitted")
+
+        Dim loRows = Rows(moReports.GetApprovedBillArea(D1, D31, "'New'", menBillType:=Reports.enBillType.WithBill))
+
+        Assert.Equal({"E", "W"}, Col(loRows, "LocationShortName"))
+        Assert.Equal({"1", "0"}, Col(loRows, "Approved"))
+        Assert.Equal({2D, 0D}, loRows.Select(Function(r) CDec(r("TotalBuildUpArea"))).ToArray())
+        Dim loAll = Rows(moReports.GetApprovedBillArea(D1, D31, "ALL", 0, menBillType:=Reports.enBillType.WithBill)).Single()
+        Assert.Equal({2D, 32D}, {"TotalFiles", "TotalBuildUpArea"}.Select(Function(c) CDec(loAll(c))).ToArray())
     End Sub
 
     <Fact>
