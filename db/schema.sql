@@ -484,7 +484,8 @@ CREATE FUNCTION dbo.isworkingday(timestamp) RETURNS timestamp LANGUAGE sql STABL
   SELECT min(d) FROM generate_series($1, $1 + interval '366 days', interval '1 day') d
   WHERE NOT EXISTS (SELECT 1 FROM dbo.record$holiday h WHERE h.holidaydate::date = d::date) $$;
 
--- The proposal's document, from the template proposal or else the project details.
+-- GetProposalType, GetCaseType, GetProposedProject, getCaseSubType, GetProjectType: the proposal's column of that
+-- name. Callers pass the ProposalId of a template proposal or of a project (B_ProjectDetails), as the column is kept.
 CREATE FUNCTION dbo.getproposaltype(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
   SELECT proposaltype FROM dbo.bppmc_templateproposals WHERE proposalid = $1 $$;
 
@@ -510,13 +511,19 @@ CREATE FUNCTION dbo.getcasesubtype(integer) RETURNS integer LANGUAGE sql STABLE 
 CREATE FUNCTION dbo.getprojecttype(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
   SELECT projecttype FROM dbo.b_projectdetails WHERE proposalid = $1 $$;
 
--- getPropertyAddress: the plot and survey numbers of the proposal that are filled in, and its area.
+-- getPropertyAddress: the plot and survey numbers of a template proposal that are filled in, and its area;
+-- for a project, its colony plots and its office's location.
 CREATE FUNCTION dbo.getpropertyaddress(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
-  SELECT concat_ws(', ', nullif(trim(p.plotno), ''), nullif(trim(p.ctsno), ''), nullif(trim(p.finalplotno), ''),
-                   nullif(trim(p.hissano), ''), nullif(trim(p.gutno), ''), nullif(trim(p.tikano), ''), l.locationname)
-  FROM dbo.bppmc_templateproposals p LEFT JOIN dbo.record$location l ON l.locationid = p.areacode
-  WHERE p.proposalid = $1 $$;
+  SELECT coalesce(
+    (SELECT concat_ws(', ', nullif(trim(p.plotno), ''), nullif(trim(p.ctsno), ''), nullif(trim(p.finalplotno), ''),
+                      nullif(trim(p.hissano), ''), nullif(trim(p.gutno), ''), nullif(trim(p.tikano), ''), l.locationname)
+     FROM dbo.bppmc_templateproposals p LEFT JOIN dbo.record$location l ON l.locationid = p.areacode
+     WHERE p.proposalid = $1),
+    (SELECT concat_ws(', ', (SELECT string_agg(c.plotname, ', ') FROM dbo.b_colony_plots c WHERE c.proposalid = $1), l.locationname)
+     FROM dbo.b_projectdetails d LEFT JOIN dbo.record$location l ON l.locationid = d.createdofficeid
+     WHERE d.proposalid = $1)) $$;
 
+-- GetBuildingUse: the use named for a sanctioned building use, by its BuildingUseId.
 CREATE FUNCTION dbo.getbuildinguse(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
   SELECT buildinguse FROM dbo.b_sanctionbuildinguse WHERE buildinguseid = $1 $$;
 
