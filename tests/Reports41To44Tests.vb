@@ -203,6 +203,7 @@ Public Class Reports41To44Tests
         Insert("b_colony_plots", "proposalid, plotarea", 1, 250D)
         Insert("b_sanctionplots", "plotid, proposalid, netplotarea, ischeckby", 9, 1, 200D, 1)
         Insert("b_sanctionbuildings", "buildingid, plotid, buildingheight", 9, 9, 12D)
+        ' GetBuildingUse is given the building's id here: building 9 and building use 9 coincide.
         Insert("b_sanctionbuildinguse", "buildinguseid, buildinguse", 9, "Residential")
         Insert("b_sanctionfloors", "floorid, buildingid", 1, 9)
         Insert("b_sanctionfloors", "floorid, buildingid", 2, 9)
@@ -246,7 +247,7 @@ Public Class Reports41To44Tests
         Assert.Equal(6, CInt(loRows(0)("DisposeDays")))
     End Sub
 
-    ' A new project (B_ProjectDetails) and an old one (template proposal), each pending at its latest step.
+    ' Projects 1 (latest step at the AE) and 2 (back at the JE) received in March; project 3 in May, with no message.
     Private Shared Sub PendingFiles()
         ResetProposals()
         Wards()
@@ -281,7 +282,8 @@ Public Class Reports41To44Tests
         Assert.Equal(2, Rows(moReports.GetCommonPandencyReport(D1, D31)).Length)
     End Sub
 
-    ' Old (template) proposals 1 and 2 at ward 3, with their history, colony plot and previous sanction.
+    ' Template proposals 1 to 4 at ward 3, each with the AE at its latest step: 3 rejected (state 2); 4 approved, with a
+    ' colony plot, previous sanction, history and building; 1 with drawings attached.
     Private Shared Sub PendingTemplates()
         ResetProposals()
         Wards()
@@ -465,8 +467,9 @@ Public Class Reports41To44Tests
         Assert.Equal({"9", "6"}, Col(loRows, "TotalInward"))
     End Sub
 
-    <Fact>
-    Public Sub GetDetailMouzaAndOfficerSummary_ListLiveProposalsWithTheirOfficers()
+    ' Proposals 1 to 4 with three steps each: 3 received in April, 4 closed (status 0); the message of 1 is at
+    ' designation 6 (the AE of its middle step), the others at 5 (the JE of their first step).
+    Private Shared Sub LiveProposals()
         ResetProposals()
         Wards()
         Officer(10, "Amit$Shah", 5, "JE")
@@ -475,11 +478,16 @@ Public Class Reports41To44Tests
         For Each liId As Integer In {1, 2, 3, 4}
             Proposal(liId, "B" & liId, New Date(2024, 3, liId), 0, piStatus:=If(liId = 4, 0, 1), piDesig:=If(liId = 1, 6, 5))
             Insert("bp_proposal_annexurea1", "proposalid", liId)
-            Insert("bp_proposal_status", "proposalid, docreceivedate, dwgsubstatus", liId, New Date(2024, 3, If(liId = 3, 1, liId * 2)).AddDays(If(liId = 3, 35, 0)), 4)
+            Insert("bp_proposal_status", "proposalid, docreceivedate, dwgsubstatus", liId, D1.AddDays(If(liId = 3, 35, liId * 2 - 1)), 4)
             Target(liId, liId * 10 + 1, 10)
             Target(liId, liId * 10 + 2, 20)
             Target(liId, liId * 10 + 3, 30)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub GetDetailMouzaSummary_ListsLiveProposalsWithTheirLatestOfficer()
+        LiveProposals()
 
         Dim loRows = Rows(moReports.GetDetailMouzaSummary(D1, D31, "BPS.DwgSubStatus = 4"))
 
@@ -489,9 +497,15 @@ Public Class Reports41To44Tests
         Assert.Equal("", loRows(0)("DwgRemark"))
         Assert.Equal("P1, Ward Three", loRows(0)("Address"))
         Assert.Equal("New", loRows(0)("CaseType"))
+    End Sub
+
+    <Fact>
+    Public Sub GetDetailOfficerSummary_KeepsTheOfficerOfTheCurrentDesignation()
+        LiveProposals()
 
         ' Of the last two steps, the officer whose designation is the message's current one.
-        loRows = Rows(moReports.GetDetailOfficerSummary(D1, D31, "BPS.DwgSubStatus = 4"))
+        Dim loRows = Rows(moReports.GetDetailOfficerSummary(D1, D31, "BPS.DwgSubStatus = 4"))
+
         Assert.Equal({1}, loRows.Select(Function(r) CInt(r("ProposalID"))).ToArray())
         Assert.Equal("Ravi$Kumar", loRows(0)("OfficerName"))
     End Sub
