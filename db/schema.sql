@@ -24,6 +24,7 @@ CREATE TABLE dbo.message (
 , lastmodified timestamp
 , statusdate timestamp
 , msgsrcid integer
+, msgpriority integer
 );
 
 CREATE TABLE dbo.message$actionitem (
@@ -190,6 +191,7 @@ CREATE TABLE dbo.b_mstbudgetheads (
 , parentid integer
 , description varchar(200)
 , sortid integer
+, budgethead varchar(50)
 );
 
 CREATE TABLE dbo.b_proposalchallans (
@@ -203,6 +205,8 @@ CREATE TABLE dbo.b_proposalchallans (
 , challanstatus integer
 , paymentstatus integer
 , paymentmode varchar(20)
+, area numeric
+, depttype varchar(50)
 );
 
 CREATE TABLE dbo.b_proposalchallanheads (
@@ -210,11 +214,13 @@ CREATE TABLE dbo.b_proposalchallanheads (
 , budgetid integer
 , amountbysystem numeric
 , amountbyauthority numeric
+, area numeric
 );
 
 CREATE TABLE dbo.b_proposalchallanreceipt (
   challanid integer
 , paymentdate timestamp
+, reconciledate timestamp
 );
 
 CREATE TABLE dbo.mst_proposalmaster (
@@ -241,6 +247,7 @@ CREATE TABLE dbo.bppmc_plintcertificate (
 , partno varchar(20)
 , partdesc varchar(200)
 , plintharea numeric
+, plinthcertificateid integer
 );
 
 CREATE TABLE dbo.bp_proposal_annexurea1 (
@@ -266,6 +273,7 @@ CREATE TABLE dbo.bp_proposal_status (
 CREATE TABLE dbo.b_colony_plots (
   proposalid integer
 , plotarea numeric
+, plotname varchar(100)
 );
 
 CREATE TABLE dbo.b_project_annexurea1 (
@@ -309,6 +317,10 @@ CREATE TABLE dbo.b_sanctionplots (
 , excess_balacony numeric
 , totalcoverage numeric
 , scrutinydate timestamp
+, consume_fsi numeric
+, perm_fsi numeric
+, perm_fsi_area numeric
+, existing_fsi numeric
 );
 
 CREATE TABLE dbo.b_sanctionbuildings (
@@ -478,6 +490,7 @@ CREATE TABLE dbo.bp_sanctiondetails (
   proposalid integer
 , ccno varchar(50)
 , ccdate timestamp
+, lastsignedon timestamp
 );
 
 CREATE TABLE dbo.message_flowgroupduration (
@@ -545,6 +558,47 @@ CREATE TABLE dbo.bppmc_prevsanctiondata (
 , industrialfsiarea numeric
 , consumedfsi numeric
 , openparking numeric
+);
+
+CREATE TABLE dbo.bp_proposal_statushistory (
+  proposalid integer
+, eventtype integer
+, submissioncount integer
+, processtype integer
+, dwgsubstatus integer
+, dwgremarks varchar(500)
+, dwgscrutinydate timestamp
+, rejectiondate timestamp
+, rejectedby integer
+);
+
+CREATE TABLE dbo.b_firmdetails (
+  firmid integer
+, firmname varchar(200)
+, firmtype varchar(50)
+, address varchar(500)
+, pincode varchar(10)
+, mobileno varchar(20)
+, emailid varchar(100)
+, pancardno varchar(20)
+, registrationno varchar(50)
+, licenseno varchar(50)
+, trustno varchar(50)
+, tempno varchar(50)
+, certificateno varchar(50)
+, noofmember integer
+, accountno varchar(50)
+, bankname varchar(100)
+, branchname varchar(100)
+, firmstatus integer
+, createdon timestamp
+, modifiedon timestamp
+, aadhaarcardno varchar(20)
+, validupto timestamp
+, qualification varchar(100)
+, totalexperience numeric
+, certificatedate timestamp
+, contactno varchar(20)
 );
 
 CREATE TABLE dbo.bppmc_sanctionbuildingflr (
@@ -629,6 +683,158 @@ CREATE TABLE dbo.vw_efficiency (
 , approveddate timestamp
 , proposalinwarddate timestamp
 , sanctiondate timestamp
+);
+
+CREATE TABLE dbo.vw_zonewisebudgetamt (
+  locationid integer
+, locationname varchar(100)
+, proposalstatus integer
+, inwarddate timestamp
+, approvaldate timestamp
+, inward integer
+, a numeric
+);
+
+CREATE TABLE dbo.vw_receivevsdispatched (
+  locationname varchar(100)
+, locationshortname varchar(20)
+, docreceivedate timestamp
+, approvaldate timestamp
+, tweentyfourdays_receivedbo integer
+, tweentyfourdays_receivedce integer
+, tweentyfourdays_receivedcomm integer
+, thirtydays_receivedbo integer
+, thirtydays_receivedce integer
+, thirtydays_receivedcomm integer
+, sixtydays_receivedbo integer
+, sixtydays_receivedce integer
+, sixtydays_receivedcomm integer
+, tweentyfourdays_dispatchedbo integer
+, tweentyfourdays_dispatchedce integer
+, tweentyfourdays_dispatchedcomm integer
+, thirtydays_dispatchedbo integer
+, thirtydays_dispatchedce integer
+, thirtydays_dispatchedcomm integer
+, sixtydays_dispatchedbo integer
+, sixtydays_dispatchedce integer
+, sixtydays_dispatchedcomm integer
+);
+
+CREATE TABLE dbo.vw_getsummarydetails (
+  targetpostid integer
+, name varchar(200)
+, designationid integer
+, casetype varchar(50)
+, buildinguse varchar(100)
+, projecttype varchar(50)
+, docreceivedate timestamp
+, totalreceived integer
+, totalapproved integer
+, totalrejected integer
+, totalsentforward integer
+, totalpending integer
+, pendingdays integer
+, disposedays integer
+, approveddays integer
+);
+
+CREATE TABLE dbo.vwapprovebillarea (
+  areacode integer
+, locationname varchar(100)
+, locationshortname varchar(20)
+, casetype varchar(50)
+, approvaldate timestamp
+, totrec integer
+, approved integer
+, totalbuilduparea numeric
+, existingfloorarea numeric
+, proposedfloorarea numeric
+, grossplotareamini numeric
+, proposalfloorarea numeric
+);
+
+CREATE TABLE dbo.vwapprovebillareasubmitted (
+  areacode integer
+, locationname varchar(100)
+, locationshortname varchar(20)
+, casetype varchar(50)
+, approvaldate timestamp
+, billdate timestamp
+, totrec integer
+, approved integer
+, totalbuilduparea numeric
+, existingfloorarea numeric
+, proposedfloorarea numeric
+, grossplotareamini numeric
+, proposalfloorarea numeric
+);
+
+CREATE TABLE dbo.vw_dcrcellpendancy (
+  inwarddate timestamp
+, totalinward integer
+, totalinprocess integer
+, totalirejected integer
+, totalapproved integer
+);
+
+CREATE TABLE dbo.vw_mouzawisesummaryreport (
+  personid integer
+, locationid integer
+, locationname varchar(100)
+, docreceivedate timestamp
+, totalinward integer
+);
+
+CREATE TABLE dbo.vw_dailycollection (
+  bcpno varchar(50)
+, challanno varchar(50)
+, challandate timestamp
+, totalchallanamount numeric
+, inwarddate timestamp
+, challanstatus integer
+, paymentdate timestamp
+, receiptno varchar(50)
+, ownername varchar(200)
+, challantype varchar(50)
+, a numeric
+, b numeric
+, c numeric
+, d numeric
+, e numeric
+, f numeric
+, g numeric
+, h numeric
+, i numeric
+, j numeric
+, k numeric
+, l numeric
+, m numeric
+, n numeric
+, o numeric
+, p numeric
+, q numeric
+);
+
+CREATE TABLE dbo.vw_officerpendency (
+  officername varchar(200)
+, postid integer
+, designationid integer
+, designationname varchar(100)
+, docreceivedate timestamp
+, totalinward integer
+, inprocess integer
+, rejected integer
+, approved integer
+);
+
+CREATE TABLE dbo.vw_reconcilreport (
+  challandate timestamp
+, paymentdate timestamp
+, totalinward integer
+, notpaid integer
+, totalpaid integer
+, totalreconcile integer
+, totalpaidnotreconcile integer
 );
 
 CREATE TABLE dbo.vw_pivotrevenuereport (
@@ -2073,18 +2279,23 @@ CREATE FUNCTION dbo.getproposaltype(integer) RETURNS text LANGUAGE sql STABLE AS
 CREATE FUNCTION dbo.getproposedproject(integer) RETURNS text LANGUAGE sql STABLE AS $$
   SELECT proposedproject FROM dbo.bppmc_templateproposals WHERE proposalid = $1 LIMIT 1 $$;
 
+CREATE FUNCTION dbo.getcasesubtype(integer) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT casesubtype FROM dbo.bppmc_templateproposals WHERE proposalid = $1 $$;
+
 CREATE FUNCTION dbo.getapplicationtype(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
   SELECT applicationtype FROM dbo.b_projectdetails WHERE proposalid = $1 $$;
 
 CREATE FUNCTION dbo.getprojecttype(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
   SELECT projecttype FROM dbo.b_projectdetails WHERE proposalid = $1 $$;
 
--- GetProposalStatus: the status of the proposal as words, from the project's message state or the template proposal.
+-- GetProposalStatus: the status of the proposal in words, from the state of its message (template proposal or project),
+-- else from the template proposal's status, coded as the file status of Reports.42.vb.
 CREATE FUNCTION dbo.getproposalstatus(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
-  SELECT coalesce((SELECT CASE m.state WHEN 1 THEN 'In Process' WHEN 2 THEN 'Rejected' WHEN 3 THEN 'Approved' ELSE '--' END
-                   FROM dbo.b_projectdetails bp JOIN dbo.message m ON m.msgid = bp.docid WHERE bp.proposalid = $1 LIMIT 1),
-                  (SELECT (CASE proposalstatus WHEN 1 THEN 'In Process' WHEN 2 THEN 'Rejected' WHEN 3 THEN 'Approved' END)::varchar
-                   FROM dbo.bppmc_templateproposals WHERE proposalid = $1 LIMIT 1)) $$;
+  SELECT (CASE coalesce((SELECT m.state FROM dbo.bppmc_templateproposals p JOIN dbo.message m ON m.msgid = p.docid WHERE p.proposalid = $1 LIMIT 1),
+                        (SELECT proposalstatus FROM dbo.bppmc_templateproposals WHERE proposalid = $1 LIMIT 1),
+                        (SELECT m.state FROM dbo.b_projectdetails p JOIN dbo.message m ON m.msgid = p.docid WHERE p.proposalid = $1 LIMIT 1))
+    WHEN 1 THEN 'In Process' WHEN 2 THEN 'Rejected' WHEN 4 THEN 'In Process' WHEN 3 THEN 'Approved'
+    WHEN 5 THEN 'Draft Approval' WHEN 6 THEN 'Rejected' WHEN 8 THEN 'In Process' ELSE 'NA' END)::varchar $$;
 
 -- getProposalEnteredDate: when the proposal's message (its DocId) was created.
 CREATE FUNCTION dbo.getproposalentereddate(integer) RETURNS timestamp LANGUAGE sql STABLE AS $$
@@ -2190,9 +2401,42 @@ CREATE FUNCTION dbo.getmaxbuldheight(integer) RETURNS numeric LANGUAGE sql STABL
                   (SELECT max(b.buildingheight) FROM dbo.b_sanctionplots p JOIN dbo.b_sanctionbuildings b ON b.plotid = p.plotid
                    WHERE p.proposalid = $1)) $$;
 
+CREATE FUNCTION dbo.getmaxbuldingheight(integer) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT dbo.getmaxbuldheight($1) $$;
+
+-- GetFilePosition: where the file of a flow step is now. Not yet sent on (no outward date) it is with
+-- that step's target post; else with the target of the message's latest later step.
+CREATE FUNCTION dbo.getfileposition(integer, integer, integer, timestamp) RETURNS varchar LANGUAGE sql STABLE AS $$
+  SELECT d.designationname
+  FROM dbo.person p JOIN dbo.designation d ON d.designationid = p.designid
+  WHERE p.postid = CASE WHEN $4 IS NULL OR $4 = '1900-01-01' THEN $3
+    ELSE (SELECT mt.targetpostid FROM dbo.message_flow_target mt WHERE mt.msgid = $1 AND mt.flowid > $2
+          ORDER BY mt.flowid DESC LIMIT 1) END
+  LIMIT 1 $$;
+
+-- LastAttacthed: the name of the drawing last attached to the message.
+CREATE FUNCTION dbo.lastattacthed(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
+  SELECT attachedfilename FROM dbo.message_flow_attachments
+  WHERE msgid = $1 AND attachedfilename ILIKE '%.dwg'
+  ORDER BY attachedon DESC LIMIT 1 $$;
+
+-- Procedure USP_GetAllSacntionDetails(@frmDt, @ToDt): the sanctions (CC) given between the two dates
+-- (either may be null: no bound), with their proposals.
+CREATE FUNCTION dbo.usp_getallsacntiondetails(text, text)
+RETURNS TABLE (proposalid integer, bcpno varchar, ccno varchar, ccdate timestamp, approvaldate timestamp)
+LANGUAGE sql STABLE AS $$
+  SELECT p.proposalid, p.bcpno, s.ccno, s.ccdate, p.approvaldate
+  FROM dbo.bp_sanctiondetails s JOIN dbo.bppmc_templateproposals p ON p.proposalid = s.proposalid
+  WHERE ($1 IS NULL OR s.ccdate >= $1::timestamp::date)
+    AND ($2 IS NULL OR s.ccdate < $2::timestamp::date + 1)
+  ORDER BY s.ccdate, p.proposalid $$;
+
+-- getNoOfFloorsCount: the number of floors of the proposal's sanctioned buildings, each floor listed under its building
+-- or under one of the building's uses.
 CREATE FUNCTION dbo.getnooffloorscount(integer) RETURNS integer LANGUAGE sql STABLE AS $$
-  SELECT count(f.floorid)::int FROM dbo.b_sanctionplots p JOIN dbo.b_sanctionbuildings b ON b.plotid = p.plotid
-  JOIN dbo.b_sanctionbuildinguse u ON u.buildingid = b.buildingid JOIN dbo.b_sanctionfloors f ON f.buildinguseid = u.buildinguseid
+  SELECT count(DISTINCT f.floorid)::int FROM dbo.b_sanctionplots p JOIN dbo.b_sanctionbuildings b ON b.plotid = p.plotid
+  JOIN dbo.b_sanctionfloors f ON f.buildingid = b.buildingid
+    OR f.buildinguseid IN (SELECT u.buildinguseid FROM dbo.b_sanctionbuildinguse u WHERE u.buildingid = b.buildingid)
   WHERE p.proposalid = $1 $$;
 
 -- getTotalSlabArea: the slab areas of all floors of one building (unit) added up.

@@ -71,7 +71,7 @@ Namespace RALNETEC.DataAccess
             Return t
         End Function
 
-        ' CONVERT(type, x) becomes CAST(x AS type); with a style, tsql_convert does the formatting.
+        ' CONVERT(type, x) becomes CAST(x AS type); with a style, tsql_convert (dialect.sql) does the formatting.
         Private Shared Function RewriteConvert(ByVal s As String) As String
             Dim loMatches As MatchCollection = Regex.Matches(s, "\bconvert\s*\(", Opts)
             For liIndex As Integer = loMatches.Count - 1 To 0 Step -1
