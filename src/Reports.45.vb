@@ -196,7 +196,7 @@ Partial Public Class Reports
 
             'filter on dwg sub status is selected
             If Trim(psDwgSubStatus) <> "" Then
-                lsSql = lsSql & " And PS.DwgSubStatus IN (" & psDwgSubStatus & ")"
+                lsSql = lsSql & " And PROP.ProposalID IN (Select ProposalID From BP_Proposal_Status PS Where PS.DwgSubStatus IN (" & psDwgSubStatus & "))"
             End If
 
             'Add Case Type Filter

@@ -31,7 +31,7 @@ Partial Public Class Reports
                 If miMsgSubTypId = 0 Then
                     lsSQL &= clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "DocReceiveDate", " AND ", " BETWEEN ")
                 Else
-                    lsSQL &= clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "PROP.InwardDate", " AND ", " BETWEEN ")
+                    lsSQL &= clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "InwardDate", " AND ", " BETWEEN ")
                 End If
 
             ElseIf penDateTypeFilterOn = Reports.DateType.ApprovalDate Then
@@ -121,11 +121,11 @@ Partial Public Class Reports
             End If
 
             If miDurationFrom <> -1 Then
-                lsSQL &= " And (DBO.CountTotalDays(B.ProposalID,A.DocReceiveDate,B.ProposalStatus,A.DwgSubStatus,B.ApprovalDate) >= " & miDurationFrom
+                lsSQL &= " And DBO.CountTotalDays(PS.ProposalID,PS.DocReceiveDate,ProposalStatus,PS.DwgSubStatus,ApprovalDate) >= " & miDurationFrom
             End If
 
             If miDurationTo <> -1 Then
-                lsSQL &= " And (DBO.CountTotalDays(B.ProposalID,A.DocReceiveDate,B.ProposalStatus,A.DwgSubStatus,B.ApprovalDate) <= " & miDurationTo
+                lsSQL &= " And DBO.CountTotalDays(PS.ProposalID,PS.DocReceiveDate,ProposalStatus,PS.DwgSubStatus,ApprovalDate) <= " & miDurationTo
             End If
 
             If Trim(psCaseType) <> "" Then

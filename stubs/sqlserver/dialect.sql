@@ -14,6 +14,10 @@ CREATE FUNCTION public.len(text) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELE
 -- '+' joins text as in T-SQL.
 CREATE OPERATOR public.+ (LEFTARG = text, RIGHTARG = text, FUNCTION = textcat);
 
+-- text = number: T-SQL converts the text to the number.
+CREATE FUNCTION public.tsql_texteqint(text, integer) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1::integer = $2';
+CREATE OPERATOR public.= (LEFTARG = text, RIGHTARG = integer, FUNCTION = tsql_texteqint);
+
 CREATE FUNCTION public.tsql_unit(text) RETURNS text LANGUAGE sql IMMUTABLE AS $$
   SELECT CASE lower($1)
     WHEN 'yy' THEN 'year' WHEN 'yyyy' THEN 'year' WHEN 'qq' THEN 'quarter' WHEN 'q' THEN 'quarter'
