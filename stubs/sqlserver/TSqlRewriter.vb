@@ -64,7 +64,7 @@ Namespace RALNETEC.DataAccess
             Return t
         End Function
 
-        ' CONVERT(type, x) becomes CAST(x AS type); with a style, dbo.tsql_convert does the formatting.
+        ' CONVERT(type, x) becomes CAST(x AS type); with a style, tsql_convert does the formatting.
         Private Shared Function RewriteConvert(ByVal s As String) As String
             Dim loMatches As MatchCollection = Regex.Matches(s, "\bconvert\s*\(", Opts)
             For liIndex As Integer = loMatches.Count - 1 To 0 Step -1
@@ -74,7 +74,7 @@ Namespace RALNETEC.DataAccess
                 Dim lsType As String = PgType(loArgs(0))
                 Dim lsNew As String
                 If loArgs.Count > 2 Then
-                    lsNew = "CAST(dbo.tsql_convert('" & lsType & "', (" & loArgs(1) & ")," & loArgs(2) & ") AS " & lsType & ")"
+                    lsNew = "CAST(tsql_convert('" & lsType & "', (" & loArgs(1) & ")," & loArgs(2) & ") AS " & lsType & ")"
                 Else
                     lsNew = "CAST((" & loArgs(1) & ") AS " & lsType & ")"
                 End If
