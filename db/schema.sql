@@ -321,6 +321,7 @@ CREATE TABLE dbo.vw_proposalduration (
 , casetype integer
 );
 
+-- A pivot by budget head: one column a head, named by its id (the callers pick them, e.g. [4], the premium).
 CREATE TABLE dbo.vw_pivotpremiumrevenuereport (
   proposalid integer
 , bcpno varchar(50)
