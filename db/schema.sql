@@ -274,6 +274,7 @@ CREATE TABLE dbo.b_colony_plots (
   proposalid integer
 , plotarea numeric
 , plotname varchar(100)
+, iscornerplot integer
 );
 
 CREATE TABLE dbo.b_project_annexurea1 (
@@ -491,6 +492,7 @@ CREATE TABLE dbo.bp_sanctiondetails (
 , ccno varchar(50)
 , ccdate timestamp
 , lastsignedon timestamp
+, cc_pemit_flag integer
 );
 
 CREATE TABLE dbo.message_flowgroupduration (
@@ -512,6 +514,20 @@ CREATE TABLE dbo.templocation (
 , wardid integer
 , zonename varchar(100)
 , wardname varchar(100)
+);
+
+CREATE TABLE dbo.tdr_transactionsummary (
+  proposalid integer
+, drcno varchar(50)
+, trno varchar(50)
+, trarea numeric
+, firmid integer
+, drctype integer
+, applicationtype integer
+, isbaseline integer
+, trstatus integer
+, trtype integer
+, trdate timestamp
 );
 
 CREATE TABLE dbo.bp_colony_plots (
@@ -683,6 +699,169 @@ CREATE TABLE dbo.vw_efficiency (
 , approveddate timestamp
 , proposalinwarddate timestamp
 , sanctiondate timestamp
+);
+
+CREATE TABLE dbo.vw_areawisesummary (
+  zonename varchar(100)
+, zoneid integer
+, areaname varchar(100)
+, areacode integer
+, totalinward integer
+, inprocess integer
+, planapprove integer
+, approved integer
+, rejected integer
+, docrejected integer
+, docreceivedate timestamp
+, casetype integer
+);
+
+CREATE TABLE dbo.vw_areawisesummarypcc (
+  zonename varchar(100)
+, zoneid integer
+, areaname varchar(100)
+, areacode integer
+, totalinward integer
+, inprocess integer
+, planapprove integer
+, approved integer
+, rejected integer
+, docreceivedate timestamp
+, casetype integer
+);
+
+CREATE TABLE dbo.vw_areawisesummaryocc (
+  zonename varchar(100)
+, zoneid integer
+, areaname varchar(100)
+, areacode integer
+, totalinward integer
+, inprocess integer
+, planapprove integer
+, approved integer
+, rejected integer
+, docreceivedate timestamp
+, casetype integer
+);
+
+CREATE TABLE dbo.vw_officerdcrcellpendency (
+  locationname varchar(100)
+, locationid integer
+, areacode integer
+, plotpending integer
+, plotreject integer
+, plotverify integer
+, scrutinypending integer
+, faildinrules integer
+, scrutinycannotdone integer
+, se integer
+, bc integer
+, bo integer
+, totalrejected integer
+, totalapproved integer
+, consultant integer
+, inwarddate timestamp
+);
+
+CREATE TABLE dbo.vwoverdueproposal (
+  areacode integer
+, locationname varchar(100)
+, locationshortname varchar(20)
+, hrs integer
+, days1 integer
+, days2 integer
+, docreceivedate timestamp
+);
+
+CREATE TABLE dbo.vw_architectproposalsummary (
+  architectid integer
+, architectname varchar(200)
+, totalinward integer
+, inprocess integer
+, planapprove integer
+, approved integer
+, rejected integer
+, docrejected integer
+, docreceivedate timestamp
+, zoneid integer
+, areacode integer
+, casetype integer
+);
+
+CREATE TABLE dbo.vw_proposalduration (
+  zoneid integer
+, zonename varchar(100)
+, totalinward integer
+, in7days integer
+, in15days integer
+, in21days integer
+, in30days integer
+, in60days integer
+, in61days integer
+, docreceivedate timestamp
+, inwarddate timestamp
+, approvaldate timestamp
+, architectid integer
+, areacode integer
+, proposalstatus integer
+, dwgsubstatus integer
+, casetype integer
+);
+
+-- A pivot by budget head: one column a head, named by its id (the callers pick them, e.g. [4], the premium).
+CREATE TABLE dbo.vw_pivotpremiumrevenuereport (
+  proposalid integer
+, bcpno varchar(50)
+, challandate timestamp
+, challanno varchar(50)
+, inwarddate timestamp
+, paymentdate timestamp
+, receiptno varchar(50)
+, challantype integer
+, architecttypename varchar(200)
+, ownerfname varchar(100)
+, applicantname varchar(200)
+, challanstatus integer
+, areacode integer
+, "4" numeric
+);
+
+CREATE TABLE dbo.vw_monthlypending (
+  monthyear varchar(20)
+, years integer
+, months integer
+, totalinward integer
+, days15 integer
+, days21 integer
+, days30 integer
+, days45 integer
+, days60 integer
+, days61 integer
+, docreceivedate timestamp
+);
+
+CREATE TABLE dbo.vw_officerwisependency (
+  designid integer
+, name varchar(200)
+, postid integer
+, totalinward integer
+, below30days integer
+, above30days integer
+, areacode integer
+, docreceivedate timestamp
+);
+
+CREATE TABLE dbo.vw_casewiseofficerpendency (
+  designid integer
+, name varchar(200)
+, postid integer
+, casetype varchar(50)
+, casetypeid integer
+, dcrcellofficername varchar(200)
+, totalinward integer
+, below30days integer
+, above30days integer
+, docreceivedate timestamp
 );
 
 CREATE TABLE dbo.vw_zonewisebudgetamt (
@@ -1013,6 +1192,16 @@ CREATE TABLE dbo.vw_pendingproposals (
 , ce integer
 , co integer
 , comm integer
+, division varchar(100)
+, ward varchar(100)
+, inwardclerk integer
+, munisurveyor integer
+, atp integer
+, adtp integer
+, dmc integer
+, proposaltype varchar(50)
+, casetype integer
+, plotarea numeric
 );
 
 CREATE TABLE dbo.viewinwardcaseimc (
@@ -1078,6 +1267,70 @@ CREATE TABLE dbo.vw_senioritylist (
 , approvaldate timestamp
 , sentdate timestamp
 , remarks varchar(500)
+, fileno varchar(50)
+, docreceivedate timestamp
+, currentlocation varchar(100)
+);
+
+CREATE TABLE dbo.vw_consolewisedetail (
+  consolename varchar(200)
+, postid integer
+, designid integer
+, totalinward integer
+, hardcopynotreceived integer
+, inprocess integer
+, rejected integer
+, approved integer
+, finalapproved integer
+, msgcreatedt timestamp
+);
+
+CREATE TABLE dbo.vw_tdrsummary (
+  locationname varchar(100)
+, locationshortname varchar(20)
+, trarea numeric
+, sector1 numeric
+, sector2 numeric
+, sector2c numeric
+, sector2p numeric
+, sector3 numeric
+, sector4 numeric
+, sector5 numeric
+, sector6 numeric
+, sector7 numeric
+, sector8 numeric
+, sector9 numeric
+, sector10 numeric
+, sector11 numeric
+);
+
+CREATE TABLE dbo.vw_monthlyrevenuezonewise (
+  monthyear varchar(20)
+, monthyearint integer
+, east numeric
+, west numeric
+, north numeric
+, south numeric
+, central numeric
+, proposaltype varchar(50)
+, casetype varchar(50)
+, wardid integer
+, verificationdate timestamp
+, sector integer
+, ownerpeth varchar(100)
+);
+
+CREATE TABLE dbo.vw_reservationallotment (
+  locationname varchar(100)
+, locationshortname varchar(20)
+, resno varchar(50)
+, reservation_area numeric
+, tdrarea numeric
+, maarea numeric
+, crz_details varchar(200)
+, development_status varchar(200)
+, locationid integer
+, reservation_type integer
 );
 
 CREATE TABLE dbo.vw_completingfilesreport (
@@ -1955,6 +2208,36 @@ CREATE TABLE dbo.vw_summeryreport (
 , areacode integer
 , totalfaild integer
 , totaldocreceive integer
+, totalrejected integer
+, iscornerplot integer
+, startdate timestamp
+);
+
+CREATE TABLE dbo.vw_dcrcellsummeryreport (
+  totalinward integer
+, totconversionpending integer
+, totsecrutinypending integer
+, totpassinrule integer
+, totprintingpending integer
+, totfailedinrules integer
+, totsecrutinycannotdone integer
+, totscrutinydone integer
+, totprintingdone integer
+, iscornerplot integer
+, startdate timestamp
+);
+
+CREATE TABLE dbo.vw_officerpendingproposals (
+  locationname varchar(100)
+, createdofficeid integer
+, inwardclerk integer
+, de integer
+, je integer
+, ae integer
+, ce integer
+, comm integer
+, iscornerplot integer
+, startdate timestamp
 );
 
 CREATE TABLE dbo.vw_filesummeryreport (
@@ -2154,6 +2437,69 @@ CREATE FUNCTION dbo.getpropertyaddress(integer) RETURNS varchar LANGUAGE sql STA
                    WHERE p.proposalid = $1 LIMIT 1),
                   (SELECT string_agg(plotno, ', ' ORDER BY plotid) FROM dbo.b_sanctionplots WHERE proposalid = $1)) $$;
 
+-- getFSI: the total FSI of a proposal.
+CREATE FUNCTION dbo.getfsi(integer) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT totalfsi FROM dbo.bppmc_templateproposals WHERE proposalid = $1 LIMIT 1 $$;
+
+-- getBuildingFSI: the FSI of the building uses of all buildings on a proposal's sanctioned plots.
+CREATE FUNCTION dbo.getbuildingfsi(integer) RETURNS numeric LANGUAGE sql STABLE AS $$
+  SELECT coalesce(sum(u.fsi), 0) FROM dbo.b_sanctionplots p
+  JOIN dbo.b_sanctionbuildings b ON b.plotid = p.plotid
+  JOIN dbo.b_sanctionbuildinguse u ON u.buildingid = b.buildingid
+  WHERE p.proposalid = $1 $$;
+
+-- GetDCRCellOfficerName: the latest DCR cell officer (designation 8, the one the pendency lists keep apart)
+-- that the proposal's file went to.
+CREATE FUNCTION dbo.getdcrcellofficername(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
+  SELECT replace(p.name, '$', ' ') FROM dbo.bppmc_templateproposals b
+  JOIN dbo.message_flow_target t ON t.msgid = b.docid
+  JOIN dbo.person p ON p.personid = t.targetid
+  WHERE b.proposalid = $1 AND p.designid = 8 ORDER BY t.flowid DESC LIMIT 1 $$;
+
+-- GetCurrentDEName: the DE of the latest proposal received in the area.
+CREATE FUNCTION dbo.getcurrentdename(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
+  SELECT dename FROM dbo.bppmc_templateproposals WHERE areacode = $1 AND dename IS NOT NULL
+  ORDER BY inwarddate DESC LIMIT 1 $$;
+
+-- CountTotalDays(proposal, received, status, drawing sub-status, approved): the days a proposal took, from
+-- its receipt to its approval or rejection (status 3 or 2), or to today while it is in process.
+CREATE FUNCTION dbo.counttotaldays(integer, timestamp, integer, integer, timestamp) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT CASE WHEN $3 IN (2, 3) AND $5 IS NOT NULL THEN $5::date - $2::date ELSE getdate()::date - $2::date END $$;
+
+-- CountTotalWorkingDays(message, designation, received): the working days the file spent with officers of
+-- the designation, each flow step lasting until the next step is sent (the last until today), from receipt.
+CREATE FUNCTION dbo.counttotalworkingdays(integer, integer, timestamp) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT count(*)::int
+  FROM (SELECT t.sentdate, p.designid, coalesce(lead(t.sentdate) OVER (ORDER BY t.flowid), getdate()) till
+        FROM dbo.message_flow_target t LEFT JOIN dbo.person p ON p.personid = t.targetid WHERE t.msgid = $1) s
+  CROSS JOIN generate_series(greatest(s.sentdate, $3)::date, s.till::date - 1, interval '1 day') d
+  WHERE s.designid = $2 AND NOT EXISTS (SELECT 1 FROM dbo.record$holiday h WHERE h.holidaydate::date = d::date) $$;
+
+-- GetPendingFiles(message, received): the working days from the file's receipt to today.
+CREATE FUNCTION dbo.getpendingfiles(integer, timestamp) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT count(*)::int FROM generate_series($2::date, getdate()::date - 1, interval '1 day') d
+  WHERE NOT EXISTS (SELECT 1 FROM dbo.record$holiday h WHERE h.holidaydate::date = d::date) $$;
+
+-- getDeveloperName(proposal, DRC): the firm that received the DRC of a transfer (a transaction of the same
+-- DRC of another type than the transfer).
+CREATE FUNCTION dbo.getdevelopername(integer, varchar) RETURNS varchar LANGUAGE sql STABLE AS $$
+  SELECT f.firmname FROM dbo.tdr_transactionsummary t JOIN dbo.b_firmdetails f ON f.firmid = t.firmid
+  WHERE t.proposalid = $1 AND t.drcno = $2 AND t.trtype <> 1 ORDER BY t.trdate DESC LIMIT 1 $$;
+
+-- APBASSummaryProcedure(location, from, to): the proposals of a location (the ward itself or the wards under
+-- it) received in the range, in total and by status.
+CREATE FUNCTION dbo.apbassummaryprocedure(integer, timestamp, timestamp)
+  RETURNS TABLE(locationid integer, locationname varchar, totalinward integer, inprocess integer, rejected integer, approved integer)
+  LANGUAGE sql STABLE AS $$
+  SELECT l.locationid, l.locationname, count(p.proposalid)::int,
+         (count(*) FILTER (WHERE p.proposalstatus = 1))::int, (count(*) FILTER (WHERE p.proposalstatus = 2))::int,
+         (count(*) FILTER (WHERE p.proposalstatus = 3))::int
+  FROM dbo.record$location l
+  LEFT JOIN dbo.bppmc_templateproposals p ON p.inwarddate BETWEEN $2 AND $3 AND p.areacode IN (
+    SELECT w.locationid FROM dbo.record$location w LEFT JOIN dbo.record$location w1 ON w1.locationid = w.parentlocationid
+    WHERE $1 IN (w.locationid, w.parentlocationid, w1.parentlocationid))
+  WHERE l.locationid = $1 GROUP BY l.locationid, l.locationname $$;
+
 CREATE FUNCTION dbo.getchallantype(integer) RETURNS integer LANGUAGE sql STABLE AS $$
   SELECT challantype FROM dbo.b_proposalchallans WHERE challanid = $1 LIMIT 1 $$;
 
@@ -2268,10 +2614,12 @@ LANGUAGE sql STABLE AS $$
   WHERE rl.locationtype = $2 AND rl.locationid = ANY (string_to_array($3, ',')::int[])
   GROUP BY rl.locationid, rl.locationname ORDER BY rl.locationid $$;
 
--- GetCaseType: the case type of the proposal, of a project (B_ tables) or of a template proposal.
+-- GetCaseType: the case type of the proposal (of a project, B_ tables, or of a template proposal), its codes 1 and 2
+-- named as Reports.26.vb names them.
 CREATE FUNCTION dbo.getcasetype(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
-  SELECT coalesce((SELECT casetype::varchar FROM dbo.b_projectdetails WHERE proposalid = $1 LIMIT 1),
-                  (SELECT casetype FROM dbo.bppmc_templateproposals WHERE proposalid = $1 LIMIT 1)) $$;
+  SELECT CASE c WHEN '1' THEN 'New' WHEN '2' THEN 'Revised' ELSE c END
+  FROM (SELECT coalesce((SELECT casetype::varchar FROM dbo.b_projectdetails WHERE proposalid = $1 LIMIT 1),
+                        (SELECT casetype FROM dbo.bppmc_templateproposals WHERE proposalid = $1 LIMIT 1)) c) x $$;
 
 CREATE FUNCTION dbo.getproposaltype(integer) RETURNS text LANGUAGE sql STABLE AS $$
   SELECT proposaltype FROM dbo.bppmc_templateproposals WHERE proposalid = $1 LIMIT 1 $$;

@@ -320,7 +320,7 @@ Public Class Reports34To40Tests
         Assert.Equal("CC1", loRows(0)("CCNO"))
         Assert.Equal("05/03/2024", loRows(0)("CCDate"))
         Assert.Equal("10/01/2024", loRows(0)("InwardDate"))
-        Assert.Equal("1", loRows(0)("CaseType"))
+        Assert.Equal("New", loRows(0)("CaseType"))
         Assert.Equal("2", loRows(0)("ProposedProject"))
         Assert.Equal("PL1", loRows(0)("PropertyAddress"))
 
