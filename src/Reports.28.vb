@@ -99,8 +99,8 @@ Partial Public Class Reports
                 lsTrimmedQuote = Replace(msQueryString, ",", "+")
             End If
             If menBudgetHeadType = BudgetHeadType.WithChild Then
-                LsWhereSearchClause = "Select BCPNO,Challandate,ChallanNo ,TotalChallanAmount, InwardDate, ChallanStatus,PaymentDate,ReceiptNo ,OwnerName,ChallanType, "
-                LsWhereSearchClause = LsWhereSearchClause & msQueryString
+                LsWhereSearchClause = "Select BCPNO,Challandate,ChallanNo ,TotalChallanAmount, InwardDate, ChallanStatus,PaymentDate,ReceiptNo ,OwnerName,ChallanType"
+                LsWhereSearchClause = LsWhereSearchClause & ("," & msQueryString).TrimEnd(","c)
                 LsWhereSearchClause = LsWhereSearchClause & " From vw_PivotRevenueReport Where 1 = 1"
                 If Trim(lsTrimmedQuote) <> "" Then
                     LsWhereSearchClause = LsWhereSearchClause & " And (" & lsTrimmedQuote & ") > 0 "
@@ -138,8 +138,8 @@ Partial Public Class Reports
                     End If
                 End If
             Else
-                LsWhereSearchClause = "Select BCPNO,Challandate,ChallanNo ,TotalChallanAmount, InwardDate, ChallanStatus, PaymentDate,ReceiptNo ,OwnerName,ChallanType, "
-                LsWhereSearchClause = LsWhereSearchClause & msQueryString
+                LsWhereSearchClause = "Select BCPNO,Challandate,ChallanNo ,TotalChallanAmount, InwardDate, ChallanStatus, PaymentDate,ReceiptNo ,OwnerName,ChallanType"
+                LsWhereSearchClause = LsWhereSearchClause & ("," & msQueryString).TrimEnd(","c)
                 LsWhereSearchClause = LsWhereSearchClause & " From vw_PivotRevenueReportWithParent Where 1 = 1 "
                 If Trim(lsTrimmedQuote) <> "" Then
                     LsWhereSearchClause = LsWhereSearchClause & " And (" & lsTrimmedQuote & ") > 0 "

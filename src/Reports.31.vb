@@ -8,7 +8,7 @@ Partial Public Class Reports
         Try
             sSQL = "SELECT Msg.MsgId,MT.TARGETPOSTID,Replace(P.Name,'$',' ') as Name ,convert(datetime, IsNull(PahLName,'01/01/1900')) as ReceivedDate,CASE Prop.BCPNo WHEN '' THEN Prop.TEMPNO ELSE Prop.BCPNO END AS BCPNO,Prop.ApplicantName as ApplicantName,Prop.CaseType as CaseType,Prop.ProposalType as ProposalType , DBO.getBldUse(Prop.ProposalId) as BuildingUse,Prop.ProposedProject as ProposedProject,CASE when Isnull(PRV.GrossPlotAreaMini,0) > 0 then Isnull(PRV.GrossPlotAreaMini,0) else A1.PlotActualArea end AS PlotArea,CASE when Isnull(Sac.TotalResi_NonResi,0) > 0 then Isnull(Sac.TotalResi_NonResi,0) else A1.HowManyTrees end AS BuiltupArea,CASE when Isnull(DBO.getNoOfFloors(PROP.ProposalID),0) > '0' then Isnull(DBO.getNoOfFloors(PROP.ProposalID),0) else PROP.CaseDept + '+' + PROP.PahMName end AS NoOfFloors,MF.InwardDate as InwardDate,MF.OutwardDate," & _
             "DBO.GetComplianceDate(MF.MsgId,MF.FlowId, MT.TargetPostId,MF.OutwardDate) as ComplianceDate, DBO.GetReturnedDate(Msg.MsgId,MF.FlowID) as ReturnedDate, DBO.GetFilePosition(MF.MsgId,MF.FlowId, MT.TargetPostId,MF.OutwardDate) AS PresentPosition,CASE convert(datetime, MF.OutwardDate) " & _
-            " WHEN '01/01/1900' THEN '-' ELSE MF.OutwardDate  END AS DisposalDate,CASE MF.OutwardDate WHEN '1/1/1900 12:00:00 PM' THEN '-'  ELSE (DATEDIFF(D,MF.InwardDate,MF.OutwardDate)) END as DisposeDays,CASE MF.OutwardDate WHEN '1/1/1900 12:00:00 PM' THEN DATEDIFF(D,convert(datetime, Prop.PahLName),GETDATE()) - dbo.getHoliday(convert(datetime, Prop.PahLName),GETDATE())  ELSE '-' END as PendingDays FROM Message Msg" & _
+            " WHEN '01/01/1900' THEN NULL ELSE MF.OutwardDate  END AS DisposalDate,CASE MF.OutwardDate WHEN '1/1/1900 12:00:00 PM' THEN NULL  ELSE (DATEDIFF(D,MF.InwardDate,MF.OutwardDate)) END as DisposeDays,CASE MF.OutwardDate WHEN '1/1/1900 12:00:00 PM' THEN DATEDIFF(D,convert(datetime, Prop.PahLName),GETDATE()) - dbo.getHoliday(convert(datetime, Prop.PahLName),GETDATE())  ELSE NULL END as PendingDays FROM Message Msg" & _
             " INNER JOIN Message$Document MsgDocument ON Msg.MsgId = MsgDocument.DocId LEFT OUTER JOIN" & _
             " Message_Flow MF ON Msg.MsgID = MF.MsgID INNER JOIN" & _
             " BPPMC_TemplateProposals PROP ON Msg.MsgID = PROP.DocId Inner Join BP_Proposal_AnnexureA1 A1 On A1.ProposalID=PROP.ProposalID Inner Join BP_Proposal_AnnexureA2 A2 On A2.ProposalID=PROP.ProposalID LEFT OUTER JOIN Message_Flow_Target MT" & _
@@ -49,10 +49,10 @@ Partial Public Class Reports
             End If
             If Not Trim(msDisposeDays) = "" Then
                 sSQL += " And " & "CASE MF.OutwardDate WHEN '1/1/1900 12:00:00 PM'   " & _
-                               "THEN '-'  ELSE (DATEDIFF(D,convert(datetime, Prop.PahLName),MF.OutwardDate)) END " & msDisposeDays
+                               "THEN NULL  ELSE (DATEDIFF(D,convert(datetime, Prop.PahLName),MF.OutwardDate)) END " & msDisposeDays
             End If
             If Not Trim(msPendingDays) = "" Then
-                sSQL += " And " & "CASE MF.OutwardDate WHEN '1/1/1900 12:00:00 PM'   THEN DATEDIFF(D,convert(datetime, Prop.PahLName),GETDATE()) - dbo.getHoliday(convert(datetime, Prop.PahLName),GETDATE())  ELSE '-' END " & msPendingDays
+                sSQL += " And " & "CASE MF.OutwardDate WHEN '1/1/1900 12:00:00 PM'   THEN DATEDIFF(D,convert(datetime, Prop.PahLName),GETDATE()) - dbo.getHoliday(convert(datetime, Prop.PahLName),GETDATE())  ELSE NULL END " & msPendingDays
             End If
             If Not (msNoOfObjections = "") Then
                 sSQL += " And DBO.GetShowcouseObjectionCount(MF.MsgId,3) " & msNoOfObjections
@@ -80,7 +80,7 @@ Partial Public Class Reports
         Dim sSQL As String
         Try
             sSQL = "SELECT  AreaCode, Mouza, CaseType as CaseType  FROM vw_GenRptMouzaWise Where 1=1"
-            sSQL &= clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "PROP.InwardDate", " AND ", " BETWEEN ")
+            sSQL &= clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "InwardDate", " AND ", " BETWEEN ")
             sSQL += " GROUP BY AreaCode, Mouza,CaseType "
             sSQL += " order by Mouza,CaseType  ASC "
             dsData = clsDataAccessFunctions.GetData(sSQL.ToString, "", Nothing, "TCDataSource")

@@ -1,5 +1,5 @@
 ' Part of the SQL Server stand-in: rewrites, before a statement runs on PostgreSQL, the T-SQL that no
-' PostgreSQL definition can bridge (TOP n, CONVERT, unit words, [names], EXEC, alias = expr).
+' PostgreSQL definition can bridge (TOP n, CONVERT, unit words, [names], EXEC, alias = expr, CHAR(n)).
 ' What a definition can do is in the .sql files beside this one.
 Imports System.Text.RegularExpressions
 
@@ -20,6 +20,8 @@ Namespace RALNETEC.DataAccess
             s = Regex.Replace(s, "^\s*EXEC(?:UTE)?\s+([\w.]+)\s*(.*?)\s*;?\s*$", "SELECT * FROM $1($2)", Opts)
             s = Regex.Replace(s, "\b(datediff|dateadd|datepart|datename)\s*\(\s*([a-z]+)\s*,", "$1('$2',", Opts)
             s = RewriteConvert(s)
+            ' CHAR(n), the character of code n, is a type name to PostgreSQL: chr(n) (types stay, as in CAST(x AS char(n))).
+            s = Regex.Replace(s, "(?<!\bas\s+)\bchar\s*\(\s*(\d+)\s*\)", "chr($1)", Opts)
             s = RewriteTop(s)
             s = RewriteAliasAssignments(s)
             Return Regex.Replace(s, ChrW(1) & "(\d+)" & ChrW(2), Function(m) loLiterals(CInt(m.Groups(1).Value)))
@@ -64,7 +66,7 @@ Namespace RALNETEC.DataAccess
             Return t
         End Function
 
-        ' CONVERT(type, x) becomes CAST(x AS type); with a style, dbo.tsql_convert does the formatting.
+        ' CONVERT(type, x) becomes CAST(x AS type); with a style, tsql_convert does the formatting.
         Private Shared Function RewriteConvert(ByVal s As String) As String
             Dim loMatches As MatchCollection = Regex.Matches(s, "\bconvert\s*\(", Opts)
             For liIndex As Integer = loMatches.Count - 1 To 0 Step -1
@@ -74,7 +76,7 @@ Namespace RALNETEC.DataAccess
                 Dim lsType As String = PgType(loArgs(0))
                 Dim lsNew As String
                 If loArgs.Count > 2 Then
-                    lsNew = "CAST(dbo.tsql_convert('" & lsType & "', (" & loArgs(1) & ")," & loArgs(2) & ") AS " & lsType & ")"
+                    lsNew = "CAST(tsql_convert('" & lsType & "', (" & loArgs(1) & ")," & loArgs(2) & ") AS " & lsType & ")"
                 Else
                     lsNew = "CAST((" & loArgs(1) & ") AS " & lsType & ")"
                 End If

@@ -73,3 +73,20 @@ BEGIN
   END IF;
   RETURN $2::text;
 END $$;
+
+-- ISNULL(a, 0) where a is no number: T-SQL turns the 0 into a's type (a varchar gives '0').
+CREATE FUNCTION public.isnull(anyelement, integer) RETURNS anyelement LANGUAGE plpgsql IMMUTABLE AS $$
+BEGIN
+  IF $1 IS NOT NULL THEN RETURN $1; END IF;
+  EXECUTE format('SELECT %L::%s', $2, pg_typeof($1)) INTO $0;
+  RETURN $0;
+END $$;
+
+-- Text to datetime as T-SQL converts it: an empty string is 1900-01-01.
+CREATE FUNCTION public.tsql_datetime(text) RETURNS timestamp LANGUAGE sql STABLE AS $$
+  SELECT CASE WHEN btrim($1) = '' THEN '1900-01-01'::timestamp ELSE timestamp_in(textout($1), 0, -1) END $$;
+CREATE CAST (text AS timestamp) WITH FUNCTION public.tsql_datetime(text);
+CREATE CAST (varchar AS timestamp) WITH FUNCTION public.tsql_datetime(text);
+
+-- DATEDIFF with a string for its end date: T-SQL converts the string to datetime.
+CREATE FUNCTION public.datediff(text, timestamp, text) RETURNS integer LANGUAGE sql STABLE AS 'SELECT datediff($1, $2, $3::timestamp)';
