@@ -58,12 +58,17 @@ Public Class Reports28To33Tests
     End Sub
 
     <Fact>
-    Public Sub ScrutinyRevenue_DetailAndTotalsOfABudgetHead()
+    Public Sub GetDetailScrutinyRevenue_ListsTheHeadLinesOfPaidChallans()
         Seed()
         Dim loRows = Db.Rows(moReports.GetDetailScrutinyRevenue(2, 1, #1/1/2024#, #1/31/2024#))
         Assert.Equal("B1", loRows.Single()("BCPNO"))
         Assert.Equal(200D, CDec(loRows(0)("Amount")))
         Assert.Equal("Mouza M1", loRows(0)("LocationName"))
+    End Sub
+
+    <Fact>
+    Public Sub GetScrutinyRevenue_TotalsAllStatuses()
+        Seed()
         Dim loTotal = Db.Rows(moReports.GetScrutinyRevenue(2, -1, #1/1/2024#, #2/29/2024#)).Single()
         Assert.Equal(2, CInt(loTotal("TotalInward")))
         Assert.Equal(500D, CDec(loTotal("Amount")))
@@ -80,8 +85,15 @@ Public Class Reports28To33Tests
         Assert.Equal(500D, CDec(loRow("TotAmount")))
         Assert.Equal("01/12/2024", loRow("ReceivedDate"))
         Assert.Equal("R11", loRow("ReceiptNo"))
-        ' Status and head type filters: no unpaid challan of type D.
-        Assert.Empty(Db.Rows(moReports.GetDailyCollection("0", #1/1/2024#, #12/31/2024#, "D")))
+    End Sub
+
+    <Fact>
+    Public Sub GetDailyCollection_KeepsTheWholeNumbersOfTheStatusList()
+        Seed()
+        Assert.Equal({"B1"}, Col(moReports.GetDailyCollection("x, 1", #1/1/2024#, #12/31/2024#), "FileNo"))
+        Assert.Empty(Db.Rows(moReports.GetDailyCollection("0 ,y", #1/1/2024#, #12/31/2024#)))
+        ' With a status, the head type filters too: no challan head of type D is booked on a parent of type D.
+        Assert.Empty(Db.Rows(moReports.GetDailyCollection("0,1", #1/1/2024#, #12/31/2024#, "D")))
     End Sub
 
     <Fact>
@@ -148,17 +160,28 @@ Public Class Reports28To33Tests
     End Sub
 
     <Fact>
-    Public Sub AmountsOfAProposal_ByHeadParentAndBudgetId()
+    Public Sub GetAmountByBudgetHead_SumsTheChallansOfAHead()
         Seed()
         Dim loHead = Db.Rows(moReports.GetAmountByBudgetHead(1, "2", "1")).Single()
         Assert.Equal("Scrutiny Fee", loHead("Description"))
         Assert.Equal(500D, CDec(loHead("Amount")))
         Assert.Equal("SBI", loHead("BankCode"))
         Assert.Equal("PO1", loHead("ScrollNo"))
+        Assert.Empty(Db.Rows(moReports.GetAmountByBudgetHead(1, "3")))
+    End Sub
+
+    <Fact>
+    Public Sub GetAmountByParentBudgetHead_SumsPerParentHead()
+        Seed()
         Dim loParent = Db.Rows(moReports.GetAmountByParentBudgetHead(1, "1")).Single()
         Assert.Equal("Fees", loParent("Description"))
         Assert.Equal(500D, CDec(loParent("Amount")))
         Assert.Empty(Db.Rows(moReports.GetAmountByParentBudgetHead(1, "0")))
+    End Sub
+
+    <Fact>
+    Public Sub GetAmountByBudgetId_SumsPerBudgetId()
+        Seed()
         Dim loById = moReports.GetAmountByBudgetId(1, "All", "2,3")
         Assert.Equal({"200", "300"}, Db.Rows(loById).OrderBy(Function(r) CInt(r("BudgetId"))).Select(Function(r) CDec(r("Amount")).ToString()).ToArray())
     End Sub
@@ -204,13 +227,23 @@ Public Class Reports28To33Tests
     End Sub
 
     <Fact>
-    Public Sub MouzaWiseReports_ListAndCount()
+    Public Sub GetProposalMouza_ListsTheMouzasOfThePeriod()
+        SeedMouzaWise()
+        Assert.Equal({"M1"}, Col(moReports.GetProposalMouza(#1/1/2024#, #1/31/2024#), "Mouza"))
+        Assert.Equal({"M1", "M2"}, Col(moReports.GetProposalMouza(#1/1/2024#, #12/31/2024#), "Mouza"))
+    End Sub
+
+    Private Shared Sub SeedMouzaWise()
         Reset("vw_genrptmouzawise")
         Dim lsCols As String = "areacode, mouza, casetype, buildinguse, proposaltype, proposedproject, nooffloors, noofflats, floorcount, totalreceived, totalapproved, totalobjection, totalshowcause, totalrejected, totalpending, proposaldate, inwarddate, architectid, pahlname, division, proposalstatus"
         Rows("vw_genrptmouzawise", lsCols, {3, "M1", "New", "Resi", "R", "Res", "G+2", 4, 3, 1, 0, 1, 0, 0, 1, #1/5/2024#, #1/5/2024#, 501, "01/10/2024", 2, 1},
              {3, "M1", "New", "Resi", "R", "Res", "G+2", 2, 3, 1, 1, 0, 0, 0, 0, #1/7/2024#, #1/7/2024#, 502, "", 2, 3},
              {4, "M2", "Old", "Comm", "C", "Com", "G+1", 1, 2, 1, 0, 0, 0, 1, 0, #6/7/2024#, #6/7/2024#, 502, "", 2, 2})
-        Assert.Equal({"M1"}, Col(moReports.GetProposalMouza(#1/1/2024#, #1/31/2024#), "Mouza"))
+    End Sub
+
+    <Fact>
+    Public Sub GetProposalDeatilsByMouza_CountsPerMouza()
+        SeedMouzaWise()
         Dim loRow = Db.Rows(moReports.GetProposalDeatilsByMouza(#1/1/2024#, #12/31/2024#, msCaseType:="'New'", msNoofFloors:="> 2")).Single()
         Assert.Equal(6, CInt(loRow("Totaldwelling")))
         Assert.Equal(2, CInt(loRow("TotalReceived")))
@@ -305,22 +338,31 @@ Public Class Reports28To33Tests
     End Sub
 
     <Fact>
-    Public Sub ArchitectSummary_HistoryAndFileCount()
-        Reset("vw_architectsummary")
-        Dim lsCols As String = "architectid, architectname, registrationno, pannumber, personclsid, personsubclsid, totalinward, docsubmitted, noofdaysdocsubmitted, docnotsubmitted, noofdaysdocnotsubmitted, totalobjection, totalapproved, totalrejected, areacode, casetype, receiveddate, inwarddate"
-        Rows("vw_architectsummary", lsCols, {501, "Arch$One", "REG1", "PAN1", 1, 6, 1, 1, 4, 0, 0, 1, 1, 0, 3, "New", #1/10/2024#, #1/5/2024#},
-             {501, "Arch$One", "REG1", "PAN1", 1, 6, 1, 1, 8, 1, 10, 0, 0, 0, 3, "New", #1/12/2024#, #1/6/2024#},
-             {502, "Arch$Two", "REG2", "PAN2", 1, 6, 1, 0, 0, 1, 30, 0, 0, 1, 3, "Old", #1/12/2024#, #1/6/2024#},
-             {501, "Arch$One", "REG1", "PAN1", 1, 6, 1, 1, 99, 0, 0, 0, 0, 0, 3, "New", #5/12/2024#, #5/6/2024#})
+    Public Sub GetArchitectHistory_SumsAndAveragesPerArchitect()
+        SeedArchitectSummary()
         Dim loData = moReports.GetArchitectHistory(#1/1/2024#, #1/31/2024#, msCaseType:="'New','Old'")
         Assert.Equal({"Arch One", "Arch Two"}, Col(loData, "ArchitectName"))
         Dim loRow = Db.Rows(loData)(0)
         Assert.Equal(2, CInt(loRow("TOTALINWARD")))
         Assert.Equal(6, CInt(loRow("AvgDaystoDocSubmit")))
         Assert.Equal(50, CInt(loRow("AvgPropApproved")))
+    End Sub
+
+    <Fact>
+    Public Sub GetArchitectFileCount_AveragesTheUndeliveredDocuments()
+        SeedArchitectSummary()
         Dim loCount = Db.Rows(moReports.GetArchitectFileCount(#1/1/2024#, #1/31/2024#, "501")).Single()
         Assert.Equal(2, CInt(loCount("TOTALINWARD")))
         Assert.Equal(10, CInt(loCount("NoofDaysDocNotSubmitted")))
+    End Sub
+
+    Private Shared Sub SeedArchitectSummary()
+        Reset("vw_architectsummary")
+        Dim lsCols As String = "architectid, architectname, registrationno, pannumber, personclsid, personsubclsid, totalinward, docsubmitted, noofdaysdocsubmitted, docnotsubmitted, noofdaysdocnotsubmitted, totalobjection, totalapproved, totalrejected, areacode, casetype, receiveddate, inwarddate"
+        Rows("vw_architectsummary", lsCols, {501, "Arch$One", "REG1", "PAN1", 1, 6, 1, 1, 4, 0, 0, 1, 1, 0, 3, "New", #1/10/2024#, #1/5/2024#},
+             {501, "Arch$One", "REG1", "PAN1", 1, 6, 1, 1, 8, 1, 10, 0, 0, 0, 3, "New", #1/12/2024#, #1/6/2024#},
+             {502, "Arch$Two", "REG2", "PAN2", 1, 6, 1, 0, 0, 1, 30, 0, 0, 1, 3, "Old", #1/12/2024#, #1/6/2024#},
+             {501, "Arch$One", "REG1", "PAN1", 1, 6, 1, 1, 99, 0, 0, 0, 0, 0, 3, "New", #5/12/2024#, #5/6/2024#})
     End Sub
 
     <Fact>
@@ -356,7 +398,14 @@ Public Class Reports28To33Tests
         Assert.Equal(24, CInt(loRows(0)("GrandTotal")))
         Assert.Equal("Approved", loRows(0)("FileStatus"))
         Assert.Equal({"T2"}, Col(moReports.GetFilePendancyDetail(#1/1/1900#, #12/31/2024#, msPendingDays:="< 100", msArchitect:="502"), "FileNo"))
+    End Sub
+
+    <Fact>
+    Public Sub GetOrderBy_NamesTheColumnOfThePostsDesk()
+        Seed()
         Assert.Equal("PCTotalDays DESC", moReports.getOrderBy("62"))
+        Assert.Equal("FITotalDays DESC", moReports.getOrderBy("61"))
+        Assert.Equal("GrandTotal DESC", moReports.getOrderBy("0"))
     End Sub
 
     <Fact>
@@ -385,23 +434,39 @@ Public Class Reports28To33Tests
     End Sub
 
     <Fact>
-    Public Sub GetBudgetHeadWiseFeeCollection_CountsPerHeadAndDateType()
-        Reset("b_proposalchallans", "b_proposalchallanheads", "b_proposalchallanreceipt", "b_mstbudgetheads", "bppmc_templateproposals")
-        Rows("bppmc_templateproposals", "proposalid, inwarddate", {1, #1/2/2024#}, {2, #3/2/2024#})
-        Rows("b_mstbudgetheads", "id, parentid, description, budgethead", {1, 0, "Fees", "BH1"}, {2, 1, "Scrutiny", "BH2"}, {3, 1, "Sanction", "BH3"})
-        Rows("b_proposalchallans", "challanid, proposalid, challantype, paymentstatus, challandate, approveddate, sanctiondate", {1, 1, 1, 1, #1/3/2024#, #1/4/2024#, #1/5/2024#}, {2, 2, 1, 1, #3/3/2024#, #3/4/2024#, #3/5/2024#}, {3, 1, 2, 0, #1/3/2024#, Nothing, Nothing})
-        Rows("b_proposalchallanheads", "challanid, budgetid, amountbyauthority", {1, 2, 100D}, {1, 3, 50D}, {2, 2, 70D}, {3, 2, 5D})
-        Rows("b_proposalchallanreceipt", "challanid, paymentdate", {1, #1/6/2024#}, {2, #3/6/2024#})
+    Public Sub GetBudgetHeadWiseFeeCollection_CountsPerHead()
+        SeedBudgetHeads()
         Dim loData = moReports.GetBudgetHeadWiseFeeCollection(#1/1/2024#, #1/31/2024#, "2,3", Reports.ChallanPaymentStatus.PAID)
         Assert.Equal({"Sanction", "Scrutiny"}, Col(loData, "Description"))
         Assert.Equal(100D, CDec(Db.Rows(loData)(1)("TotAmount")))
         Dim loParent = Db.Rows(moReports.GetBudgetHeadWiseFeeCollection(#1/1/2024#, #12/31/2024#, "1", msFilterOn:=Reports.DateType.ChallanDate, menBudgetHeadType:=Reports.BudgetHeadType.WithoutChild, psChallanType:="1")).Single()
         Assert.Equal(3, CInt(loParent("NoOfRec")))
         Assert.Equal(220D, CDec(loParent("TotAmount")))
-        ' The other date types.
+    End Sub
+
+    Private Shared Sub SeedBudgetHeads()
+        Reset("b_proposalchallans", "b_proposalchallanheads", "b_proposalchallanreceipt", "b_mstbudgetheads", "bppmc_templateproposals")
+        Rows("bppmc_templateproposals", "proposalid, inwarddate", {1, #1/2/2024#}, {2, #3/2/2024#})
+        Rows("b_mstbudgetheads", "id, parentid, description, budgethead", {1, 0, "Fees", "BH1"}, {2, 1, "Scrutiny", "BH2"}, {3, 1, "Sanction", "BH3"})
+        Rows("b_proposalchallans", "challanid, proposalid, challantype, paymentstatus, challandate, approveddate, sanctiondate", {1, 1, 1, 1, #1/3/2024#, #1/4/2024#, #1/5/2024#}, {2, 2, 1, 1, #3/3/2024#, #3/4/2024#, #3/5/2024#}, {3, 1, 2, 0, #1/3/2024#, Nothing, Nothing})
+        Rows("b_proposalchallanheads", "challanid, budgetid, amountbyauthority", {1, 2, 100D}, {1, 3, 50D}, {2, 2, 70D}, {3, 2, 5D})
+        Rows("b_proposalchallanreceipt", "challanid, paymentdate", {1, #1/6/2024#}, {2, #3/6/2024#})
+    End Sub
+
+    <Fact>
+    Public Sub GetBudgetHeadWiseFeeCollection_FiltersOnEachDateType()
+        SeedBudgetHeads()
         Assert.Equal({"Scrutiny"}, Col(moReports.GetBudgetHeadWiseFeeCollection(#3/1/2024#, #3/31/2024#, msFilterOn:=Reports.DateType.ApprovedDate), "Description"))
         Assert.Equal({"Sanction", "Scrutiny"}, Col(moReports.GetBudgetHeadWiseFeeCollection(#1/5/2024#, #1/5/2024#, msFilterOn:=Reports.DateType.SanctionDate, piProposalId:=1), "Description"))
         Assert.Equal(2, Db.Rows(moReports.GetBudgetHeadWiseFeeCollection(#1/1/2024#, #1/31/2024#, msFilterOn:=Reports.DateType.InwardDate)).Length)
+    End Sub
+
+    <Fact>
+    Public Sub ErrorPaths_LogAndReturnNothing()
+        Seed()
+        Assert.Null(moReports.GetBudgetsDynamic(msQueryString:="NoSuchHead"))
+        Assert.Null(moReports.GetIssueRegister(psLetterType:="'x' 'y'"))
+        Assert.Null(moReports.GetAllSanctionProposal(msOrderBy:="NoSuchColumn"))
     End Sub
 
 End Class
