@@ -19,9 +19,9 @@ Namespace RALNETEC.DataAccess
             s = Regex.Replace(s, "\[([^\]]+)\]", Function(m) """" & m.Groups(1).Value.ToLowerInvariant() & """")
             s = Regex.Replace(s, "^\s*EXEC(?:UTE)?\s+([\w.]+)\s*(.*?)\s*;?\s*$", "SELECT * FROM $1($2)", Opts)
             s = Regex.Replace(s, "\b(datediff|dateadd|datepart|datename)\s*\(\s*([a-z]+)\s*,", "$1('$2',", Opts)
+            ' CHAR(n), the character of code n, is a type name to PostgreSQL: chr(n). CAST(x AS char(n)) and CONVERT(char(n), x) keep their type.
+            s = Regex.Replace(s, "(?<!\bas\s+|\bconvert\s*\(\s*)\bchar\s*\(\s*(\d+)\s*\)", "chr($1)", Opts)
             s = RewriteConvert(s)
-            ' CHAR(n), the character of code n, is a type name to PostgreSQL: chr(n) (types stay, as in CAST(x AS char(n))).
-            s = Regex.Replace(s, "(?<!\bas\s+)\bchar\s*\(\s*(\d+)\s*\)", "chr($1)", Opts)
             s = RewriteTop(s)
             s = RewriteAliasAssignments(s)
             Return Regex.Replace(s, ChrW(1) & "(\d+)" & ChrW(2), Function(m) loLiterals(CInt(m.Groups(1).Value)))
