@@ -211,18 +211,24 @@ Public Class Reports28To33Tests
     <Fact>
     Public Sub GetEmployeeEfficiency_ListsFlowsPerOfficer()
         Seed()
+        ' B1 comes back to FI (post 61) on 20 Jan, 5 days after it went to PC.
+        Insert("message_flow", "flowid, msgid, inwarddate, outwarddate", 5, 101, #1/20/2024#, #1/22/2024#)
+        Insert("message_flow_target", "msgid, flowid, targetid, targetpostid", 101, 5, 601, 61)
         Dim loData = moReports.GetEmployeeEfficiency(#1/1/2024#, #1/31/2024#, msCaseType:="'New'")
-        Assert.Equal({"61", "62"}, Col(loData, "TARGETPOSTID"))
-        Dim loRows = Db.Rows(loData)
+        Assert.Equal({"61", "61", "62"}, Col(loData, "TARGETPOSTID"))
+        Dim loRows = Db.Rows(loData).OrderBy(Function(r) CDate(r("InwardDate"))).ToArray()
         Assert.Equal("Officer FI", loRows(0)("Name"))
         Assert.Equal(5, CInt(loRows(0)("DisposeDays")))
         Assert.True(IsDBNull(loRows(0)("PendingDays")))
+        Assert.Equal(#1/20/2024#, CDate(loRows(0)("ComplianceDate")))
         Assert.Equal("Officer PC", loRows(1)("PresentPosition"))
         Assert.True(IsDBNull(loRows(1)("DisposeDays")))
         Assert.True(CInt(loRows(1)("PendingDays")) > 300)
+        Assert.Equal(#1/20/2024#, CDate(loRows(1)("ReturnedDate")))
+        Assert.Equal("Officer FI", loRows(2)("PresentPosition"))
         Assert.Equal("Resi", loRows(0)("BuildingUse"))
         ' The day and count filters.
-        Assert.Equal({"61"}, Col(moReports.GetEmployeeEfficiency(#1/1/2024#, #1/31/2024#, msDisposeDays:="> 0", msNoOfObjections:="= 2", msNoOfShowCouse:="= 2"), "TARGETPOSTID"))
+        Assert.Equal({"61", "61"}, Col(moReports.GetEmployeeEfficiency(#1/1/2024#, #1/31/2024#, msDisposeDays:="> 0", msNoOfObjections:="= 2", msNoOfShowCouse:="= 2"), "TARGETPOSTID"))
         Assert.Equal({"62"}, Col(moReports.GetEmployeeEfficiency(#1/1/2024#, #1/31/2024#, msPendingDays:="> 0", msNoofFloors:="> 3"), "TARGETPOSTID"))
     End Sub
 
