@@ -171,6 +171,15 @@ CREATE TABLE dbo.person (
 , deptid integer
 , email varchar(100)
 , mobile varchar(20)
+, personsubclsid integer
+, address varchar(500)
+, registrationno varchar(50)
+, pannumber varchar(50)
+);
+
+CREATE TABLE dbo.exp_servicedetails (
+  expid integer
+, relievingdate timestamp
 );
 
 CREATE TABLE dbo.designation (
@@ -207,6 +216,8 @@ CREATE TABLE dbo.b_proposalchallans (
 , paymentmode varchar(20)
 , area numeric
 , depttype varchar(50)
+, approveddate timestamp
+, sanctiondate timestamp
 );
 
 CREATE TABLE dbo.b_proposalchallanheads (
@@ -254,6 +265,11 @@ CREATE TABLE dbo.bp_proposal_annexurea1 (
   proposalid integer
 , subdivisionlayoutdate timestamp
 , fststreetexitingwidth numeric
+, plotactualarea numeric
+, plotzone numeric
+, howmanytrees numeric
+, fststreetpescribedwidth numeric
+, existingwidthstreet numeric
 );
 
 CREATE TABLE dbo.bp_proposal_status (
@@ -371,6 +387,8 @@ CREATE TABLE dbo.bptmc_reconcilchallan (
 , challanamount numeric
 , paymentmode integer
 , challanid integer
+, payorderno varchar(50)
+, bankname varchar(100)
 );
 
 CREATE TABLE dbo.b_projectdetails (
@@ -402,6 +420,12 @@ CREATE TABLE dbo.bp_proposal_annexurea2 (
   proposalid integer
 , proposalfloorarea numeric
 , depthofinnerchowk numeric
+, totalnooftenements integer
+, heightofbuilding numeric
+);
+
+CREATE TABLE dbo.bp_proposal_annexureb (
+  proposalid integer
 );
 
 CREATE TABLE dbo.bptmc_challanbudgetdetails (
@@ -409,6 +433,7 @@ CREATE TABLE dbo.bptmc_challanbudgetdetails (
 , budgetid integer
 , amount numeric
 , area numeric
+, helplogic varchar(500)
 );
 
 CREATE TABLE dbo.bptmc_budgetmaster (
@@ -416,6 +441,14 @@ CREATE TABLE dbo.bptmc_budgetmaster (
 , description varchar(200)
 , parentid integer
 , budgetcode integer
+, budgethead varchar(50)
+, type varchar(10)
+);
+
+CREATE TABLE dbo.bptmc_plotdetails (
+  proposalid integer
+, actionid integer
+, roadwidth numeric
 );
 
 CREATE TABLE dbo.c_casedetails (
@@ -493,6 +526,43 @@ CREATE TABLE dbo.bp_sanctiondetails (
 , ccdate timestamp
 , lastsignedon timestamp
 , cc_pemit_flag integer
+, plintharea numeric
+, totalresi_nonresi numeric
+);
+
+CREATE TABLE dbo.bp_proposalactions (
+  proposalactionid integer
+, proposalid integer
+, stagetype integer
+);
+
+CREATE TABLE dbo.bp_proposalactiondetails (
+  detailid integer
+, proposalactionid integer
+, startdate timestamp
+, enddate timestamp
+, fileno varchar(50)
+);
+
+CREATE TABLE dbo.bp_proposalstages (
+  stageid integer
+, proposalid integer
+, stagetype integer
+, createdon timestamp
+, remarks varchar(500)
+);
+
+CREATE TABLE dbo.bp_inwardoutward (
+  id integer
+, proposalid integer
+, fileno integer
+, notype integer
+, category varchar(50)
+, inwardoutwardno varchar(50)
+, inwardoutwarddate timestamp
+, remarks varchar(500)
+, version integer
+, issuedby integer
 );
 
 CREATE TABLE dbo.message_flowgroupduration (
@@ -574,6 +644,7 @@ CREATE TABLE dbo.bppmc_prevsanctiondata (
 , industrialfsiarea numeric
 , consumedfsi numeric
 , openparking numeric
+, zonename varchar(100)
 );
 
 CREATE TABLE dbo.bp_proposal_statushistory (
@@ -652,12 +723,16 @@ CREATE TABLE dbo.mst_postarea (
 CREATE TABLE dbo.bptmc_buildinghead (
   buildingheadid integer
 , proposalid integer
+, areazone varchar(50)
 );
 
 CREATE TABLE dbo.bptmc_buildingdetails (
   buildingheadid integer
-, buildinguse integer
+, buildinguse varchar(50)
 , buildingsubuse integer
+, buildingheight numeric
+, nooffloors integer
+, noofflats integer
 );
 
 CREATE TABLE dbo.bppmc_reconcilchallan (
@@ -1031,6 +1106,13 @@ CREATE TABLE dbo.vw_pivotrevenuereport (
 , paymentdate timestamp
 , "scrutiny fee" numeric
 , "development charges" numeric
+, totalchallanamount numeric
+, challanstatus integer
+, receiptno varchar(50)
+, ownername varchar(200)
+, areacode integer
+, scrutinyfees numeric
+, sanctionfees numeric
 );
 
 CREATE TABLE dbo.vw_pivotrevenuereportwithparent (
@@ -1048,6 +1130,170 @@ CREATE TABLE dbo.vw_pivotrevenuereportwithparent (
 , paymentdate timestamp
 , "scrutiny fee" numeric
 , "development charges" numeric
+, totalchallanamount numeric
+, challanstatus integer
+, receiptno varchar(50)
+, ownername varchar(200)
+, areacode integer
+, scrutinyfees numeric
+, sanctionfees numeric
+);
+
+CREATE TABLE dbo.vw_genrptmouzawise (
+  areacode integer
+, mouza varchar(100)
+, casetype varchar(50)
+, buildinguse varchar(50)
+, proposaltype varchar(50)
+, proposedproject varchar(50)
+, nooffloors varchar(20)
+, noofflats integer
+, floorcount integer
+, totalreceived integer
+, totalapproved integer
+, totalobjection integer
+, totalshowcause integer
+, totalrejected integer
+, totalpending integer
+, proposaldate timestamp
+, inwarddate timestamp
+, architectid integer
+, pahlname varchar(50)
+, division integer
+, proposalstatus integer
+);
+
+CREATE TABLE dbo.vw_genrptarchitectwise (
+  architectid integer
+, areacode integer
+, casetype varchar(50)
+, buildinguse varchar(50)
+, proposaltype varchar(50)
+, proposedproject varchar(50)
+, nooffloors varchar(20)
+, noofflats integer
+, floorcount integer
+, totalreceived integer
+, totalapproved integer
+, totalobjection integer
+, totalshowcause integer
+, totalrejected integer
+, totalpending integer
+, proposaldate timestamp
+, pahlname varchar(50)
+, division integer
+, proposalstatus integer
+);
+
+CREATE TABLE dbo.vw_sumrevenuereport (
+  banknm varchar(100)
+, branchnm varchar(100)
+, depositdate timestamp
+, countscrutiny integer
+, scrutinyfees numeric
+, countfeesdevelopmentland integer
+, feesfordevelopmentofland numeric
+, countsanctionfees integer
+, sanctionfees numeric
+, countsecurityfees integer
+, securitydeposit numeric
+, countretentionfees integer
+, retentionfees numeric
+, countcompoundingfees integer
+, compoundingfees numeric
+, countformfees integer
+, formfee numeric
+, countotherfees integer
+, other numeric
+, countfirefightingfees integer
+, firefightingcharges numeric
+, countbalancescrutinyfees integer
+, balancescrutinyfees numeric
+, proposalstatus integer
+, casetype varchar(50)
+, proposaltype varchar(50)
+, proposedproject varchar(50)
+, plotarea numeric
+, plintharea numeric
+, buildingheight numeric
+, builtuparea numeric
+, wardid integer
+);
+
+CREATE TABLE dbo.vw_architectsummary (
+  architectid integer
+, architectname varchar(200)
+, registrationno varchar(50)
+, pannumber varchar(50)
+, personclsid integer
+, personsubclsid integer
+, totalinward integer
+, docsubmitted integer
+, noofdaysdocsubmitted integer
+, docnotsubmitted integer
+, noofdaysdocnotsubmitted integer
+, totalobjection integer
+, totalobjectiontocomplied integer
+, noofdaystoobjectioncomplied integer
+, totalobjectioncompliedpending integer
+, noofdayspendingtocomplied integer
+, totalshowcause integer
+, totalshowcausetocomplied integer
+, noofdaystoshowcausecomplied integer
+, totalcausecompliedpending integer
+, noofdayspendingtocausecomplied integer
+, totaldwgsubmitted integer
+, totalapproved integer
+, totalrejected integer
+, totalapprovedwithoutobj integer
+, proposalstatus integer
+, areacode integer
+, casetype varchar(50)
+, proposaltype varchar(50)
+, proposedproject varchar(50)
+, plotarea numeric
+, builtuparea numeric
+, nooffloors integer
+, buildinguse varchar(50)
+, receiveddate timestamp
+, inwarddate timestamp
+);
+
+CREATE TABLE dbo.vw_genrptofficerwise (
+  targetpostid integer
+, name varchar(200)
+, areacode integer
+, casetype varchar(50)
+, buildinguse varchar(50)
+, proposaltype varchar(50)
+, proposedproject varchar(50)
+, totalreceived integer
+, totalapproved integer
+, totalobjection integer
+, totalshowcause integer
+, totalrejected integer
+, totalsentforward integer
+, totalreturnedback integer
+, totalpending integer
+, floorcount integer
+, disposedays integer
+, pendingdays integer
+, approveddays integer
+, plotarea numeric
+, builtuparea numeric
+, proposalstatus integer
+, inwarddate timestamp
+);
+
+CREATE TABLE dbo.vw_filependancy (
+  totalinprocess integer
+, totalobjection integer
+, totalshowcause integer
+, totalrejected integer
+, totalapproved integer
+, proposalstatus integer
+, areacode integer
+, receivedate timestamp
 );
 
 CREATE TABLE dbo.vw_areapendency (
@@ -2428,6 +2674,26 @@ CREATE FUNCTION dbo.isworkingday(timestamp) RETURNS timestamp LANGUAGE sql STABL
   SELECT min(d) FROM generate_series($1, $1 + interval '366 days', interval '1 day') d
   WHERE NOT EXISTS (SELECT 1 FROM dbo.record$holiday h WHERE h.holidaydate::date = d::date) $$;
 
+-- ScrutinyRevenue: the challan amounts and areas booked on a budget head, one row a challan head line, for the
+-- challans of the given status (-1: all) verified (or, unverified, dated) within the period; TotalInward counts files.
+CREATE FUNCTION dbo.scrutinyrevenue(integer, integer, timestamp, timestamp) RETURNS TABLE (
+  proposalid integer, totalinward integer, casetype varchar, bcpno varchar, proposaltype varchar, proposedproject varchar
+, wardid integer, amount numeric, area numeric, challandate timestamp, verificationdate timestamp, tempno varchar
+, locationname varchar) LANGUAGE sql STABLE AS $$
+  SELECT bp.proposalid, 1, bp.casetype, bp.bcpno, bp.proposaltype, bp.proposedproject, bp.wardid, cb.amount, cb.area
+       , tc.challandate, tc.verificationdate, bp.tempno, rl.locationname
+  FROM dbo.bptmc_templatechallan tc
+  JOIN dbo.bptmc_challanbudgetdetails cb ON cb.challanid = tc.challanid
+  JOIN dbo.bppmc_templateproposals bp ON bp.proposalid = tc.proposalid
+  LEFT JOIN dbo.record$location rl ON rl.locationid = bp.areacode
+  WHERE cb.budgetid = $1 AND ($2 = -1 OR tc.challanstatus = $2)
+    AND coalesce(tc.verificationdate, tc.challandate)::date BETWEEN $3::date AND $4::date $$;
+
+-- The buildings of a proposal: their use (the first by name), floors of the tallest, greatest height, flats.
+CREATE FUNCTION dbo.getblduse(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
+  SELECT min(d.buildinguse) FROM dbo.bptmc_buildinghead h
+  JOIN dbo.bptmc_buildingdetails d ON d.buildingheadid = h.buildingheadid WHERE h.proposalid = $1 $$;
+
 -- getPropertyAddress: the site's address lines of a project, else the plot numbers and area of the template proposal,
 -- else the numbers of the project's sanctioned plots.
 CREATE FUNCTION dbo.getpropertyaddress(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
@@ -2659,18 +2925,40 @@ CREATE FUNCTION dbo.proposalpendingconsole(integer) RETURNS varchar LANGUAGE sql
   SELECT p.name FROM dbo.message_flow mf JOIN dbo.message_flow_target mft ON mft.flowid = mf.flowid
   JOIN dbo.person p ON p.personid = mft.targetid WHERE mf.msgid = $1 ORDER BY mf.flowid DESC LIMIT 1 $$;
 
--- getNoOfFloors: the number of floors above ground of the proposal's sanctioned buildings, else its B_ floors.
-CREATE FUNCTION dbo.getnooffloors(integer) RETURNS integer LANGUAGE sql STABLE AS $$
+-- getNoOfFloors: the number of floors above ground of the proposal's sanctioned buildings, else getNoOfFloorsCount,
+-- as text (callers set it beside text such as 'G+2').
+CREATE FUNCTION dbo.getnooffloors(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
   SELECT coalesce(nullif((SELECT count(DISTINCT (f.unitid, f.floorno))::int FROM dbo.bppmc_prevsanctiondata s
                           JOIN dbo.bppmc_sanctionbuildingflr f ON f.prevsanctionid = s.prevsanctionid
-                          WHERE s.proposalid = $1 AND f.floorno >= 0), 0), dbo.getnooffloorscount($1)) $$;
+                          WHERE s.proposalid = $1 AND f.floorno >= 0), 0), dbo.getnooffloorscount($1))::varchar $$;
 
 CREATE FUNCTION dbo.getflatscount(integer) RETURNS integer LANGUAGE sql STABLE AS $$
   SELECT sum(f.noofunits)::int FROM dbo.b_sanctionplots p JOIN dbo.b_sanctionbuildings b ON b.plotid = p.plotid
   JOIN dbo.b_sanctionbuildinguse u ON u.buildingid = b.buildingid JOIN dbo.b_sanctionfloors f ON f.buildinguseid = u.buildinguseid
   WHERE p.proposalid = $1 $$;
 
-CREATE FUNCTION dbo.getnoofflats(integer) RETURNS integer LANGUAGE sql STABLE AS 'SELECT dbo.getflatscount($1)';
+-- getNoOfFlats: the flats of the proposal's sanctioned floors (B_ tables), else of its BPTMC building details.
+CREATE FUNCTION dbo.getnoofflats(integer) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT coalesce(dbo.getflatscount($1), (SELECT sum(d.noofflats)::integer FROM dbo.bptmc_buildinghead h
+                  JOIN dbo.bptmc_buildingdetails d ON d.buildingheadid = h.buildingheadid WHERE h.proposalid = $1)) $$;
+
+-- getParentBudgetName: the description of the given (parent) budget head.
+CREATE FUNCTION dbo.getparentbudgetname(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
+  SELECT description FROM dbo.bptmc_budgetmaster WHERE id = $1 $$;
+
+
+-- GetComplianceDate(msg, flow, post, outward): when the file, having left the post, first came back to it.
+CREATE FUNCTION dbo.getcompliancedate(integer, integer, integer, timestamp) RETURNS timestamp LANGUAGE sql STABLE AS $$
+  SELECT min(mf.inwarddate) FROM dbo.message_flow mf
+  JOIN dbo.message_flow_target mt ON mt.msgid = mf.msgid AND mt.flowid = mf.flowid
+  WHERE mf.msgid = $1 AND mf.flowid > $2 AND mt.targetpostid = $3 AND mf.inwarddate >= $4 $$;
+
+-- GetReturnedDate(msg, flow): when the file, after this flow, was sent back to a post that had held it before.
+CREATE FUNCTION dbo.getreturneddate(integer, integer) RETURNS timestamp LANGUAGE sql STABLE AS $$
+  SELECT min(mf.inwarddate) FROM dbo.message_flow mf
+  JOIN dbo.message_flow_target mt ON mt.msgid = mf.msgid AND mt.flowid = mf.flowid
+  WHERE mf.msgid = $1 AND mf.flowid > $2
+    AND mt.targetpostid IN (SELECT t.targetpostid FROM dbo.message_flow_target t WHERE t.msgid = $1 AND t.flowid < $2) $$;
 
 CREATE FUNCTION dbo.getflatdetail(integer) RETURNS integer LANGUAGE sql STABLE AS $$
   SELECT sum(noofunits)::int FROM dbo.b_sanctionfloors WHERE floorid = $1 $$;
@@ -2742,25 +3030,72 @@ CREATE FUNCTION dbo.getbasment(integer) RETURNS integer LANGUAGE sql STABLE AS $
     JOIN dbo.bppmc_sanctionbuildingflr f ON f.prevsanctionid = s.prevsanctionid
     WHERE s.proposalid = $1 AND f.floorno < 0) THEN 1 ELSE 0 END $$;
 
--- getMaxBuldHeight: the greatest height among the proposal's sanctioned buildings (template sanction data or B_ tables).
+-- getMaxBuldHeight: the greatest height among the proposal's sanctioned buildings (template sanction data, B_ tables
+-- or BPTMC building details).
 CREATE FUNCTION dbo.getmaxbuldheight(integer) RETURNS numeric LANGUAGE sql STABLE AS $$
   SELECT coalesce((SELECT max(f.buildingheight) FROM dbo.bppmc_prevsanctiondata s
                    JOIN dbo.bppmc_sanctionbuildingflr f ON f.prevsanctionid = s.prevsanctionid WHERE s.proposalid = $1),
                   (SELECT max(b.buildingheight) FROM dbo.b_sanctionplots p JOIN dbo.b_sanctionbuildings b ON b.plotid = p.plotid
-                   WHERE p.proposalid = $1)) $$;
+                   WHERE p.proposalid = $1),
+                  (SELECT max(d.buildingheight) FROM dbo.bptmc_buildinghead h
+                   JOIN dbo.bptmc_buildingdetails d ON d.buildingheadid = h.buildingheadid WHERE h.proposalid = $1)) $$;
 
 CREATE FUNCTION dbo.getmaxbuldingheight(integer) RETURNS numeric LANGUAGE sql STABLE AS $$
   SELECT dbo.getmaxbuldheight($1) $$;
 
--- GetFilePosition: where the file of a flow step is now. Not yet sent on (no outward date) it is with
--- that step's target post; else with the target of the message's latest later step.
+-- GetFilePosition: where the file is: the officer of the flow's target while the flow is not sent on (no outward
+-- date, or 1900), else the officer of the message's latest target; named by designation, else by the officer's name.
 CREATE FUNCTION dbo.getfileposition(integer, integer, integer, timestamp) RETURNS varchar LANGUAGE sql STABLE AS $$
-  SELECT d.designationname
-  FROM dbo.person p JOIN dbo.designation d ON d.designationid = p.designid
-  WHERE p.postid = CASE WHEN $4 IS NULL OR $4 = '1900-01-01' THEN $3
-    ELSE (SELECT mt.targetpostid FROM dbo.message_flow_target mt WHERE mt.msgid = $1 AND mt.flowid > $2
-          ORDER BY mt.flowid DESC LIMIT 1) END
-  LIMIT 1 $$;
+  SELECT coalesce(d.designationname, replace(p.name, '$', ' '))
+  FROM dbo.person p LEFT JOIN dbo.designation d ON d.designationid = p.designid
+  WHERE p.postid = CASE WHEN $4 IS NULL OR extract(year FROM $4) = 1900 THEN $3
+    ELSE (SELECT mt.targetpostid FROM dbo.message_flow_target mt WHERE mt.msgid = $1 ORDER BY mt.flowid DESC LIMIT 1) END
+  ORDER BY p.personid LIMIT 1 $$;
+
+-- GetShowcouseObjectionCount(msg, stage type): the stages of that type (3 objection, 2 show cause) of the
+-- proposal whose document the message is.
+CREATE FUNCTION dbo.getshowcouseobjectioncount(integer, integer) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT count(*)::integer FROM dbo.bp_proposalstages s
+  JOIN dbo.bppmc_templateproposals bp ON bp.proposalid = s.proposalid WHERE bp.docid = $1 AND s.stagetype = $2 $$;
+
+-- The days a file (doc) spent with the persons of one designation, one row a visit (flow), counted from the
+-- later of the flow's inward date and the given start; an open visit (no outward date, or the 1900 sentinel)
+-- runs to the approval date once the file is closed (state <> 1), else to today.
+CREATE FUNCTION dbo.deskvisitdays(integer, integer, timestamp, integer, timestamp, timestamp)
+RETURNS TABLE (flowid integer, days integer) LANGUAGE sql STABLE AS $$
+  SELECT mf.flowid, greatest(0, CASE WHEN mf.outwarddate IS NULL OR extract(year FROM mf.outwarddate) = 1900
+           THEN CASE WHEN $4 <> 1 AND $5 IS NOT NULL THEN $5 ELSE $3 END ELSE mf.outwarddate END::date
+         - greatest(mf.inwarddate, $6)::date)
+  FROM dbo.message_flow mf
+  JOIN dbo.message_flow_target mt ON mt.msgid = mf.msgid AND mt.flowid = mf.flowid
+  JOIN dbo.person p ON p.personid = mt.targetid
+  WHERE mf.msgid = $1 AND p.designid = $2 $$;
+
+-- CountDays(doc, designation, today, state, approval date): the total days; CountDaysString: the days of each
+-- visit, joined with '+'. The PC and Arc (architect, designation 0) forms count from the hard copy's receipt.
+CREATE FUNCTION dbo.countdays(integer, integer, timestamp, integer, timestamp) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT coalesce(sum(days), 0)::integer FROM dbo.deskvisitdays($1, $2, $3, $4, $5, NULL) $$;
+
+CREATE FUNCTION dbo.countdaysstring(integer, integer, timestamp, integer, timestamp) RETURNS varchar LANGUAGE sql STABLE AS $$
+  SELECT coalesce(string_agg(days::varchar, '+' ORDER BY flowid), '0') FROM dbo.deskvisitdays($1, $2, $3, $4, $5, NULL) $$;
+
+CREATE FUNCTION dbo.countdayspc(integer, integer, timestamp, integer, timestamp, timestamp) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT coalesce(sum(days), 0)::integer FROM dbo.deskvisitdays($1, $2, $3, $4, $5, $6) $$;
+
+CREATE FUNCTION dbo.countdayspcstring(integer, integer, timestamp, integer, timestamp, timestamp) RETURNS varchar LANGUAGE sql STABLE AS $$
+  SELECT coalesce(string_agg(days::varchar, '+' ORDER BY flowid), '0') FROM dbo.deskvisitdays($1, $2, $3, $4, $5, $6) $$;
+
+CREATE FUNCTION dbo.countdaysarc(integer, integer, timestamp, integer, timestamp, timestamp) RETURNS integer LANGUAGE sql STABLE AS $$
+  SELECT dbo.countdayspc($1, $2, $3, $4, $5, $6) $$;
+
+CREATE FUNCTION dbo.countdaysarcstring(integer, integer, timestamp, integer, timestamp, timestamp) RETURNS varchar LANGUAGE sql STABLE AS $$
+  SELECT dbo.countdayspcstring($1, $2, $3, $4, $5, $6) $$;
+
+-- GetOrderBy(post): the pendency column that the post's designation works on, longest first.
+CREATE FUNCTION dbo.getorderby(varchar) RETURNS varchar LANGUAGE sql STABLE AS $$
+  SELECT coalesce((SELECT CASE min(p.designid) WHEN 8 THEN 'PCTotalDays' WHEN 14 THEN 'FITotalDays' WHEN 10 THEN 'ATPTotalDays'
+    WHEN 19 THEN 'JTPTotalDays' WHEN 9 THEN 'PMTotalDays' WHEN 24 THEN 'APTotalDays' WHEN 20 THEN 'DPBPTotalDays' END
+    FROM dbo.person p WHERE p.postid::varchar = $1), 'GrandTotal') || ' DESC' $$;
 
 -- LastAttacthed: the name of the drawing last attached to the message.
 CREATE FUNCTION dbo.lastattacthed(integer) RETURNS varchar LANGUAGE sql STABLE AS $$
@@ -2779,13 +3114,15 @@ LANGUAGE sql STABLE AS $$
     AND ($2 IS NULL OR s.ccdate < $2::timestamp::date + 1)
   ORDER BY s.ccdate, p.proposalid $$;
 
--- getNoOfFloorsCount: the number of floors of the proposal's sanctioned buildings, each floor listed under its building
--- or under one of the building's uses.
+-- getNoOfFloorsCount: the number of floors of the proposal's sanctioned buildings (B_ tables: each floor listed under
+-- its building or one of the building's uses), else the most floors of its building details (BPTMC), else 0.
 CREATE FUNCTION dbo.getnooffloorscount(integer) RETURNS integer LANGUAGE sql STABLE AS $$
-  SELECT count(DISTINCT f.floorid)::int FROM dbo.b_sanctionplots p JOIN dbo.b_sanctionbuildings b ON b.plotid = p.plotid
-  JOIN dbo.b_sanctionfloors f ON f.buildingid = b.buildingid
-    OR f.buildinguseid IN (SELECT u.buildinguseid FROM dbo.b_sanctionbuildinguse u WHERE u.buildingid = b.buildingid)
-  WHERE p.proposalid = $1 $$;
+  SELECT coalesce(nullif((SELECT count(DISTINCT f.floorid)::int FROM dbo.b_sanctionplots p JOIN dbo.b_sanctionbuildings b ON b.plotid = p.plotid
+                          JOIN dbo.b_sanctionfloors f ON f.buildingid = b.buildingid
+                            OR f.buildinguseid IN (SELECT u.buildinguseid FROM dbo.b_sanctionbuildinguse u WHERE u.buildingid = b.buildingid)
+                          WHERE p.proposalid = $1), 0),
+                  (SELECT max(d.nooffloors) FROM dbo.bptmc_buildinghead h
+                   JOIN dbo.bptmc_buildingdetails d ON d.buildingheadid = h.buildingheadid WHERE h.proposalid = $1), 0) $$;
 
 -- getTotalSlabArea: the slab areas of all floors of one building (unit) added up.
 CREATE FUNCTION dbo.gettotalslabarea(integer) RETURNS numeric LANGUAGE sql STABLE AS $$

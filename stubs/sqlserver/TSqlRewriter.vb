@@ -1,5 +1,5 @@
 ' Part of the SQL Server stand-in: rewrites, before a statement runs on PostgreSQL, the T-SQL that no
-' PostgreSQL definition can bridge (TOP n, CONVERT, unit words, [names], EXEC, alias = expr, CASE … '').
+' PostgreSQL definition can bridge (TOP n, CONVERT, unit words, [names], EXEC, alias = expr, CASE … '', CHAR(n)).
 ' What a definition can do is in the .sql files beside this one.
 Imports System.Text.RegularExpressions
 
@@ -25,6 +25,8 @@ Namespace RALNETEC.DataAccess
             s = Regex.Replace(s, "\blike\b", "ILIKE", Opts)
             ' CASE x WHEN '' compares as T-SQL does: trailing spaces ignored, '' as a date is 1/1/1900.
             s = Regex.Replace(s, "\bCASE\s+((?!WHEN\b)(?:[^()\s]+|\([^()]*\))+)\s+WHEN\s+(" & ChrW(1) & "(\d+)" & ChrW(2) & ")", Function(m) If(loLiterals(CInt(m.Groups(3).Value)) = "''", "CASE tsql_cmpkey(" & m.Groups(1).Value & ") WHEN " & m.Groups(2).Value, m.Value), Opts)
+            ' CHAR(n), the character of code n, is a type name to PostgreSQL: chr(n). CAST(x AS char(n)) and CONVERT(char(n), x) keep their type.
+            s = Regex.Replace(s, "(?<!\bas\s+|\bconvert\s*\(\s*)\bchar\s*\(\s*(\d+)\s*\)", "chr($1)", Opts)
             s = RewriteConvert(s)
             s = RewriteTop(s)
             s = RewriteAliasAssignments(s)
