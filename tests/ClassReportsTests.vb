@@ -355,6 +355,35 @@ Public Class ClassReportsTests
         Assert.Equal("a@x.in", loRows(1)("Email"))
     End Sub
 
+    <Fact>
+    Public Sub GetApproveTimeLimits_CountsTheDaysToApprovalAndTheBuildingUse()
+        Reset("message", "bp_proposalmessages", "bppmc_templateproposals", "record$location", "person", "bp_misc", "bptmc_buildinghead", "bptmc_buildingdetails")
+        Insert("record$location", "locationid, locationname", 5, "Ward 5")
+        Insert("record$location", "locationid, locationname", 9, "Zone 9")
+        Insert("person", "personid, name", 7, "Arch")
+        Insert("bp_misc", "type, code, description", 1, 11, "Residential")
+        Insert("bp_misc", "type, code, description", 2, 21, "Row House")
+        Insert("bptmc_buildinghead", "buildingheadid, proposalid", 50, 1)
+        Insert("bptmc_buildingdetails", "buildingheadid, buildinguse, buildingsubuse", 50, "11", 21)
+        For liId As Integer = 1 To 3
+            Insert("bppmc_templateproposals", "proposalid, bcpno, tempno, areacode, wardid, architectid", liId, "B" & liId, "T" & liId, 5, 9, 7)
+            Insert("bp_proposalmessages", "messageid, proposalid", liId, liId)
+        Next
+        Insert("message", "msgid, msgtypid, msgsubtypid, state, startdate, statusdate", 1, 3, 4, 3, New Date(2024, 3, 1), New Date(2024, 3, 15))
+        Insert("message", "msgid, msgtypid, msgsubtypid, state, startdate, statusdate", 2, 3, 6, 1, New Date(2024, 3, 2), Nothing)
+        Insert("message", "msgid, msgtypid, msgsubtypid, state, startdate, statusdate", 3, 3, 4, 3, New Date(2024, 4, 2), New Date(2024, 4, 9))
+
+        Dim loRows = Rows(moReports.GetApproveTimeLimits(March1, March31, "4,6"))
+
+        Assert.Equal({"B1", "B2"}, Col(loRows, "FileNo"))
+        Assert.Equal({"Scrutiny", "CC"}, Col(loRows, "Stage"))
+        Assert.Equal(14, CInt(loRows(0)("TotalApproveRejectDays")))
+        Assert.Equal(3, CInt(loRows(0)("Holidays")))
+        Assert.Equal("Residential", loRows(0)("Buildinguse"))
+        Assert.Equal("Row House", loRows(0)("BuildingSubuse"))
+        Assert.Equal("Zone 9", loRows(1)("Zone"))
+    End Sub
+
     ' b_projectdetails rows 1..3 of office 5 (3 out of the range), 4 of office 6; messages 11..14 in process but 12 approved.
     Private Shared Sub ProjectRows()
         Reset("b_projectdetails", "message", "bp_proposal_status", "record$location", "b_colony_plots", "b_project_annexurea1", "person", "b_sanctionplots", "b_siteinformation", "bp_colony_plots", "bp_misc", "message_flow", "message_flow_target")

@@ -1,5 +1,5 @@
 ' Part of the SQL Server stand-in: rewrites, before a statement runs on PostgreSQL, the T-SQL that no
-' PostgreSQL definition can bridge (TOP n, CONVERT, unit words, [names], EXEC, alias = expr, CASE … '', CHAR(n)).
+' PostgreSQL definition can bridge (TOP n, CONVERT, unit words, [names], EXEC, alias = expr, CASE … '', CHAR(n), ROWNUM).
 ' What a definition can do is in the .sql files beside this one.
 Imports System.Text.RegularExpressions
 
@@ -28,6 +28,7 @@ Namespace RALNETEC.DataAccess
             ' CHAR(n), the character of code n, is a type name to PostgreSQL: chr(n). CAST(x AS char(n)) and CONVERT(char(n), x) keep their type.
             s = Regex.Replace(s, "(?<!\bas\s+|\bconvert\s*\(\s*)\bchar\s*\(\s*(\d+)\s*\)", "chr($1)", Opts)
             s = RewriteConvert(s)
+            s = RewriteRowNum(s)
             s = RewriteTop(s)
             s = RewriteAliasAssignments(s)
             s = RewriteUnionOrderBy(s)
@@ -101,6 +102,17 @@ Namespace RALNETEC.DataAccess
                 s = s.Substring(0, liEnd) & " LIMIT " & m.Groups(2).Value & " " & s.Substring(liEnd)
                 s = s.Substring(0, m.Index) & "SELECT" & m.Groups(1).Value & " " & s.Substring(m.Index + m.Length)
             Next
+            Return s
+        End Function
+
+        ' The Oracle filter ROWNUM <= n AND … of GetApproveTimeLimits becomes TOP n of the SELECT it stands in.
+        Private Shared Function RewriteRowNum(ByVal s As String) As String
+            Dim m As Match = Regex.Match(s, "\brownum\s*<=\s*(\d+)\s+and\s+", Opts)
+            While m.Success
+                Dim liSelect As Integer = s.LastIndexOf("select", m.Index, StringComparison.OrdinalIgnoreCase) + 6
+                s = s.Substring(0, liSelect) & " TOP " & m.Groups(1).Value & s.Substring(liSelect, m.Index - liSelect) & s.Substring(m.Index + m.Length)
+                m = Regex.Match(s, "\brownum\s*<=\s*(\d+)\s+and\s+", Opts)
+            End While
             Return s
         End Function
 
