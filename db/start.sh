@@ -1,9 +1,9 @@
 #!/bin/bash
-# Starts the PostgreSQL stand-in for SQL Server on 127.0.0.1 (port BPAMS_PGPORT, 55432 by default) and
+# Starts the PostgreSQL stand-in for SQL Server on 127.0.0.1, port 55432, and
 # loads into a new database bpams the SQL Server dialect (stubs/sqlserver/*.sql) and db/schema.sql.
 set -e
 cd "$(dirname "$0")/.."
-PORT=${BPAMS_PGPORT:-55432}
+PORT=55432
 DATA=/tmp/bpams-pg-$PORT
 BIN=$(ls -d /usr/lib/postgresql/*/bin | sort -V | tail -1)
 as_pg() { if [ "$(id -u)" = 0 ]; then runuser -u postgres -- "$@"; else "$@"; fi; }
