@@ -7,10 +7,6 @@ Public Class ClassReportsTests
     Private ReadOnly moCommon As New clsCommonReports
     Private Shared ReadOnly March1 As New Date(2024, 3, 1), March31 As New Date(2024, 3, 31)
 
-    Private Shared Function Col(ByVal poRows As DataRow(), ByVal psName As String) As String()
-        Return poRows.Select(Function(r) CStr(r(psName))).ToArray()
-    End Function
-
     Private Shared Sub Location(ByVal piId As Integer, ByVal psName As String)
         Insert("vw_recordlocation", "locationid, locationname, locationshortname", piId, psName, psName.Substring(0, 1))
     End Sub

@@ -51,4 +51,13 @@ Public Module Db
         Return poData.Tables(0).Rows.Cast(Of DataRow)().ToArray()
     End Function
 
+    ' One column of the rows as text; a NULL reads as "".
+    Public Function Col(ByVal poRows As DataRow(), ByVal psName As String) As String()
+        Return poRows.Select(Function(r) Convert.ToString(r(psName))).ToArray()
+    End Function
+
+    Public Function Col(ByVal poData As DataSet, ByVal psName As String) As String()
+        Return Col(Rows(poData), psName)
+    End Function
+
 End Module

@@ -4,10 +4,6 @@ Public Class Reports08To13Tests
     Private ReadOnly moReports As New Reports
     Private Shared ReadOnly D1 As New Date(2024, 1, 1), D2 As New Date(2024, 12, 31)
 
-    Private Shared Function Col(ByVal poRows As DataRow(), ByVal psName As String) As String()
-        Return poRows.Select(Function(r) CStr(r(psName))).ToArray()
-    End Function
-
     ' One proposal message for GetStatus: its flow (source, dates) and flow target.
     Private Shared Sub StatusMsg(ByVal id As Integer, ByVal piState As Integer, ByVal psTrack As String, ByVal piSrc As Integer, ByVal piTarget As Integer, ByVal piActive As Integer, ByVal pdInward As Date, ByVal pdOutward As Date, ByVal pdApproval As Date)
         Insert("message", "msgid, msgclsid, msgsubclsid, msgtypid, msgsubtypid, state", id, 6, 1, 3, 0, piState)

@@ -3,10 +3,6 @@ Public Class Reports14To20Tests
 
     Private ReadOnly moReports As New Reports
 
-    Private Shared Function Col(ByVal poRows As DataRow(), ByVal psColumn As String) As String()
-        Return poRows.Select(Function(r) CStr(r(psColumn))).ToArray()
-    End Function
-
     Private Const JnnurmCols As String = "proposalid, bcpno, area, casedept, casetrack, sanctiondate, approveddate, proposaldate, ownername, plotarea"
 
     <Fact>

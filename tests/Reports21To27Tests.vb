@@ -6,10 +6,6 @@ Public Class Reports21To27Tests
         Return New Date(2024, piMonth, piDay)
     End Function
 
-    Private Shared Function Col(ByVal poRows As DataRow(), ByVal psName As String) As String()
-        Return poRows.Select(Function(r) CStr(r(psName))).ToArray()
-    End Function
-
     ' Proposals at their latest flow target (person 21, a JE), with status, drawing, sanction and bill rows:
     ' 1 in process in zone 1 on plot 70 of colony 7, 2 approved on an "other" plot in zone 2,
     ' 3 in process but inwarded in 2023.

@@ -10,10 +10,6 @@ Public Class Reports28To33Tests
         Next
     End Sub
 
-    Private Shared Function Col(ByVal poData As DataSet, ByVal psColumn As String) As String()
-        Return Db.Rows(poData).Select(Function(r) If(IsDBNull(r(psColumn)), "", CStr(r(psColumn)))).ToArray()
-    End Function
-
     ' Two proposals (1: file B1 of architect 501, in process; 2: file B2 of architect 502, approved, hard copy not
     ' received), their annexures, documents, flows, buildings and challans.
     Private Shared Sub Seed()

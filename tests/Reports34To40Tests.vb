@@ -2,10 +2,6 @@ Public Class Reports34To40Tests
 
     Private ReadOnly moReports As New Reports
 
-    Private Shared Function Col(ByVal poRows As DataRow(), ByVal psName As String) As String()
-        Return poRows.Select(Function(r) If(IsDBNull(r(psName)), Nothing, CStr(r(psName)))).ToArray()
-    End Function
-
     ' Area 4 lies in ward 3 of zone 2; area 5 lies in ward 3 too.
     Private Shared Sub Locations()
         Reset("record$location")

@@ -4,10 +4,6 @@ Public Class Reports41To44Tests
     Private ReadOnly moReports As New Reports
     Private Shared ReadOnly D1 As New Date(2024, 3, 1), D31 As New Date(2024, 3, 31)
 
-    Private Shared Function Col(ByVal poRows As DataRow(), ByVal psName As String) As String()
-        Return poRows.Select(Function(r) If(IsDBNull(r(psName)), "", CStr(r(psName)))).ToArray()
-    End Function
-
     ' Ward 3 in circle 2 in zone 1.
     Private Shared Sub Wards()
         Insert("record$location", "locationid, locationname, locationshortname, parentlocationid", 1, "Zone East", "ZE", 0)

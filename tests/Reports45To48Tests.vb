@@ -45,10 +45,6 @@ Public Class Reports45To48Tests
         Insert("message_flow_target", "msgid, flowid, targetid, targetpostid, sentdate", id + 1000, flow, person, person + 100, pdtSent)
     End Sub
 
-    Private Shared Function Col(ByVal poRows As DataRow(), ByVal psName As String) As String()
-        Return poRows.Select(Function(r) Convert.ToString(r(psName))).ToArray()
-    End Function
-
     <Fact>
     Public Sub GetAreawiseSummary_SumsTheWardRowsAndCountsApprovalsInTheRange()
         ResetProposals()
