@@ -9,6 +9,19 @@ CREATE FUNCTION public.isnull(integer, text) RETURNS integer LANGUAGE sql IMMUTA
 CREATE FUNCTION public.isnull(numeric, text) RETURNS numeric LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, nullif(trim($2), '''')::numeric, 0)';
 CREATE FUNCTION public.isnull(timestamp, text) RETURNS timestamp LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, coalesce(nullif(trim($2), ''''), ''1900-01-01'')::timestamp)';
 
+-- ISNULL of a bigint (count, sum of integers), numeric or integer with a number keeps the first type.
+CREATE FUNCTION public.isnull(bigint, integer) RETURNS bigint LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
+CREATE FUNCTION public.isnull(numeric, integer) RETURNS numeric LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
+CREATE FUNCTION public.isnull(integer, integer) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
+
+-- ISNULL(a, 0) where a is no number: T-SQL turns the 0 into a's type (a varchar gives '0').
+CREATE FUNCTION public.isnull(anyelement, integer) RETURNS anyelement LANGUAGE plpgsql IMMUTABLE AS $$
+BEGIN
+  IF $1 IS NOT NULL THEN RETURN $1; END IF;
+  EXECUTE format('SELECT %L::%s', $2, pg_typeof($1)) INTO $0;
+  RETURN $0;
+END $$;
+
 CREATE FUNCTION public.len(text) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT length(rtrim($1))';
 
 -- '+' joins text as in T-SQL.
@@ -74,14 +87,6 @@ BEGIN
   RETURN $2::text;
 END $$;
 
--- ISNULL(a, 0) where a is no number: T-SQL turns the 0 into a's type (a varchar gives '0').
-CREATE FUNCTION public.isnull(anyelement, integer) RETURNS anyelement LANGUAGE plpgsql IMMUTABLE AS $$
-BEGIN
-  IF $1 IS NOT NULL THEN RETURN $1; END IF;
-  EXECUTE format('SELECT %L::%s', $2, pg_typeof($1)) INTO $0;
-  RETURN $0;
-END $$;
-
 -- Text to datetime as T-SQL converts it: an empty string is 1900-01-01.
 CREATE FUNCTION public.tsql_datetime(text) RETURNS timestamp LANGUAGE sql STABLE AS $$
   SELECT CASE WHEN btrim($1) = '' THEN '1900-01-01'::timestamp ELSE timestamp_in(textout($1), 0, -1) END $$;
@@ -90,13 +95,6 @@ CREATE CAST (varchar AS timestamp) WITH FUNCTION public.tsql_datetime(text);
 
 -- DATEDIFF with a string for its end date: T-SQL converts the string to datetime.
 CREATE FUNCTION public.datediff(text, timestamp, text) RETURNS integer LANGUAGE sql STABLE AS 'SELECT datediff($1, $2, $3::timestamp)';
-
--- ISNULL of a bigint (count, sum of integers), numeric or integer with a number keeps the first type.
-CREATE FUNCTION public.isnull(bigint, integer) RETURNS bigint LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
-CREATE FUNCTION public.isnull(numeric, integer) RETURNS numeric LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
-CREATE FUNCTION public.isnull(integer, integer) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
-CREATE FUNCTION public.isnull(bigint, bigint) RETURNS bigint LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
-CREATE FUNCTION public.isnull(numeric, numeric) RETURNS numeric LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
 
 -- The key by which T-SQL compares a value with '': trailing spaces do not count, and '' as a date is
 -- 1900-01-01. TSqlRewriter puts it round x in CASE x WHEN ''.
