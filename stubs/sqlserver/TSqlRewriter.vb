@@ -123,20 +123,14 @@ Namespace RALNETEC.DataAccess
                 Dim m As Match = loMatches(liIndex)
                 Dim liStart As Integer = m.Index + m.Length
                 Dim liEnd As Integer = ScopeEnd(s, liStart)
-                Dim loFrom As Match = Regex.Match(s.Substring(liStart, liEnd - liStart), "\bfrom\b", Opts)
-                Dim liDepth As Integer = 0
                 ' The FROM that closes the list stands outside parentheses.
-                While loFrom.Success
-                    Dim lsBefore As String = s.Substring(liStart, loFrom.Index)
-                    If lsBefore.Split("("c).Length = lsBefore.Split(")"c).Length Then Exit While
-                    loFrom = loFrom.NextMatch()
-                End While
-                If loFrom.Success Then liEnd = liStart + loFrom.Index
+                Dim loFroms As List(Of Match) = TopLevel(s.Substring(liStart, liEnd - liStart), "\bfrom\b")
+                If loFroms.Count > 0 Then liEnd = liStart + loFroms(0).Index
                 Dim loItems As List(Of String) = SplitTopLevel(s.Substring(liStart, liEnd - liStart))
                 Dim lbChanged As Boolean = False
                 For i As Integer = 0 To loItems.Count - 1
                     Dim a As Match = Regex.Match(loItems(i), "^(\s*)(\w+|""[^""]+"")\s*=(?![=>])(.*)$", Opts)
-                    If a.Success AndAlso Not Regex.IsMatch(a.Groups(2).Value, "^(case|when|not|and|or)$", RegexOptions.IgnoreCase) Then
+                    If a.Success Then
                         loItems(i) = a.Groups(1).Value & "(" & a.Groups(3).Value & ") AS " & a.Groups(2).Value & " "
                         lbChanged = True
                     End If
