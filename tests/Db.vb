@@ -19,8 +19,9 @@ Public Module Db
         If loTest.Name <> msLastTest Then
             msLastTest = loTest.Name
             Execute("DO $$ BEGIN EXECUTE (SELECT 'TRUNCATE ' || string_agg('dbo.' || quote_ident(tablename), ', ') FROM pg_tables WHERE schemaname = 'dbo'); END $$")
+        Else
+            Execute("TRUNCATE " & String.Join(", ", psTables.Select(Function(t) "dbo." & t)))
         End If
-        Execute("TRUNCATE " & String.Join(", ", psTables.Select(Function(t) "dbo." & t)))
     End Sub
 
     ' Runs a statement of the test's own.
