@@ -223,9 +223,8 @@ Partial Public Class Reports
             End If
             ' Each comma-separated entry is trimmed and kept only if it parses as an Integer.
             ' For example, " 2, 5,x" becomes IN (2,5). The string "-1" skips the status
-            ' condition. Any text that CDbl cannot convert raises an exception, which the
-            ' Catch logs.
-            If CDbl(miProposalstatus) <> -1 Then
+            ' condition.
+            If Trim(miProposalstatus) <> "-1" Then
                 Dim lstrStatusList As New System.Text.StringBuilder
                 For Each lstrStatus As String In Split(miProposalstatus, ",")
                     Dim liStatus As Integer

@@ -215,6 +215,7 @@ Optional ByVal BlnCurrDesgTemp As Boolean = False, Optional ByVal psOrgShortName
 " isnull(PreSanc.TotalBuildUpArea,0) as SancArea " & vbCrLf & _
 " from BPPMC_TemplateProposals BP " & vbCrLf & _
 " Inner Join Message Msg on msg.MSGID=BP.DOCID  " & vbCrLf & _
+" Inner Join Message$Document MD  on MD.DOCID=MSG.MSGID  " & vbCrLf & _
 " Inner Join BP_Proposal_AnnexureA1 BPA1 On BPA1.ProposalID=BP.ProposalID  " & vbCrLf & _
 " Inner Join BP_Proposal_Status BPS On BPA1.ProposalID=BPS.ProposalID  " & vbCrLf & _
 " left join BPPMC_PrevSanctionData PreSanc on BP.ProposalId=PreSanc.ProposalId " & vbCrLf & _

@@ -172,7 +172,7 @@ Partial Public Class Reports
 
             psSQL = "Select ProposalId, BCPNO,Challandate,ChallanNo ,InwardDate, PaymentDate,ReceiptNo ,ChallanType,DBO.getFSI(ProposalId) as FSI, ArchitectTypeName as ArchitectName, OwnerFName as OwnerName, ApplicantName, DBO.getCaseType(ProposalID) as CaseType, "
 
-            psSQL &= msQueryString
+            psSQL = (psSQL & msQueryString).TrimEnd(", ".ToCharArray)
             psSQL &= " From vw_PivotPremiumRevenueReport " & _
                      "Where 1 = 1"
 

@@ -178,7 +178,7 @@ Partial Public Class Reports
                         Case CInt(Verification.ChallanRevenueHead.DevelpomentChargesAmount)
                             lsb.Append(" isnull(sum(RI23B),0) as RI23B, ")
                         Case CInt(Verification.ChallanRevenueHead.OtherAmount)
-                            lsb.Append(" isnull(sum(RI23C),0) as RI23C ")
+                            lsb.Append(" isnull(sum(RI23C),0) as RI23C, ")
                     End Select
 
                 Next

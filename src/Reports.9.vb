@@ -24,7 +24,7 @@ Partial Public Class Reports
                     ElseIf sHeead = "3" Then
                         sSQL.Append(" isnull(sum(RI23B),0) as RI23B, ")
                     ElseIf sHeead = "4" Then
-                        sSQL.Append(" isnull(sum(RI23C),0) as RI23C ")
+                        sSQL.Append(" isnull(sum(RI23C),0) as RI23C, ")
                     End If
                 Next
 

@@ -230,7 +230,7 @@ Partial Public Class Reports
             If pdtToDate = #1/1/1900# Then pdtToDate = Now()
             Select Case iDateType
                 Case DateType.ScrutinyDueDate
-                    sSQL.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "ScrutinyDueDate", " AND ", " BETWEEN "))
+                    sSQL.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "dbo.isWorkingDay(dateadd(d,dbo.getHoliday(InwardDate,DATEADD(d, 16, PROP.InwardDate)),DATEADD(d, 16, PROP.InwardDate)))", " AND ", " BETWEEN "))
                 Case DateType.InwardDate
                     sSQL.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "InwardDate", " AND ", " BETWEEN "))
             End Select

@@ -87,7 +87,7 @@ Public Class clsReports
                 pdtToDate = CDate(Now)
             End If
             ssql.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "ChallanDate", " AND ", " BETWEEN "))
-            ssql.Append(" " & clsEnums.MkSortClause(psSortOnColumn, SortBy))
+            ssql.Append(" " & clsEnums.MkSortClause(psSortOnColumn, SortBy = SortOrd.ASCENDING))
 
             Return GetData(ssql.ToString, "", Nothing, "TCDataSource")
 
@@ -1224,7 +1224,7 @@ Public Class clsReports
             End If
             ssql.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "PROP.ProposalInwardDate", " AND ", " BETWEEN "))
             ssql.Append(" ) Group by EFF.TargetId, EFF.TargetDesignationID,EFF.TimeTakenInDays,prop.RevNo,Prop.BCPNO, Prop.CaseType,EFF.MsgId,EFF.InwardNo,EFF.MsgCreateDt,EFF.InwardDate,EFF.OutWardDate,prop.ProposalStatus ")
-            ssql.Append(" " & clsEnums.MkSortClause(psSortOnColumn, SortBy))
+            ssql.Append(" " & clsEnums.MkSortClause(psSortOnColumn, SortBy = SortOrd.ASCENDING))
 
 
             Return GetData(ssql.ToString, "", Nothing, "TCDataSource")

@@ -34,6 +34,7 @@ Public Class ClassReportsTests
         Assert.Equal({"C1", "C2"}, Col(loRows, "ChallanNo"))
         Assert.Equal(500D, CDec(loRows(1)("PaidAmount")))
         Assert.Equal("North", loRows(0)("locationname"))
+        Assert.Equal({"C2", "C1"}, Col(Rows(moReports.GetChallanReport(iPaymentStatus:=ChallanPaymentStatus.PAID, sSector:="4", pdtFromDate:=March1, pdtToDate:=March31, psSortOnColumn:="ChallanNo", SortBy:=SortOrd.DESCENDING)), "ChallanNo"))
     End Sub
 
     <Fact>

@@ -62,8 +62,8 @@ Public Class Reports08To13Tests
         Challan(1, 40, 4D, "RT", 5, New Date(2024, 1, 12), New Date(2024, 1, 12))
         Challan(2, 30, 3D, "RT", 5, New Date(2023, 2, 12), New Date(2024, 2, 12))
 
-        ' CC date: only challans with a CC number and date count; the head list may end on RI23C.
-        Dim loCC = Rows(moReports.GetChallanRevenue(iDateType:=Reports.DateType.CCDate, pdtFromDate:=D1, pdtToDate:=D2, psbudgethead:="3,4")).Single()
+        ' CC date: only challans with a CC number and date count; RI23C may stand anywhere in the head list.
+        Dim loCC = Rows(moReports.GetChallanRevenue(iDateType:=Reports.DateType.CCDate, pdtFromDate:=D1, pdtToDate:=D2, psbudgethead:="4,3")).Single()
         Assert.Equal(1D, CDec(loCC("RI23B")))
         Assert.Equal(2D, CDec(loCC("RI23C")))
         ' "NA" gives the months alone.
@@ -84,7 +84,7 @@ Public Class Reports08To13Tests
         Challan(2, 20, 2D, "RT", 6, New Date(2024, 2, 10), New Date(2024, 2, 11), piArchitect:=2)
         Challan(2, 900, 9D, "RT", 7, New Date(2024, 2, 10), New Date(2024, 2, 11), piArchitect:=2)  ' other area
 
-        Dim loRows = Rows(moReports.GetArchitectRevenue(sArea:="5,6", iDateType:=Reports.DateType.InwardDate, pdtFromDate:=D1, pdtToDate:=D2, psbudgethead:="1,4"))
+        Dim loRows = Rows(moReports.GetArchitectRevenue(sArea:="5,6", iDateType:=Reports.DateType.InwardDate, pdtFromDate:=D1, pdtToDate:=D2, psbudgethead:="4,1"))
 
         Assert.Equal({"Apte", "Borkar"}, Col(loRows, "Name"))
         Assert.Equal({20D, 160D}, loRows.Select(Function(r) CDec(r("RI23"))).ToArray())
@@ -521,7 +521,7 @@ Public Class Reports08To13Tests
         Seniority(4, 7, 1, New Date(2024, 1, 5), piArea:=6)                       ' other area
         Seniority(5, 7, 1, New Date(2024, 1, 5), pdInward:=New Date(2023, 1, 5))  ' before the range
 
-        Dim loRows = Rows(moReports.GetDetailPreApproval(7, "1,2", D1, D2, 0, 5))
+        Dim loRows = Rows(moReports.GetDetailPreApproval(7, "1, 2", D1, D2, 0, 5))
 
         Assert.Equal({"B1", "B2"}, Col(loRows, "BCPNO").OrderBy(Function(s) s).ToArray())
         Assert.Equal("F1", loRows.First(Function(r) CStr(r("BCPNO")) = "B1")("FinalPlotNo"))

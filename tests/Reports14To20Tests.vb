@@ -326,6 +326,7 @@ Public Class Reports14To20Tests
         Assert.Equal("Remark 1", loRows(0)("Remarks"))
         ' The drawing committee filters on the drawing sub-status.
         Assert.Equal({"B3"}, Col(Rows(moReports.GetSummaryDetailIMC(New Date(2024, 1, 1), New Date(2024, 1, 31), psSortOnColumn:="BP.BCPNO", psStatus:="1", psDwgSubStatus:="6")), "BCPNO"))
+        Assert.Equal({"B1", "B3"}, Col(Rows(moReports.GetSummaryDetailIMC(New Date(2024, 1, 1), New Date(2024, 1, 31), psCaseType:="1", psProposalType:="2")), "BCPNO"))
     End Sub
 
     <Fact>

@@ -110,6 +110,8 @@ Public Class Reports21To27Tests
         Assert.Equal(500D, CDec(loRow("PlotArea")))
         Assert.Equal(250D, CDec(loRow("SancArea")))
         Assert.Equal("South", loRow("Zone"))
+        Execute("UPDATE dbo.message$document SET ischeckedout = 0 WHERE docid = 101")
+        Assert.Equal({"B2"}, Col(Rows(moReports.GetFileApprovedDetail(pdtFromDate:=D(3, 1), psOffType:="0", PreFormat:="1")), "BCPNo"))
     End Sub
 
     <Fact>

@@ -269,6 +269,7 @@ Public Class Reports45To48Tests
         Assert.Equal(1.5D, CDec(loRows(0)("FSI")))
         Assert.Equal("Revised", loRows(0)("CaseType"))
         Assert.Equal("Own", loRows(0)("OwnerName"))
+        Assert.Equal(5, Rows(moReports.GetPremiumCharges(Mar1, Mar31)).Length)
     End Sub
 
     <Fact>

@@ -40,6 +40,7 @@ Public Class ReportsTests
         Assert.Equal(New Date(2024, 5, 19), CDate(loRows(0)("ScrutinyDueDate")))
         Assert.Equal(2, CInt(loRows(1)("HolidayCount")))
         Assert.Equal(New Date(2024, 5, 20), CDate(loRows(1)("ScrutinyDueDate")))
+        Assert.Equal({"B1"}, Col(Rows(moReports.GetScrutinyDue(sArea:="4", iDateType:=Reports.DateType.ScrutinyDueDate, pdtFromDate:=New Date(2024, 5, 19), pdtToDate:=New Date(2024, 5, 19))), "BCPNo"))
     End Sub
 
     <Fact>
