@@ -399,6 +399,7 @@ CREATE TABLE dbo.b_projectdetails (
 , fileno varchar(50)
 , tempno varchar(50)
 , proposaldate timestamp
+, inwarddate timestamp
 , approvedon timestamp
 , approvedbyid integer
 , createdofficeid integer
@@ -2497,7 +2498,8 @@ CREATE TABLE dbo.vw_filesummeryreport (
 );
 
 -- vw_RevenueReport is read in two shapes: by head names (Reports.7.vb) and by head ids (clsReports.vb).
-CREATE TABLE dbo.vw_revenuereport (
+-- It is a view of the rows of revenuereport until clsReports.CreateViewForRevenue_ZALVERO replaces it.
+CREATE TABLE dbo.revenuereport (
   monthyear varchar(20)
 , monthyearint integer
 , casedept varchar(20)
@@ -2662,6 +2664,7 @@ CREATE TABLE dbo.vw_revenuereport (
 , reconciledate timestamp
 , receiptgenerated varchar(50)
 );
+CREATE VIEW dbo.vw_revenuereport AS SELECT * FROM dbo.revenuereport;
 
 -- Functions.
 -- getHoliday: the number of holidays between the two dates, whichever comes first.
@@ -2840,30 +2843,31 @@ CREATE FUNCTION dbo.referbackprocess(integer, timestamp, timestamp) RETURNS inte
 -- Procedures.
 -- Pro_ProposalSummary(location, from, to[, proposal type (-1 all)][, case track ('' all)]): the location's
 -- proposals of the period by the state of their message. A fourth argument in quotes is the case track.
-CREATE FUNCTION dbo.pro_proposalsummary(integer, timestamp, timestamp, integer DEFAULT -1, text DEFAULT '')
+-- The dates come as T-SQL strings (a time alone is that time on 1900-01-01).
+CREATE FUNCTION dbo.pro_proposalsummary(integer, text, text, integer DEFAULT -1, text DEFAULT '')
 RETURNS TABLE(locationid integer, locationname varchar, totalproposals integer, inprocess integer, approved integer, rejected integer)
 LANGUAGE sql STABLE AS $$
   SELECT rl.locationid, rl.locationname, count(*)::int, (count(*) FILTER (WHERE m.state = 1))::int
        , (count(*) FILTER (WHERE m.state = 3))::int, (count(*) FILTER (WHERE m.state = 2))::int
   FROM dbo.b_projectdetails bp JOIN dbo.message m ON m.msgid = bp.docid
   JOIN dbo.record$location rl ON rl.locationid = bp.createdofficeid
-  WHERE bp.createdofficeid = $1 AND bp.proposaldate BETWEEN $2 AND $3
+  WHERE bp.createdofficeid = $1 AND bp.proposaldate BETWEEN $2::timestamp AND $3::timestamp
     AND ($4 = -1 OR bp.proposaltype = $4) AND ($5 = '' OR bp.casetrack = $5)
   GROUP BY rl.locationid, rl.locationname $$;
 
-CREATE FUNCTION dbo.pro_proposalsummary(integer, timestamp, timestamp, text)
+CREATE FUNCTION dbo.pro_proposalsummary(integer, text, text, text)
 RETURNS TABLE(locationid integer, locationname varchar, totalproposals integer, inprocess integer, approved integer, rejected integer)
 LANGUAGE sql STABLE AS 'SELECT * FROM dbo.pro_proposalsummary($1, $2, $3, -1, $4)';
 
 -- Pro_AreaWisePendency(location, from, to[, proposal type (-1 all)][, case track ('' all)]): the location's
 -- proposals of the period still in process (state 1) and the longest wait in days.
-CREATE FUNCTION dbo.pro_areawisependency(integer, timestamp, timestamp, integer DEFAULT -1, text DEFAULT '')
+CREATE FUNCTION dbo.pro_areawisependency(integer, text, text, integer DEFAULT -1, text DEFAULT '')
 RETURNS TABLE(locationid integer, locationname varchar, pendingcases integer, maxpendingdays integer)
 LANGUAGE sql STABLE AS $$
   SELECT rl.locationid, rl.locationname, count(*)::int, max(localtimestamp::date - m.startdate::date)
   FROM dbo.b_projectdetails bp JOIN dbo.message m ON m.msgid = bp.docid
   JOIN dbo.record$location rl ON rl.locationid = bp.createdofficeid
-  WHERE bp.createdofficeid = $1 AND bp.proposaldate BETWEEN $2 AND $3 AND m.state = 1
+  WHERE bp.createdofficeid = $1 AND bp.proposaldate BETWEEN $2::timestamp AND $3::timestamp AND m.state = 1
     AND ($4 = -1 OR bp.proposaltype = $4) AND ($5 = '' OR bp.casetrack = $5)
   GROUP BY rl.locationid, rl.locationname $$;
 

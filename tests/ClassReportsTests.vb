@@ -232,6 +232,33 @@ Public Class ClassReportsTests
     End Sub
 
     <Fact>
+    Public Sub CreateViewForRevenue_ZALVERO_ReplacesTheViewThatGetRevenueReads()
+        Reset("bppmc_templateproposals", "bptmc_templatechallan", "bptmc_challanbudgetdetails", "bptmc_reconcilchallan")
+        Dim lsCols = "proposalid, casetype, areacode, wardid, inwarddate, proposaltype"
+        Insert("bppmc_templateproposals", lsCols, 1, "1", 4, 9, New Date(2024, 1, 5), "R")
+        Insert("bppmc_templateproposals", lsCols, 2, "2", 4, 9, New Date(2024, 1, 5), "R")  ' other case type
+        Insert("bppmc_templateproposals", lsCols, 3, "1", 5, 9, New Date(2024, 1, 5), "R")  ' other zone
+        Insert("bppmc_templateproposals", lsCols, 4, "1", 4, 9, New Date(2009, 1, 5), "R")  ' inward before June 2010
+        For liId As Integer = 1 To 5
+            Insert("bptmc_templatechallan", "challanid, proposalid, verificationdate", liId, If(liId = 5, 1, liId), New Date(2024, 3, 10))
+            Insert("bptmc_challanbudgetdetails", "challanid, budgetid, amount", liId, 1, 100D)
+            If liId <> 5 Then Insert("bptmc_reconcilchallan", "challanid, receiptno", liId, "R" & liId)  ' challan 5: no receipt
+        Next
+        Insert("bptmc_challanbudgetdetails", "challanid, budgetid, amount", 1, 1, 50D)
+        Insert("bptmc_challanbudgetdetails", "challanid, budgetid, amount", 1, 62, 7D)
+        Try
+            moReports.CreateViewForRevenue_ZALVERO("1", "-1", "-1", "4", "-1")
+
+            Dim loRow = Rows(moReports.GetRevenue(pdtFromDate:=March1, pdtToDate:=March31, psbudgethead:="1,62")).Single()
+            Assert.Equal("MAR 2024", loRow("MonthYear"))
+            Assert.Equal(150D, CDec(loRow("ID1")))
+            Assert.Equal(7D, CDec(loRow("ID62")))
+        Finally
+            Execute("DROP VIEW dbo.vw_revenuereport; CREATE VIEW dbo.vw_revenuereport AS SELECT * FROM dbo.revenuereport")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub GetAbstract_SumsTheTopLevelHeads()
         Reset("bptmc_budgetmaster", "vw_abstractreport")
         Insert("bptmc_budgetmaster", "budgetcode, parentid", 1, 0)
@@ -336,7 +363,7 @@ Public Class ClassReportsTests
         Insert("person", "personid, name, email, mobile", 7, "Arch", "a@x.in", "98")
         Dim lsCols = "proposalid, bcpno, tempno, casetype, architecttypename, applicantname, areacode, architectid"
         Insert("bppmc_templateproposals", lsCols, 1, "B1", "T1", "New", "Arch", "Shah", 5, 7)
-        Insert("bppmc_templateproposals", lsCols, 2, " ", "T2", "New", "Arch", "Rao", 5, 7)
+        Insert("bppmc_templateproposals", lsCols, 2, "", "T2", "New", "Arch", "Rao", 5, 7)
         Insert("bppmc_templateproposals", lsCols, 3, "B3", "T3", "New", "Arch", "Rao", 6, 7)
         For liId As Integer = 1 To 3
             Insert("message", "msgid, msgtypid, msgsubtypid, state, msgcreatedt", liId, 3, If(liId = 3, 4, 3), 1, New Date(2024, 3, 10 - liId))
@@ -363,7 +390,7 @@ Public Class ClassReportsTests
         Insert("bptmc_buildinghead", "buildingheadid, proposalid", 50, 1)
         Insert("bptmc_buildingdetails", "buildingheadid, buildinguse, buildingsubuse", 50, "11", 21)
         For liId As Integer = 1 To 3
-            Insert("bppmc_templateproposals", "proposalid, bcpno, tempno, areacode, wardid, architectid", liId, "B" & liId, "T" & liId, 5, 9, 7)
+            Insert("bppmc_templateproposals", "proposalid, bcpno, tempno, areacode, wardid, architectid", liId, If(liId = 2, "", "B" & liId), "T" & liId, 5, 9, 7)
             Insert("bp_proposalmessages", "messageid, proposalid", liId, liId)
         Next
         Insert("message", "msgid, msgtypid, msgsubtypid, state, startdate, statusdate", 1, 3, 4, 3, New Date(2024, 3, 1), New Date(2024, 3, 15))
@@ -372,7 +399,7 @@ Public Class ClassReportsTests
 
         Dim loRows = Rows(moReports.GetApproveTimeLimits(March1, March31, "4,6"))
 
-        Assert.Equal({"B1", "B2"}, Col(loRows, "FileNo"))
+        Assert.Equal({"B1", "T2"}, Col(loRows, "FileNo"))
         Assert.Equal({"Scrutiny", "CC"}, Col(loRows, "Stage"))
         Assert.Equal(14, CInt(loRows(0)("TotalApproveRejectDays")))
         Assert.Equal(3, CInt(loRows(0)("Holidays")))
@@ -483,6 +510,8 @@ Public Class ClassReportsTests
         Assert.Equal(1, CInt(Rows(moCommon.Pro_ProposalSummary(5, March1, March31, piCaseTrack:="RT", psProposalTypeNew:="2")).Single()("totalproposals")))
         ' Without dates: every proposal up to now.
         Assert.Equal(3, CInt(Rows(moCommon.Pro_ProposalSummary(5, isDateApplicable:=False)).Single()("totalproposals")))
+        ' The default dates go as a time alone, which is 1 January 1900: an empty range.
+        Assert.Empty(Rows(moCommon.Pro_ProposalSummary(5)))
     End Sub
 
     <Fact>
@@ -494,6 +523,7 @@ Public Class ClassReportsTests
         Assert.Equal(10, CInt(loRow("maxpendingdays")))
         Assert.Equal(1, CInt(Rows(moCommon.Pro_AreaWisePendency(5, isDateApplicable:=False, psProposalType:=1, piCaseTrack:="RT")).Single()("pendingcases")))
         Assert.Empty(Rows(moCommon.Pro_AreaWisePendency(5, March1, March31, psProposalType:=1)))
+        Assert.Empty(Rows(moCommon.Pro_AreaWisePendency(5)))
     End Sub
 
     <Fact>

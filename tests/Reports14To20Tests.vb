@@ -130,6 +130,7 @@ Public Class Reports14To20Tests
         Assert.Equal(3, CInt(loRow("BudgetID")))
         Assert.Equal(70, CInt(loRow("DOCID")))
         Assert.Equal("Asha", loRow("OwnerName"))
+        Assert.Equal("T7", loRow("BCPNO"))  ' no file number yet: the temporary one
         Assert.Equal({"C1", "C3"}, Col(Rows(moReports.GetChallanListByHeadId(7, "3")), "ChallanNo").OrderBy(Function(s) s).ToArray())
     End Sub
 

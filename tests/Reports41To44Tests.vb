@@ -168,6 +168,10 @@ Public Class Reports41To44Tests
         Assert.Equal({100D, 200D}, loRows.Select(Function(r) CDec(r("AmountbyAuthority"))).ToArray())
         Assert.Equal("Scrutiny fee", loRows(0)("Description"))
         Assert.Equal({"C2", "C2"}, Col(Rows(moReports.GetFeeCollection(D1, D31, msFilterOn:=Reports.DateType.ChallanDate, psDeptType:="TP")), "ChallanNo"))
+        ' Received date: the proposal's inward date.
+        Insert("b_projectdetails", "proposalid, inwarddate", 7, New Date(2024, 4, 2))
+        Assert.Equal(5, Rows(moReports.GetFeeCollection(New Date(2024, 4, 1), New Date(2024, 4, 30), "1", msFilterOn:=Reports.DateType.ReceivedDate)).Length)
+        Assert.Empty(Rows(moReports.GetFeeCollection(D1, D31, "1", msFilterOn:=Reports.DateType.ReceivedDate)))
     End Sub
 
     <Fact>

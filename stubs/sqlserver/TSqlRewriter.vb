@@ -1,5 +1,5 @@
 ' Part of the SQL Server stand-in: rewrites, before a statement runs on PostgreSQL, the T-SQL that no
-' PostgreSQL definition can bridge (TOP n, CONVERT, unit words, [names], EXEC, alias = expr, CASE … '', CHAR(n), ROWNUM).
+' PostgreSQL definition can bridge (TOP n, CONVERT, unit words, [names], EXEC, ALTER VIEW, alias = expr, CASE … '', CHAR(n), ROWNUM).
 ' What a definition can do is in the .sql files beside this one.
 Imports System.Text.RegularExpressions
 
@@ -18,13 +18,15 @@ Namespace RALNETEC.DataAccess
                                                                       End Function)
             s = Regex.Replace(s, "\[([^\]]+)\]", Function(m) """" & m.Groups(1).Value.ToLowerInvariant() & """")
             s = Regex.Replace(s, "^\s*EXEC(?:UTE)?\s+([\w.]+)\s*(.*?)\s*;?\s*$", "SELECT * FROM $1($2)", Opts)
+            ' ALTER VIEW replaces the whole definition, its columns included.
+            s = Regex.Replace(s, "^\s*ALTER\s+VIEW\s+([\w.]+)\s+AS\b", "DROP VIEW $1; CREATE VIEW $1 AS", Opts)
             s = Regex.Replace(s, "\b(datediff|dateadd|datepart|datename)\s*\(\s*""?([a-z]+)""?\s*,", "$1('$2',", Opts)
             ' CASE … THEN '' ELSE x END: T-SQL turns the '' into x's type (1900-01-01 for a date, 0 for a number).
             s = Regex.Replace(s, "\bthen\s+" & ChrW(1) & "(\d+)" & ChrW(2) & "\s+else\s+([\w.]+)\s+end\b", Function(m) If(loLiterals(CInt(m.Groups(1).Value)) = "''", "then tsql_empty(" & m.Groups(2).Value & ") else " & m.Groups(2).Value & " end", m.Value), Opts)
             ' LIKE compares without case, as under SQL Server's default collation.
             s = Regex.Replace(s, "\blike\b", "ILIKE", Opts)
-            ' CASE x WHEN '' compares as T-SQL does: trailing spaces ignored, '' as a date is 1/1/1900.
-            s = Regex.Replace(s, "\bCASE\s+((?!WHEN\b)(?:[^()\s]+|\([^()]*\))+)\s+WHEN\s+(" & ChrW(1) & "(\d+)" & ChrW(2) & ")", Function(m) If(loLiterals(CInt(m.Groups(3).Value)) = "''", "CASE tsql_cmpkey(" & m.Groups(1).Value & ") WHEN " & m.Groups(2).Value, m.Value), Opts)
+            ' CASE x WHEN '' (or ' ') compares as T-SQL does: trailing spaces ignored, '' as a date is 1/1/1900.
+            s = Regex.Replace(s, "\bCASE\s+((?!WHEN\b)(?:[^()\s]+|\([^()]*\))+)\s+WHEN\s+" & ChrW(1) & "(\d+)" & ChrW(2), Function(m) If(Regex.IsMatch(loLiterals(CInt(m.Groups(2).Value)), "^' *'$"), "CASE tsql_cmpkey(" & m.Groups(1).Value & ") WHEN ''", m.Value), Opts)
             ' CHAR(n), the character of code n, is a type name to PostgreSQL: chr(n). CAST(x AS char(n)) and CONVERT(char(n), x) keep their type.
             s = Regex.Replace(s, "(?<!\bas\s+|\bconvert\s*\(\s*)\bchar\s*\(\s*(\d+)\s*\)", "chr($1)", Opts)
             s = RewriteConvert(s)

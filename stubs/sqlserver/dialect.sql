@@ -87,9 +87,10 @@ BEGIN
   RETURN $2::text;
 END $$;
 
--- Text to datetime as T-SQL converts it: an empty string is 1900-01-01.
+-- Text to datetime as T-SQL converts it: an empty string is 1900-01-01, a time alone is that time on 1900-01-01.
 CREATE FUNCTION public.tsql_datetime(text) RETURNS timestamp LANGUAGE sql STABLE AS $$
-  SELECT CASE WHEN btrim($1) = '' THEN '1900-01-01'::timestamp ELSE timestamp_in(textout($1), 0, -1) END $$;
+  SELECT CASE WHEN btrim($1) = '' THEN '1900-01-01'::timestamp
+    ELSE timestamp_in(textout(CASE WHEN $1 ~ '^\s*\d+:\d' THEN '1900-01-01 ' || $1 ELSE $1 END), 0, -1) END $$;
 CREATE CAST (text AS timestamp) WITH FUNCTION public.tsql_datetime(text);
 CREATE CAST (varchar AS timestamp) WITH FUNCTION public.tsql_datetime(text);
 
