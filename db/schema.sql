@@ -806,19 +806,7 @@ CREATE TABLE dbo.vw_areawisesummarypcc (
 , casetype integer
 );
 
-CREATE TABLE dbo.vw_areawisesummaryocc (
-  zonename varchar(100)
-, zoneid integer
-, areaname varchar(100)
-, areacode integer
-, totalinward integer
-, inprocess integer
-, planapprove integer
-, approved integer
-, rejected integer
-, docreceivedate timestamp
-, casetype integer
-);
+CREATE TABLE dbo.vw_areawisesummaryocc (LIKE dbo.vw_areawisesummarypcc);
 
 CREATE TABLE dbo.vw_officerdcrcellpendency (
   locationname varchar(100)
@@ -1116,29 +1104,7 @@ CREATE TABLE dbo.vw_pivotrevenuereport (
 , sanctionfees numeric
 );
 
-CREATE TABLE dbo.vw_pivotrevenuereportwithparent (
-  challanid integer
-, bcpno varchar(50)
-, fileno varchar(50)
-, challanno varchar(50)
-, challandate timestamp
-, challantype integer
-, proposaltype varchar(50)
-, inwarddate timestamp
-, proposaldate timestamp
-, totalamountbysystem numeric
-, paymentstatus integer
-, paymentdate timestamp
-, "scrutiny fee" numeric
-, "development charges" numeric
-, totalchallanamount numeric
-, challanstatus integer
-, receiptno varchar(50)
-, ownername varchar(200)
-, areacode integer
-, scrutinyfees numeric
-, sanctionfees numeric
-);
+CREATE TABLE dbo.vw_pivotrevenuereportwithparent (LIKE dbo.vw_pivotrevenuereport);
 
 CREATE TABLE dbo.vw_genrptmouzawise (
   areacode integer
@@ -1322,16 +1288,7 @@ CREATE TABLE dbo.vw_areapendencypcc (
 , approved integer
 );
 
-CREATE TABLE dbo.vw_areapendencyocc (
-  areacode integer
-, targetpostid integer
-, casetype varchar(50)
-, inwarddate timestamp
-, totalinward integer
-, inprocess integer
-, rejected integer
-, approved integer
-);
+CREATE TABLE dbo.vw_areapendencyocc (LIKE dbo.vw_areapendencypcc);
 
 CREATE TABLE dbo.vw_challanrevenuereport (
   monthyear varchar(20)
@@ -1968,44 +1925,7 @@ CREATE TABLE dbo.vwsancsummbeforeautorej (
 , docreceivedate timestamp
 );
 
-CREATE TABLE dbo.vwsancsummafterautorej (
-  totrec integer
-, passinrules integer
-, sancareapassinrules numeric
-, builtareapassinrules numeric
-, plotareapassinrules numeric
-, failedinrules integer
-, sancareafailedinrules numeric
-, builtareafailedinrules numeric
-, plotareafailedinrules numeric
-, scrdnnotverbyoff integer
-, sancareascrdnnotverbyoff numeric
-, builtareascrdnnotverbyoff numeric
-, plotareascrdnnotverbyoff numeric
-, scrpending integer
-, sancareascrpending numeric
-, builtareascrpending numeric
-, plotareascrpending numeric
-, scrupendingintime integer
-, scrupendingovertime integer
-, scrntdn integer
-, sancareascrntdn numeric
-, builtareascrntdn numeric
-, plotareascrntdn numeric
-, rejected integer
-, sancarearejected numeric
-, builtarearejected numeric
-, plotarearejected numeric
-, approved integer
-, sancareaapproved numeric
-, builtareaapproved numeric
-, plotareaapproved numeric
-, casesubtype integer
-, areacode integer
-, inwarddate timestamp
-, subdivisionlayoutdate timestamp
-, docreceivedate timestamp
-);
+CREATE TABLE dbo.vwsancsummafterautorej (LIKE dbo.vwsancsummbeforeautorej);
 
 CREATE TABLE dbo.vwareapassinrules (
   totrec integer
@@ -2032,30 +1952,9 @@ CREATE TABLE dbo.vwareaapproved (
 , approvaldate timestamp
 );
 
-CREATE TABLE dbo.vwareabupassinrules (
-  totrec integer
-, passinrules integer
-, sancareapassinrules numeric
-, builtareapassinrules numeric
-, plotareapassinrules numeric
-, totalslabpassinrule numeric
-, casesubtype integer
-, areacode integer
-, inwarddate timestamp
-);
+CREATE TABLE dbo.vwareabupassinrules (LIKE dbo.vwareapassinrules);
 
-CREATE TABLE dbo.vwareabuapproved (
-  totrec integer
-, approved integer
-, sancareaapproved numeric
-, builtareaapproved numeric
-, plotareaapproved numeric
-, totalslab numeric
-, casesubtype integer
-, areacode integer
-, inwarddate timestamp
-, approvaldate timestamp
-);
+CREATE TABLE dbo.vwareabuapproved (LIKE dbo.vwareaapproved);
 
 CREATE TABLE dbo.vwsummaryforauthority (
   zoneid integer
@@ -2120,18 +2019,7 @@ CREATE TABLE dbo.vw_weeklyreport (
 , totalnotinformat integer
 );
 
-CREATE TABLE dbo.vw_resubmissionreport (
-  wardid integer
-, areacode integer
-, inwarddate timestamp
-, totalinward integer
-, totalinprocess integer
-, totalrejected integer
-, totalscrutinized integer
-, totalapproved integer
-, totalresubmit integer
-, totalnotinformat integer
-);
+CREATE TABLE dbo.vw_resubmissionreport (LIKE dbo.vw_weeklyreport);
 
 CREATE TABLE dbo.vw_revenuesummaryreport (
   monthyear varchar(20)
