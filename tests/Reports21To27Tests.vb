@@ -267,17 +267,19 @@ Public Class Reports21To27Tests
         Assert.Equal(2, CInt(moReports.GetFileScrutinyStatus(pdtFromDate:=D(4, 1), pdtToDate:=D(4, 30), menDateBetween:=Reports.enFiterDateType.Document_receive_in_corporation, menFilterBy:=Reports.enFiterType.DocReceiveDate).Tables(0).Rows(0)("TotRec")))
     End Sub
 
+    ' The columns of the scrutinized-area views (vwArea… and vwAreaBU…) that the area reports read.
+    Private Const PassCols As String = "totrec, passinrules, sancareapassinrules, builtareapassinrules, plotareapassinrules, totalslabpassinrule, casesubtype, areacode, inwarddate"
+    Private Const ApprovedCols As String = "totrec, approved, sancareaapproved, builtareaapproved, plotareaapproved, totalslab, casesubtype, areacode, inwarddate, approvaldate"
+
     <Fact>
     Public Sub GetScrutinizedArea_SumsAreasPassedOrApproved()
         Reset("vwareapassinrules", "vwareaapproved")
-        Dim lsPass As String = "totrec, passinrules, sancareapassinrules, builtareapassinrules, plotareapassinrules, totalslabpassinrule, casesubtype, areacode, inwarddate"
-        Insert("vwareapassinrules", lsPass, 1, 1, 100D, 80D, 500D, 2D, 1, 1, D(3, 2))
-        Insert("vwareapassinrules", lsPass, 1, 1, 50D, 40D, 300D, 1D, 1, 1, D(3, 9))
-        Insert("vwareapassinrules", lsPass, 1, 1, 70D, 70D, 70D, 1D, 1, 2, D(3, 9))
-        Insert("vwareapassinrules", lsPass, 1, 1, 70D, 70D, 70D, 1D, 1, 1, D(5, 9))
-        Dim lsApproved As String = "totrec, approved, sancareaapproved, builtareaapproved, plotareaapproved, totalslab, casesubtype, areacode, inwarddate, approvaldate"
-        Insert("vwareaapproved", lsApproved, 1, 1, 90D, 60D, 400D, 3D, 1, 1, D(1, 2), D(3, 3))
-        Insert("vwareaapproved", lsApproved, 1, 1, 90D, 60D, 400D, 3D, 1, 1, D(3, 2), D(5, 3))
+        Insert("vwareapassinrules", PassCols, 1, 1, 100D, 80D, 500D, 2D, 1, 1, D(3, 2))
+        Insert("vwareapassinrules", PassCols, 1, 1, 50D, 40D, 300D, 1D, 1, 1, D(3, 9))
+        Insert("vwareapassinrules", PassCols, 1, 1, 70D, 70D, 70D, 1D, 1, 2, D(3, 9))
+        Insert("vwareapassinrules", PassCols, 1, 1, 70D, 70D, 70D, 1D, 1, 1, D(5, 9))
+        Insert("vwareaapproved", ApprovedCols, 1, 1, 90D, 60D, 400D, 3D, 1, 1, D(1, 2), D(3, 3))
+        Insert("vwareaapproved", ApprovedCols, 1, 1, 90D, 60D, 400D, 3D, 1, 1, D(3, 2), D(5, 3))
 
         Dim loRow = Rows(moReports.GetScrutinizedArea(pdtFromDate:=D(3, 1), pdtToDate:=D(3, 31), AreaCode:="1")).Single()
 
@@ -295,13 +297,11 @@ Public Class Reports21To27Tests
     <Fact>
     Public Sub GetScrutinizedBuiltupArea_SumsBuiltUpAreasPassedOrApproved()
         Reset("vwareabupassinrules", "vwareabuapproved")
-        Dim lsPass As String = "totrec, passinrules, sancareapassinrules, builtareapassinrules, plotareapassinrules, totalslabpassinrule, casesubtype, areacode, inwarddate"
-        Insert("vwareabupassinrules", lsPass, 1, 1, 100D, 80D, 500D, 2D, 1, 1, D(3, 2))
-        Insert("vwareabupassinrules", lsPass, 1, 1, 50D, 40D, 300D, 1D, 2, 1, D(3, 9))
-        Insert("vwareabupassinrules", lsPass, 1, 1, 50D, 45D, 300D, 1D, 1, 1, D(6, 9))
-        Dim lsApproved As String = "totrec, approved, sancareaapproved, builtareaapproved, plotareaapproved, totalslab, casesubtype, areacode, inwarddate, approvaldate"
-        Insert("vwareabuapproved", lsApproved, 1, 1, 90D, 60D, 400D, 3D, 1, 1, D(1, 2), D(3, 3))
-        Insert("vwareabuapproved", lsApproved, 1, 1, 90D, 65D, 400D, 3D, 1, 2, D(1, 2), D(3, 4))
+        Insert("vwareabupassinrules", PassCols, 1, 1, 100D, 80D, 500D, 2D, 1, 1, D(3, 2))
+        Insert("vwareabupassinrules", PassCols, 1, 1, 50D, 40D, 300D, 1D, 2, 1, D(3, 9))
+        Insert("vwareabupassinrules", PassCols, 1, 1, 50D, 45D, 300D, 1D, 1, 1, D(6, 9))
+        Insert("vwareabuapproved", ApprovedCols, 1, 1, 90D, 60D, 400D, 3D, 1, 1, D(1, 2), D(3, 3))
+        Insert("vwareabuapproved", ApprovedCols, 1, 1, 90D, 65D, 400D, 3D, 1, 2, D(1, 2), D(3, 4))
 
         Dim loRow = Rows(moReports.GetScrutinizedBuiltupArea(pdtFromDate:=D(3, 1), pdtToDate:=D(3, 31), CaseSubType:="1,2")).Single()
 
