@@ -2143,54 +2143,6 @@ CREATE TABLE dbo.vw_dayscount (
 , inwarddate timestamp
 );
 
-CREATE TABLE dbo.vw_rptmonthwisesancation (
-  monthyear varchar(20)
-, sanctionyearint integer
-, sanactioncase integer
-, proposalid integer
-, ccno varchar(50)
-, sanctiondate timestamp
-, bcpno varchar(50)
-, casetype integer
-, proposaldate timestamp
-, approveddate timestamp
-, area integer
-, ownername varchar(200)
-, architectname varchar(200)
-, surveyno varchar(50)
-, plotno varchar(50)
-, hissano varchar(50)
-, ctsno varchar(50)
-, finalplotno varchar(50)
-, societyname varchar(200)
-, plotarea numeric
-, biid integer
-, biname varchar(100)
-, aeid integer
-, aename varchar(100)
-, autodcrkey varchar(50)
-, noofsheet integer
-, fsi numeric
-, tenaments integer
-, residentialarea numeric
-, nonresidentialarea numeric
-, profoffices integer
-, offices integer
-, shops integer
-, units integer
-, buildingheight numeric
-, casedept varchar(20)
-, proposedproject varchar(50)
-, casetrack varchar(20)
-, proposaltype varchar(50)
-, wardid integer
-, zoneid integer
-, casesubtype integer
-, colonyid integer
-, builduparea numeric
-, carpetarea numeric
-);
-
 CREATE TABLE dbo.vw_printcell (
   proposalid integer
 , ccno varchar(50)
@@ -2228,6 +2180,19 @@ CREATE TABLE dbo.vw_printcell (
 , proposedproject varchar(50)
 , casetrack varchar(20)
 , proposaltype varchar(50)
+);
+
+CREATE TABLE dbo.vw_rptmonthwisesancation (
+  monthyear varchar(20)
+, sanctionyearint integer
+, sanactioncase integer
+, LIKE dbo.vw_printcell
+, wardid integer
+, zoneid integer
+, casesubtype integer
+, colonyid integer
+, builduparea numeric
+, carpetarea numeric
 );
 
 CREATE TABLE dbo.vw_challanreport (
