@@ -31,6 +31,10 @@ Partial Public Class Reports
         Return psValues
     End Function
 
+    Private Shared Function SqlDateText(ByVal pdtValue As DateTime) As String
+        Return pdtValue.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
+    End Function
+
     ''' <summary>
     ''' This function will be used to get Plinth Nad Occupancy Details between two selected date with respect to certificate type.
     ''' </summary>
@@ -285,7 +289,7 @@ Partial Public Class Reports
             ' ten-designation layout with WardID, so the columns returned depend on this name.
             If psOrgShortName = "TALVALIX" Then
                 lcSQLQuery.Append(" SELECT  LocationName, AreaCode ,CLERKID, JEID, DEID, DYCEID, CEID , ").Append(" sum(CLERK) as CLERK , ").Append(" sum(JE) as JE , ").Append(" sum(DE) as DE , ").Append(" sum(DYCE) as DYCE ,").Append(" sum(CE) as CE ,").Append(" (sum(CLERK) + sum(JE) + sum(DE) + sum(DYCE) +  sum(CE)) as Total  ").Append(" FROM VW_PendingProposals where 1=1 ")
-                lcSQLQuery.Append(" AND INWARDDATE BETWEEN '" & pdtFromDate & "' AND '" & pdtToDate & "' ")
+                lcSQLQuery.Append(" AND INWARDDATE BETWEEN '" & SqlDateText(pdtFromDate) & "' AND '" & SqlDateText(pdtToDate) & "' ")
                 If piAreaCode > -1 Then
                     lcSQLQuery.Append(" AND AreaCode = " & piAreaCode & " ")
                 End If
@@ -295,7 +299,7 @@ Partial Public Class Reports
                 lcSQLQuery.Append(" GROUP BY LocationName, AREACODE , CLERKID, JEID, DEID,  DYCEID, CEID ORDER BY AREACODE ")
             Else
                 lcSQLQuery.Append(" SELECT  LocationName, AreaCode, WardID, CLERKID, MSID ,JEID, AEID, DYCPID, DYCEID, ATPOID, DYCOID, CEID, COID, ").Append(" sum(CLERK) as CLERK , ").Append(" sum(MS) as MS , ").Append(" sum(JE) as JE , ").Append(" sum(AE) as AE , ").Append(" sum(DYCP) as DYCP ,").Append(" sum(DYCE) as DYCE ,").Append(" sum(ATPO) as ATPO ,").Append(" sum(DYCO) as DYCO ,").Append(" sum(CE) as CE ,").Append(" sum(CO) as CO ,").Append(" (sum(CLERK) + sum(MS) + sum(JE) + sum(AE) + sum(DYCP) + sum(DYCO) + sum(ATPO) + sum(CE) + sum(CO) + sum(DYCE)) as Total  ").Append(" FROM VW_PendingProposals where 1=1 ")
-                lcSQLQuery.Append(" AND INWARDDATE BETWEEN '" & pdtFromDate & "' AND '" & pdtToDate & "' ")
+                lcSQLQuery.Append(" AND INWARDDATE BETWEEN '" & SqlDateText(pdtFromDate) & "' AND '" & SqlDateText(pdtToDate) & "' ")
                 If piAreaCode > -1 Then
                     lcSQLQuery.Append(" AND AreaCode = " & piAreaCode & " ")
                 End If
@@ -349,7 +353,7 @@ Partial Public Class Reports
               .Append(" And  TargetPostId > 0 And Msg.CurrentDesignationID=" & miDesgID & " And PROP.AreaCode=" & miWardID & " And Proposalstatus not in (").Append(RequireNumberList(msProposalStatus, "msProposalStatus")).Append(")")
             ' The designation and ward are always filtered. Here -1 is compared literally
             ' rather than meaning "all", and the ward is matched against PROP.AreaCode.
-            lcSQLQuery.Append(" AND PROP.INWARDDATE BETWEEN '" & pdtFromDate & "' AND '" & pdtToDate & "' Order By INWARDDATE ")
+            lcSQLQuery.Append(" AND PROP.INWARDDATE BETWEEN '" & SqlDateText(pdtFromDate) & "' AND '" & SqlDateText(pdtToDate) & "' Order By INWARDDATE ")
 
             Return GetData(lcSQLQuery.ToString(), "", Nothing, "DataSource")
         Catch ex As Exception
