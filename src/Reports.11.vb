@@ -151,10 +151,11 @@ Partial Public Class Reports
                Case Else
                    sb.Append("select ProposalId,BCPNo,InwardDate,AreaName,OwnerName,ArchitectTypeName,PropAddr,Zone,Ward,CaseType,CaseTypeId,proposalType,PlotArea,ProposalStatus,Status from ViewInwardCaseIMC")
 
+                   If pdtToDate = #1/1/1900# Then pdtToDate = Now
                    If Len(Trim(pdtFromDate)) > 0 And Len(Trim(pdtToDate)) > 0 Then
                        sb.Append(" where Convert(datetime,InwardDate,103) between ")
-                       sb.Append("convert(datetime,'" & pdtFromDate & "') And ")
-                       sb.Append("convert(datetime,'" & pdtToDate & "')")
+                       sb.Append("convert(datetime,'" & pdtFromDate.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "') And ")
+                       sb.Append("convert(datetime,'" & pdtToDate.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "')")
                    ElseIf Len(Trim(pdtFromDate)) > 0 And Len(Trim(pdtToDate)) = 0 Then
                        sb.Append(" where Convert(datetime,InwardDate,103) >= convert(datetime,'" & pdtFromDate & "')")
                    ElseIf Len(Trim(pdtFromDate)) = 0 And Len(Trim(pdtToDate)) > 0 Then
@@ -162,14 +163,14 @@ Partial Public Class Reports
                    End If
                    If UCase(sCaseType) = "ALL" Then
                    Else
-                       sb.Append(" And CaseTypeId=" & ToSqlInList(sCaseType))
+                       sb.Append(" And CaseTypeId in (" & ToSqlInList(sCaseType) & ")")
                    End If
                    If UCase(sPropTyp) = "ALL" Then
                    Else
                        sb.Append(" And (ProposalType in ")
-                       sb.Append("(select PlotId from BP_colony_Plots where landuse=" & ToSqlInList(sPropTyp) & ")")
+                       sb.Append("(select PlotId from BP_colony_Plots where landuse in (" & ToSqlInList(sPropTyp) & "))")
                        sb.Append(" or ProposalType in")
-                       sb.Append("(select Id from BP_Misc where ParentId=" & ToSqlInList(sPropTyp) & "))")
+                       sb.Append("(select Id from BP_Misc where ParentId in (" & ToSqlInList(sPropTyp) & ")))")
                    End If
                    If piZone <> -1 Then
                        sb.Append(" AND Zone = " & piZone)
