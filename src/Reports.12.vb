@@ -381,13 +381,13 @@ Partial Public Class Reports
                 pdtToDate = Now
             End If
 
-            ' Only -1 leaves out the zone or ward condition. Any other value, including the
-            ' default 0, is added to the query as it is.
-            If piZone <> -1 Then
+            ' Either -1 or the default 0 leaves out the zone or ward condition. Any other
+            ' value is added to the query as it is.
+            If piZone <> -1 AndAlso piZone <> 0 Then
                 lstrsqlQuery.Append(" AND VW.WardID = ").Append(piZone)
             End If
 
-            If piWard <> -1 Then
+            If piWard <> -1 AndAlso piWard <> 0 Then
                 lstrsqlQuery.Append(" AND VW.AreaCode = ").Append(piWard)
             End If
 
@@ -427,11 +427,11 @@ Partial Public Class Reports
                 pdtToDate = Now
             End If
 
-            If piZone <> -1 Then
+            If piZone <> -1 AndAlso piZone <> 0 Then
                 lstrsqlQuery.Append(" AND VW.WardID = ").Append(piZone)
             End If
 
-            If piWard <> -1 Then
+            If piWard <> -1 AndAlso piWard <> 0 Then
                 lstrsqlQuery.Append(" AND VW.AreaCode = ").Append(piWard)
             End If
 
@@ -447,7 +447,7 @@ Partial Public Class Reports
             lstrsqlQuery.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "SubDivisionLayoutDate", " AND ", " BETWEEN "))
 
             ' The TempLocation part takes the zone condition only for a positive piZone. The
-            ' first part takes it for any value except -1.
+            ' first part takes it for any value except -1 and 0.
             If piZone > 0 Then
                 lstrsqlQuery.Append(" AND ZoneId = ").Append(piZone).Append(")")
             Else
