@@ -16,6 +16,8 @@ Partial Public Class Reports
         Dim ld As DataSet
         Try
             Dim lsDataSourceType As String        'Used to get the connection type
+            Dim lsGroupColumns As String = " ProposalID, CCno, SanctionDate, BCPNo, CaseType, ProposalDate, Area, OwnerName, ArchitectName, SurveyNo, PlotNo, HissaNo, CTSNo, FinalPlotNo, SocietyName, PlotArea, BIID, BIName, AEID, ProposalType, " &
+                " PinCode1, PinCode2, Ward, RevNo, CurrentActive, PrevSanctionID, AEName, LocationShortName, LocationName, AutoDCRKey, NoOfSheet, FSI, Tenaments, ResidentialArea, NonResidentialArea, ProfOffices, Offices, Shops, Units, BuildingHeight, NoBasement "
 
             loStrBuilder = New System.Text.StringBuilder
             lsDataSourceType = UCase(clsDataAccessFunctions.GetDataSourceType)
@@ -158,12 +160,12 @@ Partial Public Class Reports
                 ' after all WHERE filters and before the ORDER BY appended below.
                 Select Case iReportType
                     Case ReportType.MonthWiseSanctionReport
-                        loStrBuilder.Append(" GROUP BY MonthYear,SanctionYearInt ")
+                        loStrBuilder.Append(" GROUP BY MonthYear,SanctionYearInt, " & lsGroupColumns)
                     Case ReportType.MonthWiseAreaSanctionReprot
-                        loStrBuilder.Append(" GROUP BY MonthYear,SanctionYearInt, Area , LocationShortName, LocationName ")
+                        loStrBuilder.Append(" GROUP BY MonthYear,SanctionYearInt, " & lsGroupColumns)
                     Case ReportType.SanctionedList
                     Case ReportType.ZoneWiseProposalReceivedSanctioned
-                        loStrBuilder.Append(" GROUP BY Area, LocationShortName, LocationName ")
+                        loStrBuilder.Append(" GROUP BY " & lsGroupColumns)
                 End Select
             Else
 
@@ -290,12 +292,12 @@ Partial Public Class Reports
                 End Select
                 Select Case iReportType
                     Case ReportType.MonthWiseSanctionReport
-                        loStrBuilder.Append(" GROUP BY MonthYear,SanctionYearInt ")
+                        loStrBuilder.Append(" GROUP BY MonthYear,SanctionYearInt, " & lsGroupColumns)
                     Case ReportType.MonthWiseAreaSanctionReprot
-                        loStrBuilder.Append(" GROUP BY MonthYear,SanctionYearInt, Area , LocationShortName, LocationName ")
+                        loStrBuilder.Append(" GROUP BY MonthYear,SanctionYearInt, " & lsGroupColumns)
                     Case ReportType.SanctionedList
                     Case ReportType.ZoneWiseProposalReceivedSanctioned
-                        loStrBuilder.Append(" GROUP BY Area, LocationShortName, LocationName ")
+                        loStrBuilder.Append(" GROUP BY " & lsGroupColumns)
                 End Select
             End If
 
