@@ -294,6 +294,9 @@ Partial Public Class Reports
             End If
 
             If Len(Trim(psSortOnColumn)) > 0 Then
+                If Not IsSafeSortList(psSortOnColumn) Then
+                    Throw New ArgumentException("Invalid sort column.", "psSortOnColumn")
+                End If
                 If SortBy = SortOrd.ASCENDING Then
                     sbSQL.Append(" order by " + psSortOnColumn + " ASC ")
                 Else
@@ -359,8 +362,14 @@ Partial Public Class Reports
                 " Inner Join BPPMC_TemplateProposals BP On BP.ProposalID=TC.ProposalID  " &
                 " Where 1=1  "
             sQuery = sQuery & " And TC.ProposalId=" & piProposalId
+            If Not IsSafeInList(msBudgetHeadId) Then
+                Throw New ArgumentException("Invalid budget head list.", "msBudgetHeadId")
+            End If
             sQuery = sQuery & " And CB.BudgetID IN (" & msBudgetHeadId & ")"
             If Trim(psChallanStatus) <> "" Then
+                If Not IsSafeInList(psChallanStatus) Then
+                    Throw New ArgumentException("Invalid challan status list.", "psChallanStatus")
+                End If
                 sQuery = sQuery & "  AND ChallanStatus IN (" & psChallanStatus & ")"
             End If
 
@@ -372,6 +381,29 @@ Partial Public Class Reports
             sQuery = Nothing
         End Try
 
+    End Function
+
+    Private Shared Function IsSafeSortList(ByVal psValue As String) As Boolean
+        For Each c As Char In psValue
+            If Not (Char.IsLetterOrDigit(c) OrElse c = "_"c OrElse c = "."c OrElse c = ","c OrElse c = " "c OrElse c = "["c OrElse c = "]"c) Then Return False
+        Next
+        Return True
+    End Function
+
+    Private Shared Function IsSafeInList(ByVal psList As String) As Boolean
+        For Each sItem As String In psList.Split(","c)
+            Dim sTok As String = Trim(sItem)
+            If sTok.Length >= 2 AndAlso sTok.StartsWith("'") AndAlso sTok.EndsWith("'") Then
+                If sTok.Substring(1, sTok.Length - 2).Contains("'") Then Return False
+            ElseIf sTok.Length = 0 Then
+                Return False
+            Else
+                For Each c As Char In sTok
+                    If Not (Char.IsLetterOrDigit(c) OrElse c = "_"c) Then Return False
+                Next
+            End If
+        Next
+        Return True
     End Function
 
 
