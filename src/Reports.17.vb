@@ -125,15 +125,6 @@ Partial Public Class Reports
                     Case DateType.SanctionedDate
                         strSqlString.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "SanctionDate", " AND ", " BETWEEN "))
                 End Select
-                Select Case iReportType
-                    Case ReportType.MonthWiseSanctionReport
-                        strSqlString.Append(" GROUP BY MonthYear,SanctionYearInt ")
-                    Case ReportType.KeywiseSanctionReport
-                        strSqlString.Append(" GROUP BY MonthYear,SanctionYearInt, Area , LocationShortName, LocationName ")
-                    Case ReportType.OverAllReport
-                    Case ReportType.AreaWiseSanctionReport
-                        strSqlString.Append(" GROUP BY Area, LocationShortName, LocationName ")
-                End Select
             Else
                 strSqlString.Append(" SELECT  ProposalID, " & ControlChars.CrLf & _
                                         " CCno,  " & ControlChars.CrLf & _
@@ -245,15 +236,6 @@ Partial Public Class Reports
                         strSqlString.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "ProposalDate", " AND ", " BETWEEN "))
                     Case DateType.SanctionedDate
                         strSqlString.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "SanctionDate", " AND ", " BETWEEN "))
-                End Select
-                Select Case iReportType
-                    Case ReportType.MonthWiseSanctionReport
-                        strSqlString.Append(" GROUP BY MonthYear,SanctionYearInt ")
-                    Case ReportType.KeywiseSanctionReport
-                        strSqlString.Append(" GROUP BY MonthYear,SanctionYearInt, Area , LocationShortName, LocationName ")
-                    Case ReportType.OverAllReport
-                    Case ReportType.AreaWiseSanctionReport
-                        strSqlString.Append(" GROUP BY Area, LocationShortName, LocationName ")
                 End Select
             End If
             If Len(Trim(psSortOnColumn)) = 0 Then
