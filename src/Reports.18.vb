@@ -203,24 +203,24 @@ Partial Public Class Reports
             If SancTpyeInOut = "1" Then
                 If psSanctioned <> "ALL" Then
                     lstrSQL.Append(" And abs(datediff(day,getdate(),StartDate)) <= (").Append(lintSancDays) _
-                            .Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and StartDate)") _
+                            .Append("+ (select count(*) from Record$Holiday where HolidayDate between StartDate and GetDate())") _
                             .Append(")")
                 End If
             ElseIf SancTpyeInOut = "2" Then
                 If psSanctioned <> "ALL" Then
                     If psNorReSub = "1" Then
                         lstrSQL.Append(" And abs(datediff(day,getdate(),StartDate)) > (").Append(lintSancDays) _
-                        .Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and StartDate)") _
+                        .Append("+ (select count(*) from Record$Holiday where HolidayDate between StartDate and GetDate())") _
                         .Append(")")
                         lstrSQL.Append(" AND (ReservationId <= 0) ")
                     ElseIf psNorReSub = "2" Then
                         lstrSQL.Append(" And abs(datediff(day,getdate(),StartDate)) > (").Append(lintSancDays) _
-                        .Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and StartDate)") _
+                        .Append("+ (select count(*) from Record$Holiday where HolidayDate between StartDate and GetDate())") _
                         .Append(")")
                         lstrSQL.Append(" AND (ReservationId > 0) ")
                     Else
                         lstrSQL.Append(" And abs(datediff(day,getdate(),StartDate)) > (").Append(lintSancDays) _
-                        .Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and StartDate)") _
+                        .Append("+ (select count(*) from Record$Holiday where HolidayDate between StartDate and GetDate())") _
                         .Append(")")
                     End If
                 End If
