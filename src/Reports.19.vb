@@ -1,4 +1,5 @@
 Imports System.Text
+Imports System.Text.RegularExpressions
 Imports RALNETEC.DataAccess
 Imports System.Data.SqlClient
 Partial Public Class Reports
@@ -146,15 +147,15 @@ Partial Public Class Reports
 
 
             If psCaseType <> "ALL" Then
-                objStr.Append(" And CaseType=").Append(psCaseType)
+                objStr.Append(" And CaseType=").Append(RequireNumberList(psCaseType, "psCaseType"))
             End If
 
             If psProposalType <> "ALL" Then
-                objStr.Append(" And ProposalType=").Append(psProposalType)
+                objStr.Append(" And ProposalType=").Append(RequireNumberList(psProposalType, "psProposalType"))
             End If
 
             If psSanctioned <> "ALL" Then
-                objStr.Append(" And CaseSubType=").Append(psSanctioned)
+                objStr.Append(" And CaseSubType=").Append(RequireNumberList(psSanctioned, "psSanctioned"))
                 Select Case psSanctioned
                     Case 0
                         liSancDays = 3
@@ -167,11 +168,11 @@ Partial Public Class Reports
             End If
 
             If psZone <> "ALL" Then
-                objStr.Append(" And ZoneId IN (").Append(psZone).Append(")")
+                objStr.Append(" And ZoneId IN (").Append(RequireNumberList(psZone, "psZone")).Append(")")
             End If
 
             If psWard <> "ALL" Then
-                objStr.Append(" And WardId IN (").Append(psWard).Append(")")
+                objStr.Append(" And WardId IN (").Append(RequireNumberList(psWard, "psWard")).Append(")")
             End If
 
             If psOffType = "1" Then
@@ -316,35 +317,35 @@ Partial Public Class Reports
 
 
             If psCaseType <> "ALL" Then
-                objStr.Append(" And CaseType=").Append(psCaseType)
+                objStr.Append(" And CaseType=").Append(RequireNumberList(psCaseType, "psCaseType"))
             End If
 
             If psProposalType <> "ALL" Then
-                objStr.Append(" And ProposalType=").Append(psProposalType)
+                objStr.Append(" And ProposalType=").Append(RequireNumberList(psProposalType, "psProposalType"))
             End If
 
             If psSanctioned <> "ALL" Then
-                objStr.Append(" And CaseSubType=").Append(psSanctioned)
+                objStr.Append(" And CaseSubType=").Append(RequireNumberList(psSanctioned, "psSanctioned"))
             End If
 
             If psZone <> "ALL" Then
-                objStr.Append(" And ZoneId IN (").Append(psZone).Append(")")
+                objStr.Append(" And ZoneId IN (").Append(RequireNumberList(psZone, "psZone")).Append(")")
             End If
 
             If psWard <> "ALL" Then
-                objStr.Append(" And WardId IN (").Append(psWard).Append(")")
+                objStr.Append(" And WardId IN (").Append(RequireNumberList(psWard, "psWard")).Append(")")
             End If
 
             If PreFormat <> "ALL" Then
-                objStr.Append(" And PreFormatted=").Append(PreFormat)
+                objStr.Append(" And PreFormatted=").Append(RequireNumberList(PreFormat, "PreFormat"))
             End If
 
             If DCRCellAllPen <> "ALL" Then
-                objStr.Append(" And DwgSubStatus in(").Append(DCRCellAllPen).Append(")")
+                objStr.Append(" And DwgSubStatus in(").Append(RequireNumberList(DCRCellAllPen, "DCRCellAllPen")).Append(")")
             End If
 
             If ProposalStatus <> "ALL" Then
-                objStr.Append(" And ProposalStatus in(").Append(ProposalStatus).Append(")")
+                objStr.Append(" And ProposalStatus in(").Append(RequireNumberList(ProposalStatus, "ProposalStatus")).Append(")")
             End If
 
             If pdtToDate = #1/1/1900# Then
@@ -391,7 +392,7 @@ Partial Public Class Reports
                 pdtToDate = Now()
             End If
             objStr.Append(GetDateRangeFilteration(pdtFromDate, pdtToDate, "ReconcileDate", " AND ", " BETWEEN "))
-            objStr.Append("Order By ").Append(SortField)
+            objStr.Append("Order By ").Append(ChkSqlColumn(SortField, True))
             objDs = clsDataAccessFunctions.GetData(objStr.ToString(), "", Nothing, "TCDataSource")
         Catch ex As Exception
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.Report", "Reports", "GetDCRCellStatus", ex.Message)
@@ -438,33 +439,36 @@ Partial Public Class Reports
  (select Top 1 (FlowID) From Message_Flow_Target MT Where MT.MSGID=msg.MSGID Order By FlowID DESC) 
  AND RL.LocationID=BP.AreaCode ")
             If pdtToDate = #1/1/1900# Then pdtToDate = Now
-            objStr.Append(GetDateRangeFilteration(pdtFromDate, pdtToDate, psDateFilter, " AND ", " BETWEEN "))
+            If pdtToDate = #1/1/1900# Then
+                pdtToDate = Now()
+            End If
+            objStr.Append(GetDateRangeFilteration(pdtFromDate, pdtToDate, ChkSqlColumn(psDateFilter), " AND ", " BETWEEN "))
 
             If psCaseType <> "ALL" Then
-                objStr.Append(" AND BP.CaseType IN ( ").Append(psCaseType).Append(")")
+                objStr.Append(" AND BP.CaseType IN ( ").Append(RequireNumberList(psCaseType, "psCaseType")).Append(")")
             End If
 
             If psProposalStatus <> "ALL" Then
-                objStr.Append(" AND ProposalStatus in (").Append(psProposalStatus).Append(")")
+                objStr.Append(" AND ProposalStatus in (").Append(RequireNumberList(psProposalStatus, "psProposalStatus")).Append(")")
             End If
 
             If psSactionedType <> "ALL" Then
-                objStr.Append(" AND casesubtype = ").Append(psSactionedType)
+                objStr.Append(" AND casesubtype = ").Append(RequireNumberList(psSactionedType, "psSactionedType"))
             End If
 
             If psWard <> "ALL" Then
-                objStr.Append(" AND WardId IN ( ").Append(psWard).Append(")")
+                objStr.Append(" AND WardId IN ( ").Append(RequireNumberList(psWard, "psWard")).Append(")")
             End If
 
             If psDwgSubStatus <> "ALL" Then
-                objStr.Append(" AND BPS.DwgSubStatus in (").Append(psDwgSubStatus).Append(")")
+                objStr.Append(" AND BPS.DwgSubStatus in (").Append(RequireNumberList(psDwgSubStatus, "psDwgSubStatus")).Append(")")
             End If
 
             objStr.Append(") as TotCnt")
             objStr.Append(" from Record$Location RL where LocationType = ").Append(piLocationType)
 
             If psZone <> "ALL" Then
-                objStr.Append(" AND LocationId IN ( ").Append(psZone).Append(")")
+                objStr.Append(" AND LocationId IN ( ").Append(RequireNumberList(psZone, "psZone")).Append(")")
             End If
 
             objStr.Append(" group by LocationName,LocationShortName ,LocationID ")
@@ -479,5 +483,14 @@ Partial Public Class Reports
        End Try
        Return objDs
    End Function
+
+    Private Function ChkSqlColumn(ByVal psValue As String, Optional ByVal pbAllowDirection As Boolean = False) As String
+        Dim lsPattern As String = "^\s*[A-Za-z_][A-Za-z0-9_.$]*"
+        If pbAllowDirection Then lsPattern &= "(\s+(ASC|DESC))?"
+        If psValue Is Nothing OrElse Not Regex.IsMatch(psValue, lsPattern & "\s*$", RegexOptions.IgnoreCase) Then
+            Throw New ArgumentException("Invalid column name.")
+        End If
+        Return psValue
+    End Function
 
 End Class
