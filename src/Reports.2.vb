@@ -50,7 +50,7 @@ Partial Public Class Reports
                             sSQL.Append(" Select  Area, ")
                         End If
                         sSQL.Append(" sum(SanactionCase) as TotalSanctionedCase,  " & vbCrLf & _
-                                    " sum(ResidentialArea) + sum(NonResidentialArea) as  TotalFSI,  " & vbCrLf & _
+                                    " sum(ResidentialArea) + sum(NonResidentialArea) as  TotalArea,  " & vbCrLf & _
                                     " sum(Tenaments) as Tenaments ,  " & vbCrLf & _
                                     " sum(ResidentialArea) as ResidentialArea,  " & vbCrLf & _
                                     " sum(NonResidentialArea) as  NonResidentialArea,  " & vbCrLf & _
@@ -214,7 +214,7 @@ Partial Public Class Reports
                             sSQL.Append(" Select  Area, ")
                         End If
                         sSQL.Append(" sum(SanactionCase) as TotalSanctionedCase,  " & vbCrLf & _
-                                    " sum(ResidentialArea) + sum(NonResidentialArea) as  TotalFSI,  " & vbCrLf & _
+                                    " sum(ResidentialArea) + sum(NonResidentialArea) as  TotalArea,  " & vbCrLf & _
                                     " sum(Tenaments) as Tenaments ,  " & vbCrLf & _
                                     " sum(ResidentialArea) as ResidentialArea,  " & vbCrLf & _
                                     " sum(NonResidentialArea) as  NonResidentialArea,  " & vbCrLf & _

@@ -25,8 +25,10 @@ Public Class Reports02To07Tests
 
         Assert.Equal({"JAN 2024", "FEB 2024"}, loRows.Select(Function(r) CStr(r("MonthYear"))).ToArray())
         Assert.Equal({2, 1}, loRows.Select(Function(r) CInt(r("TotalSanctionedCase"))).ToArray())
-        Assert.Equal(170D, CDec(loRows(0)("TotalFSI")))
+        Assert.Equal(170D, CDec(loRows(0)("TotalArea")))
+        Assert.Equal(3D, CDec(loRows(0)("TotalFSI")))
         Assert.Equal(150D, CDec(loRows(0)("ResidentialArea")))
+        Assert.Equal({"FEB 2024", "JAN 2024"}, Col(Rows(moReports.GetMonthWiseSanction(pdtFromDate:=New Date(2024, 1, 1), pdtToDate:=New Date(2024, 12, 31), psSortOnColumn:="TotalFSI")), "MonthYear"))
     End Sub
 
     <Fact>
