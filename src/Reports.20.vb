@@ -37,20 +37,20 @@ Partial Public Class Reports
                 pdtToDate = Now
             End If
             If psSactionedType <> "ALL" Then
-                sQuery.Append(" AND casesubtype = ").Append(psSactionedType)
+                sQuery.Append(" AND casesubtype = ").Append(QuoteImcText(psSactionedType))
             End If
 
             If psZone <> "ALL" Then
-                sQuery.Append(" AND AreaCode = ").Append(psZone)
+                sQuery.Append(" AND AreaCode = ").Append(QuoteImcText(psZone))
             End If
             If psWard <> "ALL" Then
-                sQuery.Append(" AND WardId = ").Append(psWard)
+                sQuery.Append(" AND WardId = ").Append(QuoteImcText(psWard))
             End If
             If psProposalType <> "ALL" Then
-                sQuery.Append(" AND ProposalType = ").Append(psProposalType)
+                sQuery.Append(" AND ProposalType = ").Append(QuoteImcText(psProposalType))
             End If
             If psCaseType <> "ALL" Then
-                sQuery.Append(" AND CaseType = ").Append(psCaseType)
+                sQuery.Append(" AND CaseType = ").Append(QuoteImcText(psCaseType))
             End If
 
             sQuery.Append(GetDateRangeFilteration(pdtFromDate, pdtToDate, "InwardDate", " AND ", " BETWEEN "))
@@ -317,20 +317,20 @@ Partial Public Class Reports
                 pdtToDate = Now
             End If
             If psCaseType <> "ALL" Then
-                sQuery.Append(" AND BP.CaseType = ").Append(psCaseType)
+                sQuery.Append(" AND BP.CaseType = ").Append(QuoteImcText(psCaseType))
             End If
             If psSactionedType <> "ALL" Then
-                sQuery.Append(" AND casesubtype = ").Append(psSactionedType)
+                sQuery.Append(" AND casesubtype = ").Append(QuoteImcText(psSactionedType))
             End If
 
             If psZone <> "ALL" Then
-                sQuery.Append(" AND AreaCode = ").Append(psZone)
+                sQuery.Append(" AND AreaCode = ").Append(QuoteImcText(psZone))
             End If
             If psWard <> "ALL" Then
-                sQuery.Append(" AND WardId = ").Append(psWard)
+                sQuery.Append(" AND WardId = ").Append(QuoteImcText(psWard))
             End If
             If psProposalType <> "ALL" Then
-                sQuery.Append(" AND ProposalType = ").Append(psProposalType)
+                sQuery.Append(" AND ProposalType = ").Append(QuoteImcText(psProposalType))
             End If
             If psPropStatus <> "ALL" Then
                 Select Case psPropStatus
@@ -345,13 +345,13 @@ Partial Public Class Reports
             If psStatus <> "ALL" Then
                 Select Case psStatus
                     Case CStr(DocRewerCommittee.Drawing)
-                        sQuery.Append("  And BPS.DwgSubStatus in(").Append(psDwgSubStatus).Append(")")
+                        sQuery.Append("  And BPS.DwgSubStatus in(").Append(QuoteImcList(psDwgSubStatus)).Append(")")
 
                     Case CStr(DocRewerCommittee.Document)
-                        sQuery.Append("  And BPS.DocSubStatus in(").Append(psDocSubStatus).Append(")")
+                        sQuery.Append("  And BPS.DocSubStatus in(").Append(QuoteImcList(psDocSubStatus)).Append(")")
 
                     Case CStr(DocRewerCommittee.Common)
-                        sQuery.Append("  And BPS.DocSubStatus in(").Append(psDocSubStatus).Append(")").Append(" AND BPS.DwgSubStatus in(").Append(psDwgSubStatus).Append(")")
+                        sQuery.Append("  And BPS.DocSubStatus in(").Append(QuoteImcList(psDocSubStatus)).Append(")").Append(" AND BPS.DwgSubStatus in(").Append(QuoteImcList(psDwgSubStatus)).Append(")")
                 End Select
             End If
 
@@ -360,14 +360,14 @@ Partial Public Class Reports
                 sQuery.Append(" AND Msg.CurrentDesignationId = ").Append(piCurrentDesig)
             End If
             If psMsgState <> "ALL" Then
-                sQuery.Append(" AND Msg.state in (").Append(psMsgState).Append(")")
+                sQuery.Append(" AND Msg.state in (").Append(QuoteImcList(psMsgState)).Append(")")
             End If
             If Trim(psQuery) <> "" Then
                 sQuery.Append(" AND ").Append(psQuery)
             End If
             sQuery.Append(GetDateRangeFilteration(pdtFromDate, pdtToDate, psDateFilter, " AND ", " BETWEEN "))
 
-            sQuery.Append(" Order by ").Append(psSortOnColumn)
+            sQuery.Append(" Order by ").Append(SafeImcSortColumn(psSortOnColumn))
 
 
             dtsResult = GetData(sQuery.ToString, "", Nothing, "TCDataSource")
@@ -379,6 +379,25 @@ Partial Public Class Reports
         End Try
         Return dtsResult
 
+    End Function
+
+    Private Function QuoteImcText(ByVal psValue As String) As String
+        Return "'" & Replace(psValue, "'", "''") & "'"
+    End Function
+
+    Private Function QuoteImcList(ByVal psList As String) As String
+        Dim sItems() As String = Split(psList, ",")
+        For i As Integer = 0 To UBound(sItems)
+            sItems(i) = QuoteImcText(Trim(sItems(i)))
+        Next
+        Return Join(sItems, ",")
+    End Function
+
+    Private Function SafeImcSortColumn(ByVal psSortOnColumn As String) As String
+        If Not IsSortExpression(psSortOnColumn) Then
+            Throw New ArgumentException("Invalid sort column.")
+        End If
+        Return psSortOnColumn
     End Function
 
 #End Region
