@@ -1,4 +1,5 @@
 Imports System.text
+Imports System.Text.RegularExpressions
 Imports System.Data
 Imports System.Data.OracleClient
 Imports RALNETEC.Grievance.BO
@@ -53,25 +54,25 @@ Partial Public Class Reports
             End If
 
             If Trim(msMsgSubTyp) <> "" Then
-                sbSQL.Append(" AND Msg.MsgSubTypId IN ( " & msMsgSubTyp & ")")
+                sbSQL.Append(" AND Msg.MsgSubTypId IN ( " & SqlIdList(msMsgSubTyp) & ")")
             End If
-            If psZone <> "ALL" Then sbSQL.Append(" AND AreaCode IN ( " & psZone & ")")
+            If psZone <> "ALL" Then sbSQL.Append(" AND AreaCode IN ( " & SqlIdList(psZone) & ")")
 
-            If psCaseType <> "ALL" Then sbSQL.Append(" AND BP.CaseType = " & psCaseType)
-            If psWard <> "ALL" Then sbSQL.Append(" AND WardId IN (" & psWard & ")")
-            If psProposalType <> "ALL" Then sbSQL.Append(" AND ProposalType = " & psProposalType)
-            If psPropStatus <> "ALL" Then sbSQL.Append(" AND BP.ProposalStatus in (" & psPropStatus & ")") ' Approved, Rejected, In Process etc
-            If psStatus <> "ALL" Then sbSQL.Append(" AND BP.ProposalStatus in (" & psStatus & ")") ' Approved, Reject etc
+            If psCaseType <> "ALL" Then sbSQL.Append(" AND BP.CaseType = " & SqlIdList(psCaseType))
+            If psWard <> "ALL" Then sbSQL.Append(" AND WardId IN (" & SqlIdList(psWard) & ")")
+            If psProposalType <> "ALL" Then sbSQL.Append(" AND ProposalType = " & SqlIdList(psProposalType))
+            If psPropStatus <> "ALL" Then sbSQL.Append(" AND BP.ProposalStatus in (" & SqlIdList(psPropStatus) & ")") ' Approved, Rejected, In Process etc
+            If psStatus <> "ALL" Then sbSQL.Append(" AND BP.ProposalStatus in (" & SqlIdList(psStatus) & ")") ' Approved, Reject etc
 
-            If Trim(piIsPlotVerified) <> "" Then sbSQL.Append(" AND BPS.IsPlotVerified in (" & piIsPlotVerified & ")") ' Plot Verified Or Not
+            If Trim(piIsPlotVerified) <> "" Then sbSQL.Append(" AND BPS.IsPlotVerified in (" & SqlIdList(piIsPlotVerified) & ")") ' Plot Verified Or Not
 
-            If psDwgSubStatus <> "ALL" Then sbSQL.Append(" And BPS.DwgSubStatus in(" & psDwgSubStatus & ")") ' Drawing Sub-Status
-            If psDocSubStatus <> "ALL" Then sbSQL.Append(" And BPS.DocSubStatus in(" & psDocSubStatus & ")") ' Document Sub-Status
-            If psSiteSubStatus <> "ALL" Then sbSQL.Append(" And BPS.SiteSubStatus in(" & psSiteSubStatus & ")") ' Site Sub-Status
+            If psDwgSubStatus <> "ALL" Then sbSQL.Append(" And BPS.DwgSubStatus in(" & SqlIdList(psDwgSubStatus) & ")") ' Drawing Sub-Status
+            If psDocSubStatus <> "ALL" Then sbSQL.Append(" And BPS.DocSubStatus in(" & SqlIdList(psDocSubStatus) & ")") ' Document Sub-Status
+            If psSiteSubStatus <> "ALL" Then sbSQL.Append(" And BPS.SiteSubStatus in(" & SqlIdList(psSiteSubStatus) & ")") ' Site Sub-Status
 
-            If piCurrentDesig <> "-1" Then sbSQL.Append(" AND Msg.CurrentDesignationId in( " & piCurrentDesig & ")")
-            If psMsgState <> "ALL" Then sbSQL.Append(" AND Msg.state  in (" & psMsgState & ")")
-            If psArcID <> "ALL" Then sbSQL.Append(" AND BP.ArchitectId  in (" & psArcID & ")")
+            If piCurrentDesig <> "-1" Then sbSQL.Append(" AND Msg.CurrentDesignationId in( " & SqlIdList(piCurrentDesig) & ")")
+            If psMsgState <> "ALL" Then sbSQL.Append(" AND Msg.state  in (" & SqlIdList(psMsgState) & ")")
+            If psArcID <> "ALL" Then sbSQL.Append(" AND BP.ArchitectId  in (" & SqlIdList(psArcID) & ")")
             If psOffType = "1" Then ' In Process Proposals
                 sbSQL.Append(" AND BP.ProposalStatus in (1,50) AND Msg.State in (1,50)")
             ElseIf psOffType = "2" Then 'Actual In Process
@@ -114,7 +115,8 @@ Partial Public Class Reports
                 End If
             End If
 
-            sbSQL.Append(" Order by " & psSortOnColumn)
+            sbSQL.Append(" Order by " & SqlSortColumn(psSortOnColumn))
+            If SortBy <> SortOrd.ASCENDING Then sbSQL.Append(" DESC")
 
             dsReport = clsDataAccessFunctions.GetData(sbSQL.ToString, "", Nothing, "TCDataSource")
 
@@ -219,18 +221,18 @@ Partial Public Class Reports
                 End If
             End If
 
-            If psZone <> "ALL" Then sbSQL.Append(" AND AreaCode IN ( " & psZone & ")")
-            If psWard <> "ALL" Then sbSQL.Append(" AND WardId IN ( " & psWard & ")")
-            If psProposalType <> "ALL" Then sbSQL.Append(" AND ProposalType = " & psProposalType)
-            If psPropStatus <> "ALL" Then sbSQL.Append(" AND BP.ProposalStatus in (" & psPropStatus & ")") ' Approved, Rejected, In Process etc 
+            If psZone <> "ALL" Then sbSQL.Append(" AND AreaCode IN ( " & SqlIdList(psZone) & ")")
+            If psWard <> "ALL" Then sbSQL.Append(" AND WardId IN ( " & SqlIdList(psWard) & ")")
+            If psProposalType <> "ALL" Then sbSQL.Append(" AND ProposalType = " & SqlIdList(psProposalType))
+            If psPropStatus <> "ALL" Then sbSQL.Append(" AND BP.ProposalStatus in (" & SqlIdList(psPropStatus) & ")") ' Approved, Rejected, In Process etc 
 
-            If psDwgSubStatus <> "ALL" Then sbSQL.Append(" And BPS.DwgSubStatus in(" & psDwgSubStatus & ")") ' Drawing Sub-Status
-            If psDocSubStatus <> "ALL" Then sbSQL.Append(" And BPS.DocSubStatus in(" & psDocSubStatus & ")") ' Document Sub-Status
-            If psSiteSubStatus <> "ALL" Then sbSQL.Append(" And BPS.SiteSubStatus in(" & psSiteSubStatus & ")") ' Site Sub-Status
+            If psDwgSubStatus <> "ALL" Then sbSQL.Append(" And BPS.DwgSubStatus in(" & SqlIdList(psDwgSubStatus) & ")") ' Drawing Sub-Status
+            If psDocSubStatus <> "ALL" Then sbSQL.Append(" And BPS.DocSubStatus in(" & SqlIdList(psDocSubStatus) & ")") ' Document Sub-Status
+            If psSiteSubStatus <> "ALL" Then sbSQL.Append(" And BPS.SiteSubStatus in(" & SqlIdList(psSiteSubStatus) & ")") ' Site Sub-Status
 
-            If piCurrentDesig <> -1 Then sbSQL.Append(" AND Msg.CurrentDesignationId in (" & piCurrentDesig & ")")
-            If psMsgState <> "ALL" Then sbSQL.Append(" AND Msg.state  in (" & psMsgState & ")")
-            If psArcID <> "ALL" Then sbSQL.Append(" AND BP.ArchitectId  in (" & psArcID & ")")
+            If piCurrentDesig <> "-1" Then sbSQL.Append(" AND Msg.CurrentDesignationId in (" & SqlIdList(piCurrentDesig) & ")")
+            If psMsgState <> "ALL" Then sbSQL.Append(" AND Msg.state  in (" & SqlIdList(psMsgState) & ")")
+            If psArcID <> "ALL" Then sbSQL.Append(" AND BP.ArchitectId  in (" & SqlIdList(psArcID) & ")")
             If psOffType = "1" Then ' In Process Proposals
                 sbSQL.Append(" AND BP.ProposalStatus in (1,50) AND Msg.State in (1,50)")
             ElseIf psOffType = "2" Then 'Actual In Process
@@ -296,6 +298,21 @@ Partial Public Class Reports
         End Try
         Return dsReport
 
+    End Function
+
+    Private Shared Function SqlIdList(ByVal psList As String) As String
+        If psList Is Nothing OrElse Not Regex.IsMatch(psList, "^\s*'?-?\d+'?(\s*,\s*'?-?\d+'?)*\s*$") Then
+            Throw New ArgumentException("Filter value must be a list of numbers.")
+        End If
+        Return psList
+    End Function
+
+    Private Shared Function SqlSortColumn(ByVal psColumn As String) As String
+        Const sItem As String = "(\[[^\]]+\]|[A-Za-z_][\w.$]*|\d+)(\s+(ASC|DESC))?"
+        If psColumn Is Nothing OrElse Not Regex.IsMatch(psColumn, "^\s*" & sItem & "(\s*,\s*" & sItem & ")*\s*$", RegexOptions.IgnoreCase) Then
+            Throw New ArgumentException("Sort column is not valid.")
+        End If
+        Return psColumn
     End Function
 
 End Class
