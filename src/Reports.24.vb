@@ -120,7 +120,7 @@ Partial Public Class Reports
                             msFilterOn = " ReconcileDate "
                             If pdtToDate = #1/1/1900# Then
                             Else
-                                lsSQL.Append(" AND BT." & msFilterOn & " Between '" & pdtFromDate & "' AND '" & pdtToDate & "'")
+                                lsSQL.Append(" AND BT." & msFilterOn & " Between TO_DATE('" & pdtFromDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "','YYYY-MM-DD HH24:MI:SS') AND TO_DATE('" & pdtToDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "','YYYY-MM-DD HH24:MI:SS')")
                             End If
                             lsSQL.Append(" group by A.Id,A.Description order by A.Description")
                         Else
@@ -155,7 +155,7 @@ Partial Public Class Reports
                             End If
                             If pdtToDate = #1/1/1900# Then
                             Else
-                                lsSQL.Append(" AND BT." & msFilterOn & " Between '" & pdtFromDate & "' AND '" & pdtToDate & "'")
+                                lsSQL.Append(" AND BT." & msFilterOn & " Between TO_DATE('" & pdtFromDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "','YYYY-MM-DD HH24:MI:SS') AND TO_DATE('" & pdtToDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "','YYYY-MM-DD HH24:MI:SS')")
                             End If
                             lsSQL.Append(" group by A.Id,A.Description order by A.Description")
                         End If
@@ -196,7 +196,7 @@ Partial Public Class Reports
                             msFilterOn = " ReconcileDate "
                             If pdtToDate = #1/1/1900# Then
                             Else
-                                lsSQL.Append(" AND BT." & msFilterOn & " Between '" & pdtFromDate & "' AND '" & pdtToDate & "'")
+                                lsSQL.Append(" AND BT." & msFilterOn & " Between TO_DATE('" & pdtFromDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "','YYYY-MM-DD HH24:MI:SS') AND TO_DATE('" & pdtToDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "','YYYY-MM-DD HH24:MI:SS')")
                             End If
                             lsSQL.Append(" group by Mst1.Id,Mst1.Description order by Mst1.Description")
                         Else
@@ -232,7 +232,7 @@ Partial Public Class Reports
                             End If
                             If pdtToDate = #1/1/1900# Then
                             Else
-                                lsSQL.Append(" AND BT." & msFilterOn & " Between '" & pdtFromDate & "' AND '" & pdtToDate & "'")
+                                lsSQL.Append(" AND BT." & msFilterOn & " Between TO_DATE('" & pdtFromDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "','YYYY-MM-DD HH24:MI:SS') AND TO_DATE('" & pdtToDate.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "','YYYY-MM-DD HH24:MI:SS')")
                             End If
                             lsSQL.Append(" group by Mst1.Id,Mst1.Description order by Mst1.Description")
                         End If
