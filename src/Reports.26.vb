@@ -122,23 +122,23 @@ Partial Public Class Reports
                         ' the subquery counts. For example, subtype 1 with 2 counted holidays
                         ' keeps the case while elapsed days are 32 or fewer. Any other subtype
                         ' compares the elapsed days with themselves, so it always passes.
-                        strQ.Append(" AND abs(DateDiff(day,getdate(),StartDate)) <= (case CaseSubType when 0 then 3 when 1 then 30 when 2 then 60 else abs(DateDiff(day,getdate(),StartDate)) end + (select count(*) from Record$Holiday where HolidayDate between getdate() and StartDate)) ")
+                        strQ.Append(" AND abs(DateDiff(day,getdate(),StartDate)) <= (case CaseSubType when 0 then 3 when 1 then 30 when 2 then 60 else abs(DateDiff(day,getdate(),StartDate)) end + (select count(*) from Record$Holiday where HolidayDate between StartDate and getdate())) ")
 
                     Case SanctionLimit.NonImc
                         ' This is the complement of the in-time test: elapsed days above the limit
                         ' plus holidays. A subtype outside 0 to 2 compares the elapsed days with
                         ' themselves and never passes, so those cases are never counted as
                         ' overdue.
-                        strQ.Append(" AND abs(DateDiff(day,getdate(),StartDate)) > (case CaseSubType when 0 then 3 when 1 then 30 when 2 then 60 else abs(DateDiff(day,getdate(),StartDate)) end + (select count(*) from Record$Holiday where HolidayDate between getdate() and StartDate)) ")
+                        strQ.Append(" AND abs(DateDiff(day,getdate(),StartDate)) > (case CaseSubType when 0 then 3 when 1 then 30 when 2 then 60 else abs(DateDiff(day,getdate(),StartDate)) end + (select count(*) from Record$Holiday where HolidayDate between StartDate and getdate())) ")
                     Case SanctionLimit.SPL
                         ' Same in-time test as the first branch, but with the shorter limits of 1,
                         ' 5 and 7 days for subtypes 0, 1 and 2.
-                        strQ.Append(" AND abs(DateDiff(day,getdate(),StartDate)) <= (case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(DateDiff(day,getdate(),StartDate)) end + (select count(*) from Record$Holiday where HolidayDate between getdate() and StartDate)) ")
+                        strQ.Append(" AND abs(DateDiff(day,getdate(),StartDate)) <= (case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(DateDiff(day,getdate(),StartDate)) end + (select count(*) from Record$Holiday where HolidayDate between StartDate and getdate())) ")
                 End Select
             End If
 
-            ' The grouping and zone ordering are added only when RptTpye is "0".
-            If RptTpye = "0" Then strQ.Append(" group by ZoneId,ZoneShortName,ZoneName Order by ZoneShortName")
+            ' The zone ordering is added only when RptTpye is "0"; grouping by zone is always added.
+            If RptTpye = "0" Then strQ.Append(" group by ZoneId,ZoneShortName,ZoneName Order by ZoneShortName") Else strQ.Append(" group by ZoneId,ZoneName")
 
             ds = clsDataAccessFunctions.GetData(strQ.ToString, "", Nothing, "TCDataSource")
         Catch ex As Exception
@@ -282,9 +282,9 @@ Partial Public Class Reports
         Dim strQ As New StringBuilder
         Dim ds As DataSet
         Try
-            ' Both dates are appended as text in the current culture's format, and the proposal
+            ' Both dates are appended as text in a culture-independent format, and the proposal
             ' status is passed as its integer value.
-            strQ.Append(" EXEC sp_FileStatus").Append("'").Append(pdtFromDate).Append("','").Append(pdtToDate).Append("','").Append(CInt(psProposalType)).Append("'")
+            strQ.Append(" EXEC sp_FileStatus").Append("'").Append(pdtFromDate.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)).Append("','").Append(pdtToDate.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)).Append("','").Append(CInt(psProposalType)).Append("'")
             ds = clsDataAccessFunctions.GetData(strQ.ToString, "", Nothing, "TCDataSource")
         Catch ex As Exception
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.Reports", "clsReports", "GetListofProposals", ex.Message)
