@@ -67,9 +67,9 @@ Partial Public Class Reports
 
                         If Not sBCPNO = "ALL" Then
                             lsSql.Append(" AND (BCPNo='" & _
-                            sBCPNO & _
+                            Replace(sBCPNO, "'", "''") & _
                             "' OR TempNo='" & _
-                            sBCPNO & _
+                            Replace(sBCPNO, "'", "''") & _
                             "')")
                         End If
 
@@ -125,9 +125,9 @@ Partial Public Class Reports
                         If Len(Trim(psSortOnColumn)) = 0 Then psSortOnColumn = " "
                         If Len(Trim(psSortOnColumn)) > 0 Then
                             If SortBy = SortOrd.ASCENDING Then
-                                lsSql.Append(" order by " & psSortOnColumn & " ASC ")
+                                lsSql.Append(" order by " & SqlSortColumn(psSortOnColumn) & " ASC ")
                             Else
-                                lsSql.Append(" order by  " & psSortOnColumn & " DESC ")
+                                lsSql.Append(" order by  " & SqlSortColumn(psSortOnColumn) & " DESC ")
                             End If
                         End If
 
@@ -254,11 +254,11 @@ Partial Public Class Reports
                 Case "ORACLE"
                     If menBudgetHeadType = BudgetHeadType.WithChild Then
                         If iPaymentStatus = ChallanPaymentStatus.PAID Then
-                            lsSql.Append("SELECT CASE BCPNo WHEN '' THEN TEMPNO ELSE BCPNO END AS BCPNO,CaseType,RevNo,ProposalType,ProposedProject, 
+                            lsSql.Append("SELECT CASE WHEN BCPNo IS NULL THEN TEMPNO ELSE BCPNO END AS BCPNO,CaseType,RevNo,ProposalType,ProposedProject, 
  to_char( InwardDate,'dd/mm/yyyy') as InwardDate, PLOTNO, TIKANO, HISSANO, CTSNO, FINALPLOTNO, GUTNO, ArchitectTypeName, 
- OWNERFNAME as OWNERNAME , APPLICANTNAME , Isnull(Sector,0) as Sector , PlotNo, WardId, BD.Area as ChallanArea, 
+ OWNERFNAME as OWNERNAME , APPLICANTNAME , NVL(Sector,0) as Sector , PlotNo, WardId, BD.Area as ChallanArea, 
  ChallanNo, to_char( ChallanDate,'dd/mm/yyyy') as ChallanDate,TotalChallanAmount, Amount as BudgetAmount,ChallanStatus,
- PLOTAREA,Prop.ProposalID as ProposalID,TC.ChallanID as ChallanID,BudgetID, PaymentMode, Isnull(CaseSubType,'') as CaseSubType ")
+ PLOTAREA,Prop.ProposalID as ProposalID,TC.ChallanID as ChallanID,BudgetID, PaymentMode, NVL(CaseSubType,'') as CaseSubType ")
                             lsSql.Append(" From ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_TemplateChallan TC " & _
                                          "Inner Join ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_ChallanBudgetDetails BD On  TC.ChallanID = BD.ChallanID " & _
                                          "Left Outer Join ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_ReconcilChallan RC On  RC.ChallanID = TC.ChallanID " & _
@@ -477,11 +477,11 @@ Partial Public Class Reports
  OWNERFNAME as OWNERNAME , APPLICANTNAME , Isnull(Sector,0) as Sector , PlotNo, WardId, BD.Area as ChallanArea, 
  ChallanNo,to_char( ChallanDate,'dd/mm/yyyy') as ChallanDate,TotalChallanAmount, Amount as BudgetAmount,ChallanStatus,
  PLOTAREA,Prop.ProposalID as ProposalID,TC.ChallanID as ChallanID,Mst1.Id as BudgetID, PaymentMode, Isnull(CaseSubType,'') as CaseSubType ")
-                            lsSql.Append(" From ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_TemplateChallan as TC " & _
-                                         "Inner Join ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_ChallanBudgetDetails as BD On  TC.ChallanID = BD.ChallanID inner join ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_BudgetMaster A ON A.Id=BD.BudgetId " & _
+                            lsSql.Append(" From ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_TemplateChallan TC " & _
+                                         "Inner Join ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_ChallanBudgetDetails BD On  TC.ChallanID = BD.ChallanID inner join ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_BudgetMaster A ON A.Id=BD.BudgetId " & _
                                          "Left Outer Join ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_BudgetMaster Mst1 On Mst1.Id = Case A.ParentID WHEN 0 THEN  A.ID ELSE A.ParentID  END " & _
                                          "Left Outer Join ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_ReconcilChallan RC On  RC.ChallanID = TC.ChallanID " & _
-                                         "Left Outer Join ").Append(msTCDataBaseName).Append("." & DBUser & " BPPMC_TemplateProposals as Prop On Prop.ProposalID = TC.ProposalID ").Append(" Where 1 = 1 AND Amount > 0 ")
+                                         "Left Outer Join ").Append(msTCDataBaseName).Append("." & DBUser & " BPPMC_TemplateProposals Prop On Prop.ProposalID = TC.ProposalID ").Append(" Where 1 = 1 AND Amount > 0 ")
 
                             If Not UCase(sPropTyp) = "ALL" Then
                                 If InStr(1, sPropTyp, ",") > 0 Then
