@@ -20,7 +20,7 @@ Partial Public Class Reports
                 Case "ORACLE"
 
 
-                    oSB.Append(" SELECT  CASE BCPNo WHEN '' THEN TEMPNO ELSE BCPNO END AS BCPNO, " _
+                    oSB.Append(" SELECT  CASE WHEN BCPNo IS NULL THEN TEMPNO ELSE BCPNO END AS BCPNO, " _
                                  & vbCrLf & " INWARDDATE,ProposalType,CaseType,ProposalStatus,CaseSubType," _
                                  & vbCrLf & " LOCATIONNAME,AutoDCRRunKey, " _
                                  & vbCrLf & " LOCATIONSHORTNAME, " _
@@ -112,7 +112,16 @@ Partial Public Class Reports
                     End If
 
 
-                    oSB.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "INWARDDATE", " AND ", " BETWEEN "))
+                    Select Case iDateType
+                        Case DateType.ApprovalDate
+                            oSB.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "ApprovalDate", " AND ", " BETWEEN "))
+                        Case DateType.InwardDate
+                            oSB.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "INWARDDATE", " AND ", " BETWEEN "))
+                        Case DateType.ServiceDate
+                            oSB.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "ApprovalDate", " AND ", " BETWEEN "))
+                        Case DateType.SubDivisionLayoutDate
+                            oSB.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "SubDivisionLayoutDate", " AND ", " BETWEEN "))
+                    End Select
 
                     If Len(Trim(psSortOnColumn)) = 0 Then psSortOnColumn = " "
                     If Len(Trim(psSortOnColumn)) > 0 Then
@@ -205,6 +214,15 @@ Partial Public Class Reports
                             oSB.Append(" AND PROP.CaseType  in (").Append(sCaseType).Append(")")
                         Else
                             oSB.Append(" AND PROP.CaseType ='").Append(Replace(sCaseType, "'", "''")).Append("'")
+                        End If
+                    End If
+
+                    If UCase(psReservationID) <> "ALL" Then
+                        If InStr(1, psReservationID, ",", vbBinaryCompare) > 0 Then
+                            psReservationID = GetComma(psReservationID)
+                            oSB.Append(" AND PROP.ReservationID  in (").Append(psReservationID).Append(")")
+                        Else
+                            oSB.Append(" AND PROP.ReservationID ='").Append(Replace(psReservationID, "'", "''")).Append("'")
                         End If
                     End If
 
