@@ -1,6 +1,7 @@
 Imports System
 Imports System.Data
 Imports RALNETEC.DataAccess
+Imports System.Text.RegularExpressions
 
 Partial Public Class Reports
 
@@ -55,60 +56,60 @@ Partial Public Class Reports
                            "Where PT.ProposalId=PT1.ProposalId Order By ActionId DESC) "
 
             If Trim(psProposalStatus) <> "-1" Then
-                msFinalQuery = msFinalQuery & " And BP.ProposalStatus In (" & psProposalStatus & ") "
+                msFinalQuery = msFinalQuery & " And BP.ProposalStatus In (" & SafeInList(psProposalStatus) & ") "
             End If
 
 
             If Trim(psArchitectID) <> "-1" Then
-                msFinalQuery = msFinalQuery & " And BP.ArchitectID In (" & psArchitectID & ") "
+                msFinalQuery = msFinalQuery & " And BP.ArchitectID In (" & SafeInList(psArchitectID) & ") "
             End If
 
             If Trim(msMouza) <> "-1" Then
-                msFinalQuery = msFinalQuery & " And BP.AreaCode In (" & msMouza & ") "
+                msFinalQuery = msFinalQuery & " And BP.AreaCode In (" & SafeInList(msMouza) & ") "
             End If
 
             If Trim(msCaseType) <> "" Then
-                msFinalQuery = msFinalQuery & " And BP.CaseType In (" & msCaseType & ") "
+                msFinalQuery = msFinalQuery & " And BP.CaseType In (" & SafeInList(msCaseType) & ") "
             End If
 
             If Trim(msProposalType) <> "" Then
-                msFinalQuery = msFinalQuery & " And BP.ProposalType In (" & msProposalType & ") "
+                msFinalQuery = msFinalQuery & " And BP.ProposalType In (" & SafeInList(msProposalType) & ") "
             End If
 
             If Trim(msProposedProject) <> "" Then
-                msFinalQuery = msFinalQuery & " And BP.ProposedProject In (" & msProposedProject & ") "
+                msFinalQuery = msFinalQuery & " And BP.ProposedProject In (" & SafeInList(msProposedProject) & ") "
             End If
 
 
             If Trim(sChallanStatus) <> "" Then
-                msFinalQuery = msFinalQuery & " And TC.ChallanStatus In (" & sChallanStatus & ") "
+                msFinalQuery = msFinalQuery & " And TC.ChallanStatus In (" & SafeInList(sChallanStatus) & ") "
             End If
 
 
             If Trim(msPlotArea) <> "" Then
-                msFinalQuery = msFinalQuery & " And case when Isnull(PRV.GrossPlotAreaMini,0) > 0 then Isnull(PRV.GrossPlotAreaMini,0) else A1.PlotActualArea end " & msPlotArea
+                msFinalQuery = msFinalQuery & " And case when Isnull(PRV.GrossPlotAreaMini,0) > 0 then Isnull(PRV.GrossPlotAreaMini,0) else A1.PlotActualArea end " & SafeCompare(msPlotArea)
             End If
 
             If Trim(msPlinthArea) <> "" Then
-                msFinalQuery = msFinalQuery & " And case when Isnull(Sac.PlinthArea,0) > 0 then Isnull(Sac.PlinthArea,0) else A1.PlotZone  end " & msPlinthArea
+                msFinalQuery = msFinalQuery & " And case when Isnull(Sac.PlinthArea,0) > 0 then Isnull(Sac.PlinthArea,0) else A1.PlotZone  end " & SafeCompare(msPlinthArea)
             End If
 
 
             If Trim(msBuildingHeight) <> "" Then
-                msFinalQuery = msFinalQuery & " And case when Isnull(DBO.getMaxBuldHeight(BP.ProposalID),0) > 0 then Isnull(DBO.getMaxBuldHeight(BP.ProposalID),0) else HeightofBuilding end " & msBuildingHeight
+                msFinalQuery = msFinalQuery & " And case when Isnull(DBO.getMaxBuldHeight(BP.ProposalID),0) > 0 then Isnull(DBO.getMaxBuldHeight(BP.ProposalID),0) else HeightofBuilding end " & SafeCompare(msBuildingHeight)
             End If
 
 
             If Trim(msRoadWidth) <> "" Then
-                msFinalQuery = msFinalQuery & " And case when Isnull(PT.RoadWidth,0) > 0 then Isnull(PT.RoadWidth,0) else Isnull(ExistingWidthStreet,0) end " & msRoadWidth
+                msFinalQuery = msFinalQuery & " And case when Isnull(PT.RoadWidth,0) > 0 then Isnull(PT.RoadWidth,0) else Isnull(ExistingWidthStreet,0) end " & SafeCompare(msRoadWidth)
             End If
 
             If Trim(mdBuiltupArea) <> "" Then
-                msFinalQuery = msFinalQuery & " And case when Isnull(Sac.TotalResi_NonResi,0) > 0 then Isnull(Sac.TotalResi_NonResi,0) else A1.HowManyTrees end " & mdBuiltupArea
+                msFinalQuery = msFinalQuery & " And case when Isnull(Sac.TotalResi_NonResi,0) > 0 then Isnull(Sac.TotalResi_NonResi,0) else A1.HowManyTrees end " & SafeCompare(mdBuiltupArea)
             End If
 
             If Trim(msNoofFloors) <> "" Then
-                msFinalQuery = msFinalQuery & " And DBO.getNoOfFloorsCount(BP.ProposalID) " & msNoofFloors
+                msFinalQuery = msFinalQuery & " And DBO.getNoOfFloorsCount(BP.ProposalID) " & SafeCompare(msNoofFloors)
             End If
 
             If menHardCopyReceived = HardCoprReceived.All Then
@@ -153,7 +154,7 @@ Partial Public Class Reports
 
             msFinalQuery = msFinalQuery & clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "convert(datetime, IsNull(PahLName,'01/01/1900'))", " AND ", " BETWEEN ")
             If Trim(msOrderBy) <> "" Then
-                msFinalQuery = msFinalQuery & " Order By " & msOrderBy
+                msFinalQuery = msFinalQuery & " Order By " & SqlSortColumn(msOrderBy)
             End If
             Return clsDataAccessFunctions.GetData(msFinalQuery.ToString, "", Nothing, "TCDataSource")
         Catch ex As Exception
@@ -185,11 +186,11 @@ Partial Public Class Reports
                       "Where TC.ProposalID=" & piProposalID & " And TC.TotalChallanAmount > 0 "
 
             If Trim(sChallanStatus) <> "" Then
-                msQuery = msQuery & " And TC.ChallanStatus In (" & sChallanStatus & ") "
+                msQuery = msQuery & " And TC.ChallanStatus In (" & SafeInList(sChallanStatus) & ") "
             End If
 
             If Trim(msBudgetId) <> "-1" Then
-                msQuery = msQuery & " And Mst.Id In (" & msBudgetId & ") "
+                msQuery = msQuery & " And Mst.Id In (" & SafeInList(msBudgetId) & ") "
             End If
 
             msQuery = msQuery & " Group By Mst.Id, Mst.Description, TC.VerificationDate, RC.BankName, RC.PayOrderNo "
@@ -258,7 +259,7 @@ Partial Public Class Reports
                            "ON TC.ProposalId = Prop.ProposalId " & _
                            "Where 1=1 "
             If piChallanNo <> "" Then
-                msFinalQuery = msFinalQuery & " And TC.ChallanNo In (" & piChallanNo & ")"
+                msFinalQuery = msFinalQuery & " And TC.ChallanNo In (" & SafeInList(piChallanNo) & ")"
             End If
 
             msFinalQuery = msFinalQuery & clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "TC.Challandate", " AND ", " BETWEEN ")
@@ -308,6 +309,23 @@ Partial Public Class Reports
         Catch ex As Exception
             clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.Report", "Reports", "GetAmountByBudgetIdAMC", ex.Message)
         End Try
+    End Function
+
+    'Accepts a comma separated list of numbers or quoted literals
+    Private Function SafeInList(ByVal psList As String) As String
+        Const sItem As String = "(?:-?\d+(?:\.\d+)?|'(?:[^']|'')*')"
+        If Not Regex.IsMatch(psList, "^\s*" & sItem & "\s*(?:,\s*" & sItem & "\s*)*$") Then
+            Throw New ArgumentException("Invalid list value.")
+        End If
+        Return psList
+    End Function
+
+    'Accepts a numeric comparison such as "> 10" or "Between 10 And 20"
+    Private Function SafeCompare(ByVal psExpr As String) As String
+        If Not Regex.IsMatch(psExpr, "^\s*(?:(?:[<>=!]{1,2}|BETWEEN|AND|-?\d+(?:\.\d+)?)\s*)+$", RegexOptions.IgnoreCase) Then
+            Throw New ArgumentException("Invalid comparison value.")
+        End If
+        Return psExpr
     End Function
 
 End Class
