@@ -118,7 +118,7 @@ Public Function GetBankwiseFee(Optional ByVal psAreaCode As String = "-1", Optio
             lsSql = lsSql & " as Address,ExPT.RelievingDate as ValidUpto,P.PanNumber as EmpanelNo,"
             lsSql = lsSql & "PROP.InwardDate as ProposalInwardDate,"
             lsSql = lsSql & "IsNull(PahLName,'01/01/1900') as SubMissionDate,"
-            lsSql = lsSql & "case convert(datetime, Prop.PahLName)WHEN '1/1/1900 12:00:00 PM'   THEN DATEDIFF(D,convert(datetime, PROP.InwardDate),GETDATE()) ELSE (DATEDIFF(D,convert(datetime, PROP.InwardDate),Prop.PahLName))  END  as AfterDays,"
+            lsSql = lsSql & "case convert(datetime, IsNull(Prop.PahLName,'01/01/1900'))WHEN '01/01/1900'   THEN DATEDIFF(D,convert(datetime, PROP.InwardDate),GETDATE()) ELSE (DATEDIFF(D,convert(datetime, PROP.InwardDate),Prop.PahLName))  END  as AfterDays,"
             lsSql = lsSql & "Prop.AreaCode,CASE Prop.BCPNO  WHEN '' THEN Prop.TempNo  ELSE Prop.BCPNO END  AS FileNo ,"
             lsSql = lsSql & "PROP.CaseType,Prop.CaseType as CaseType,Prop.ProposalType as ProposalType,"
 
@@ -205,7 +205,7 @@ Public Function GetBankwiseFee(Optional ByVal psAreaCode As String = "-1", Optio
 
             loDs = clsDataAccessFunctions.GetData(lsSql.ToString, "", Nothing, "TCDataSource")
         Catch ex As Exception
-
+            clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.Report", "Reports", "GetObjectDetailsByProposalId", ex.Message)
         End Try
         Return loDs
     End Function
@@ -230,12 +230,13 @@ Public Function GetBankwiseFee(Optional ByVal psAreaCode As String = "-1", Optio
             If loDs.Tables(0).Rows.Count > 0 Then
                 Dim i As Integer
                 For i = 0 To loDs.Tables(0).Rows.Count - 1
+                    If lsOut <> "" Then lsOut = lsOut & ", "
                     lsOut = lsOut & loDs.Tables(0).Rows(i).Item("LocationName")
                 Next
             End If
             Return lsOut
         Catch ex As Exception
-
+            clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.Report", "Reports", "GetDivisionById", ex.Message)
         End Try
     End Function
     Public Function GetArchitectHistory(Optional ByVal pdtFromDate As DateTime = #1/1/2004#, Optional ByVal pdtToDate As DateTime = #1/1/1900#, Optional ByVal psArchitectID As String = "-1",Optional ByVal psProposalStatus As String = "-1",Optional ByVal msMouza As String = "-1",Optional ByVal msCaseType As String = "",Optional ByVal msProposalType As String = "",Optional ByVal msProposedProject As String = "",Optional ByVal msPlotArea As String = "",Optional ByVal mdBuiltupArea As String = "",Optional ByVal msNoofFloors As String = "",Optional ByVal msBuildingUse As String = "") As DataSet
