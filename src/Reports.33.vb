@@ -198,7 +198,7 @@ Partial Public Class Reports
                          " where 1=1 " & _
                          " And AmountbyAuthority > 0  "
                 If iPaymentStatus <> ChallanPaymentStatus.ALL Then masSQL = masSQL & " AND PaymentStatus  = " & iPaymentStatus
-                If msBudgetID <> "All" Then masSQL = masSQL & " And A.ParentId In (" & msBudgetID & ")"
+                If msBudgetID <> "All" Then masSQL = masSQL & " And Mst1.Id In (" & msBudgetID & ")"
                 If piProposalId > 0 Then masSQL = masSQL & " And Prop.ProposalID=" & piProposalId
                 If Trim(psChallanType) <> "" Then masSQL = masSQL & " And BT.ChallanType IN (" & psChallanType & ")"
                 If pdtToDate = #1/1/1900# Then pdtToDate = Now
