@@ -146,7 +146,7 @@ And ChallanType=1 And PaymentStatus=0) ")
             If pdtToDate = #1/1/1900# Then pdtToDate = Now()
 
             If psSactionedType <> "ALL" Then
-                msSQLQuery.Append(" AND casesubtype = ").Append(psSactionedType)
+                msSQLQuery.Append(" AND casesubtype = ").Append(RequireNumberList(psSactionedType, "psSactionedType"))
                 Select Case psSactionedType
                     Case "0"
                         mstrSactypeId = 1
@@ -162,44 +162,44 @@ And ChallanType=1 And PaymentStatus=0) ")
                 If psZone = "-1" Then
                     msSQLQuery.Append(" AND DepthOfInnerChowk >=500 ")
                 Else
-                    msSQLQuery.Append(" AND Sector = ").Append(psZone)
+                    msSQLQuery.Append(" AND Sector = ").Append(RequireNumberList(psZone, "psZone"))
                 End If
 
             End If
 
             If psCaseType <> "ALL" Then
-                msSQLQuery.Append(" AND BP.CaseType = ").Append(psCaseType)
+                msSQLQuery.Append(" AND BP.CaseType = ").Append(RequireNumberList(psCaseType, "psCaseType"))
             End If
 
             If psWard <> "ALL" Then
-                msSQLQuery.Append(" AND WardId = ").Append(psWard)
+                msSQLQuery.Append(" AND WardId = ").Append(RequireNumberList(psWard, "psWard"))
             End If
 
             If psProposalType <> "ALL" Then
-                msSQLQuery.Append(" AND ProposalType = ").Append(psProposalType)
+                msSQLQuery.Append(" AND ProposalType = ").Append(RequireNumberList(psProposalType, "psProposalType"))
             End If
 
             If psPropStatus <> "ALL" Then
-                msSQLQuery.Append(" AND BP.ProposalStatus in (").Append(psPropStatus).Append(")")
+                msSQLQuery.Append(" AND BP.ProposalStatus in (").Append(RequireNumberList(psPropStatus, "psPropStatus")).Append(")")
             End If
 
             If psDwgSubStatus <> "ALL" Then
-                msSQLQuery.Append(" And BPS.DwgSubStatus in(").Append(psDwgSubStatus).Append(")")
+                msSQLQuery.Append(" And BPS.DwgSubStatus in(").Append(RequireNumberList(psDwgSubStatus, "psDwgSubStatus")).Append(")")
             End If
             If psDocSubStatus <> "ALL" Then
-                msSQLQuery.Append(" And BPS.DocSubStatus in(").Append(psDocSubStatus).Append(")")
+                msSQLQuery.Append(" And BPS.DocSubStatus in(").Append(RequireNumberList(psDocSubStatus, "psDocSubStatus")).Append(")")
             End If
             If psSiteSubStatus <> "ALL" Then
-                msSQLQuery.Append(" And BPS.SiteSubStatus in(").Append(psSiteSubStatus).Append(")")
+                msSQLQuery.Append(" And BPS.SiteSubStatus in(").Append(RequireNumberList(psSiteSubStatus, "psSiteSubStatus")).Append(")")
             End If
             If piCurrentDesig <> "-1" Then
-                msSQLQuery.Append(" AND Msg.CurrentDesignationId in( ").Append(piCurrentDesig).Append(")")
+                msSQLQuery.Append(" AND Msg.CurrentDesignationId in( ").Append(RequireNumberList(piCurrentDesig, "piCurrentDesig")).Append(")")
             End If
             If psMsgState <> "ALL" Then
-                msSQLQuery.Append(" AND Msg.state  in (").Append(psMsgState).Append(")")
+                msSQLQuery.Append(" AND Msg.state  in (").Append(RequireNumberList(psMsgState, "psMsgState")).Append(")")
             End If
             If psArcID <> "ALL" Then
-                msSQLQuery.Append(" AND BP.ArchitectId  in (").Append(psArcID).Append(")")
+                msSQLQuery.Append(" AND BP.ArchitectId  in (").Append(RequireNumberList(psArcID, "psArcID")).Append(")")
             End If
 
             ' Diplaying the Pending Proposals at initial survey 
@@ -213,7 +213,7 @@ And ChallanType=1 And PaymentStatus=0) ")
             End If
 
             If PreFormat <> "ALL" Then
-                msSQLQuery.Append(" AND IsCheckedOut = ").Append(PreFormat)
+                msSQLQuery.Append(" AND IsCheckedOut = ").Append(RequireNumberList(PreFormat, "PreFormat"))
             End If
 
             If menFilterBy = enFiterType.SubDivisionLayoutDate Then
@@ -304,7 +304,7 @@ And ChallanType=1 And PaymentStatus=0) ")
                          " Sum(AmountByAuthority) as Amount From " & _
                          "B_ProposalChallanHeads CH Inner Join B_MstBudgetHeads BH On BH.Id=CH.BudgetId Inner Join B_ProposalChallans PC On PC.ChallanId=CH.ChallanId Where " & _
                          "AmountbyAuthority > 0 And PC.ProposalId=" & piProposalId & _
-                         " And PC.ChallanType IN (" & ChallanType & ") And PC.PaymentStatus=" & miPaymentType
+                         " And PC.ChallanType IN (" & RequireNumberList(ChallanType, "ChallanType") & ") And PC.PaymentStatus=" & miPaymentType
             msSQLQuery = msSQLQuery & " Group By Description, BH.Id Order By BH.Id "
 
             ldsLoadData = clsDataAccessFunctions.GetData(msSQLQuery.ToString(), "", Nothing, "TCDataSource")
