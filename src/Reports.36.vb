@@ -190,10 +190,10 @@ Partial Public Class Reports
                 End If
 
 
-                ' With a budget list, only challan lines charged directly to a top-level head
-                ' in that list are counted. Lines on child heads drop out.
+                ' With a budget list, challan lines are counted when their top-level head is
+                ' in that list, so lines on child heads count toward their parent.
                 If msBudgetID <> "All" Then
-                    lsStrSql = lsStrSql + " AND A.ParentID=0 and BudgetID In ( " + msBudgetID + ")"
+                    lsStrSql = lsStrSql + " AND Mst1.Id In ( " + msBudgetID + ")"
                 End If
                 If pdtToDate = #1/1/1900# Then
                     pdtToDate = Now
