@@ -152,7 +152,7 @@ Partial Public Class Reports
                         pdtToDate = Now()
                     End If
 
-                    sSql.Append(" AND TO_Date(INWARDDATE) BETWEEN '" & pdtFromDate & "' AND '" & pdtToDate & "' ")
+                    sSql.Append(" AND TO_Date(INWARDDATE) BETWEEN TO_DATE('" & pdtFromDate.ToString("yyyy-MM-dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "','YYYY-MM-DD HH24:MI:SS') AND TO_DATE('" & pdtToDate.ToString("yyyy-MM-dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "','YYYY-MM-DD HH24:MI:SS') ")
 
                     If Len(Trim(psSortOnColumn)) = Nothing Then
                         psSortOnColumn = " "
@@ -261,6 +261,15 @@ Partial Public Class Reports
                             sSql.Append(" AND PROP.CaseType  in (" & sCaseType & ")")
                         Else
                             sSql.Append(" AND PROP.CaseType ='" & Replace(sCaseType, "'", "''") & "'")
+                        End If
+                    End If
+
+                    If UCase(psReservationID) <> "ALL" Then
+                        If InStr(1, psReservationID, ",") > 0 Then
+                            psReservationID = GetComma(psReservationID)
+                            sSql.Append(" AND PROP.ReservationID  in (" & psReservationID & ")")
+                        Else
+                            sSql.Append(" AND PROP.ReservationID ='" & Replace(psReservationID, "'", "''") & "'")
                         End If
                     End If
 
