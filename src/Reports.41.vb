@@ -40,22 +40,22 @@ Partial Public Class Reports
                     pdtToDate = Now
                 End If
                 If Trim(msWardId) <> "" Then
-                    lsSql += " And REL.LOCATIONID IN (" + msWardId + ")"
+                    lsSql += " And REL.LOCATIONID IN (" + SafeInList(msWardId) + ")"
                 End If
                 If Trim(piProposalStatus) <> "" Then
-                    lsSql += " And PROP.ProposalStatus IN (" + piProposalStatus + ")"
+                    lsSql += " And PROP.ProposalStatus IN (" + SafeInList(piProposalStatus) + ")"
                 End If
                 If Trim(piDwgSubStatus) <> "" Then
-                    lsSql += " And BPS.DwgSubStatus IN (" + piDwgSubStatus + ")"
+                    lsSql += " And BPS.DwgSubStatus IN (" + SafeInList(piDwgSubStatus) + ")"
                 End If
                 If Trim(piSanctionStatus) <> "" Then
-                    lsSql += " And BPS.SanctionStatus IN (" + piSanctionStatus + ")"
+                    lsSql += " And BPS.SanctionStatus IN (" + SafeInList(piSanctionStatus) + ")"
                 End If
                 If Trim(piPostId) <> "" Then
-                    lsSql += " And MFT.TargetPostId IN (" + piPostId + ")"
+                    lsSql += " And MFT.TargetPostId IN (" + SafeInList(piPostId) + ")"
                 End If
                 If Trim(msCaseType) <> "" Then
-                    lsSql += " And PROP.CaseType IN (" + msCaseType + ")"
+                    lsSql += " And PROP.CaseType IN (" + SafeInList(msCaseType) + ")"
                 End If
                 Select Case msFilterOn
                     Case DateType.InwardDate
@@ -90,16 +90,16 @@ Partial Public Class Reports
                 End If
 
                 If Trim(msWardId) <> "" Then
-                    lsSql += " And REL.LOCATIONID IN (" + msWardId + ")"
+                    lsSql += " And REL.LOCATIONID IN (" + SafeInList(msWardId) + ")"
                 End If
                 If Trim(piProposalStatus) <> "" Then
-                    lsSql += " And PROP.ProposalStatus IN (" + piProposalStatus + ")"
+                    lsSql += " And PROP.ProposalStatus IN (" + SafeInList(piProposalStatus) + ")"
                 End If
                 If Trim(piPostId) <> "" Then
-                    lsSql += " And MFT.TargetPostId IN (" + piPostId + ")"
+                    lsSql += " And MFT.TargetPostId IN (" + SafeInList(piPostId) + ")"
                 End If
                 If Trim(msCaseType) <> "" Then
-                    lsSql += " And PROP.CaseType IN (" + msCaseType + ")"
+                    lsSql += " And PROP.CaseType IN (" + SafeInList(msCaseType) + ")"
                 End If
                 Select Case msFilterOn
                     Case DateType.InwardDate
@@ -134,16 +134,16 @@ Partial Public Class Reports
                 End If
 
                 If Trim(msWardId) <> "" Then
-                    lsSql += " And REL.LOCATIONID IN (" + msWardId + ")"
+                    lsSql += " And REL.LOCATIONID IN (" + SafeInList(msWardId) + ")"
                 End If
                 If Trim(piProposalStatus) <> "" Then
-                    lsSql += " And PROP.ProposalStatus IN (" + piProposalStatus + ")"
+                    lsSql += " And PROP.ProposalStatus IN (" + SafeInList(piProposalStatus) + ")"
                 End If
                 If Trim(piPostId) <> "" Then
-                    lsSql += " And MFT.TargetPostId IN (" + piPostId + ")"
+                    lsSql += " And MFT.TargetPostId IN (" + SafeInList(piPostId) + ")"
                 End If
                 If Trim(msCaseType) <> "" Then
-                    lsSql += " And PROP.CaseType IN (" + msCaseType + ")"
+                    lsSql += " And PROP.CaseType IN (" + SafeInList(msCaseType) + ")"
                 End If
                 Select Case msFilterOn
                     Case DateType.InwardDate
@@ -170,10 +170,10 @@ Partial Public Class Reports
             End If
 
             If Trim(msZoneId) <> "" Then
-                lsSql += " And LocationId In (" & msZoneId & ")"
+                lsSql += " And LocationId In (" & SafeInList(msZoneId) & ")"
             End If
             If Trim(msProposalStatus) <> "" Then
-                lsSql += " And ProposalStatus In (" & msProposalStatus & ")"
+                lsSql += " And ProposalStatus In (" & SafeInList(msProposalStatus) & ")"
             End If
             If (Len(Trim(pdtFromDate)) = 0) Then
                 pdtFromDate = Microsoft.VisualBasic.DateSerial(1900, 1, 1)
@@ -210,10 +210,10 @@ Partial Public Class Reports
                     " From B_ProposalChallanHeads CH" & _
                     " Inner Join B_MstBudgetHeads BH On BH.Id=CH.BudgetId" & _
                     " Inner Join B_ProposalChallans PC On PC.ChallanId=CH.ChallanId" & _
-                    " Where CH.BudgetId In (" & piBudgetId & ")"
+                    " Where CH.BudgetId In (" & SafeInList(piBudgetId) & ")"
 
-            If Trim(piProposalId) <> "" Then lsSql = lsSql & "And PC.ProposalId In (" & piProposalId & ") "
-            If Trim(piChallanId) <> "" Then lsSql = lsSql & "And PC.ChallanId IN (" & piChallanId & ") "
+            If Trim(piProposalId) <> "" Then lsSql = lsSql & "And PC.ProposalId In (" & SafeInList(piProposalId) & ") "
+            If Trim(piChallanId) <> "" Then lsSql = lsSql & "And PC.ChallanId IN (" & SafeInList(piChallanId) & ") "
             If iPaymentStatus <> ChallanPaymentStatus.ALL Then lsSql = lsSql & " AND PaymentStatus  = " & iPaymentStatus
             lodtResultSet = GetData(lsSql.ToString(), "", Nothing, "TCDataSource")
             GetTotalAmountOfHeadByProposalID = lodtResultSet.Tables(0).Rows(0)("Amount")
@@ -241,7 +241,7 @@ Partial Public Class Reports
             lsSql.Append(" INNER JOIN Record$location REL2 On REL2.LOCATIONID =REL1.ParentLocationId ")
             lsSql.Append(" INNER JOIN BPPMC_PlintCertificate CERT ON PROP.ProposalID = CERT.ProposalID ")
             lsSql.Append(" LEFT OUTER JOIN BPPMC_TemplateSanctions SANC on PROP.ParentProposalID = SANC.ProposalID ")
-            lsSql.Append(" LEFT OUTER JOIN B_SanctionPlots SP On SP.ProposalId =PROP.ParentProposalID ").Append(" Where PROP.AREACODE = REL.LOCATIONID AND (SP.IsCheckBy IN (2) OR (SP.IsCheckBy is NULL)) And CertificateType = ").Append(piCertificateType)
+            lsSql.Append(" LEFT OUTER JOIN B_SanctionPlots SP On SP.ProposalId =PROP.ParentProposalID ").Append(" Where PROP.AREACODE = REL.LOCATIONID AND (SP.IsCheckBy IN (2) OR (SP.IsCheckBy is NULL)) And CertificateType = ").Append(SafeInList(piCertificateType))
             If (Len(Trim(pdtFromDate)) = 0) Then pdtFromDate = Microsoft.VisualBasic.DateSerial(1900, 1, 1)
             If (Len(Trim(pdtToDate)) = 0) Then pdtToDate = Now
             If pdtToDate = Microsoft.VisualBasic.DateSerial(1900, 1, 1) Then pdtToDate = Now
