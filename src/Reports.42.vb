@@ -88,7 +88,10 @@ Partial Public Class Reports
                          " SUM(Sixtydays_DispatchedComm) as Sixtydays_DispatchedComm " & vbCrLf & _
                          " FROM  vw_ReceiveVsDispatched where 1=1 ")
 
-            lsSql.Append(" And ((DocReceiveDate BETWEEN '").Append(pdtFromDate).Append("' And '").Append(pdtToDate).Append("') Or (ApprovalDate BETWEEN '").Append(pdtFromDate).Append("' And '").Append(pdtToDate).Append("'))")
+            If pdtToDate = #1/1/1900# Then pdtToDate = Now
+            Dim lsFromDate As String = pdtFromDate.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
+            Dim lsToDate As String = pdtToDate.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
+            lsSql.Append(" And ((DocReceiveDate BETWEEN '").Append(lsFromDate).Append("' And '").Append(lsToDate).Append("') Or (ApprovalDate BETWEEN '").Append(lsFromDate).Append("' And '").Append(lsToDate).Append("'))")
 
             lsSql.Append("  group by LocationName,locationshortname ")
 
@@ -194,7 +197,7 @@ Partial Public Class Reports
                               "Where MF.FLOWID IN ( select Max(FlowID) From Message_Flow_Target MT1 Where  MT1.MsgId=MF.MsgId )"
 
                 If Trim(msFilter) <> "" Then lsSql = lsSql & " And " & msFilter
-                If pdtFromDate.Year > 1900 And pdtToDate.Year > 1900 Then lsSql = lsSql & clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "BPS.DocReceiveDate", " AND ", " BETWEEN ")
+                If pdtFromDate.Year > 1900 And pdtToDate.Year > 1900 Then lsSql = lsSql & clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, psDateFilter, " AND ", " BETWEEN ")
                 lsSql = lsSql & " Order By BP.ProposalId ASC "
 
                 GetCommonPandencyReport = clsDataAccessFunctions.GetData(lsSql.ToString(), "", Nothing, "TCDataSource")

@@ -255,7 +255,7 @@ Public Class Reports41To44Tests
         Officer(20, "Ravi$Kumar", 6, "AE")
         For Each liId As Integer In {1, 2}
             Insert("b_projectdetails", "proposalid, docid, fileno, tempno, createdofficeid", liId, liId, If(liId = 1, "", "F2"), "T" & liId, 3)
-            Insert("message", "msgid, state", liId, 1)
+            Insert("message", "msgid, state, msgcreatedt", liId, 1, New Date(2024, 3, liId))
             Insert("message$document", "docid", liId)
             Insert("bp_proposal_status", "proposalid, docreceivedate", liId, New Date(2024, 3, 4 * liId))
             Flow(liId, liId * 10 + 1, 10, New Date(2024, 3, 1), New Date(2024, 3, 2))
