@@ -92,7 +92,7 @@ Partial Public Class Reports
                     "SUM(TotalRejected) as TotalRejected,SUM(TotalApproved) as TotalApproved From vw_SummeryReport Where 1=1 "
 
             If Not Trim(sCaseType) = "" Then
-                lsSql = lsSql & " And IsCornerPlot IN (" & sCaseType & ")"
+                lsSql = lsSql & " And IsCornerPlot IN (" & RequireNumberList(sCaseType, "sCaseType") & ")"
             End If
             If Len(Trim(pdtFromDate)) = 0 Then
                 pdtFromDate = #1/1/1900#
@@ -120,7 +120,7 @@ Partial Public Class Reports
                     " SUM(TotPrintingDone) as TotPrintingDone From vw_DCRCellSummeryReport Where 1=1 "
 
             If Not Trim(sCaseType) = "" Then
-                lsSql = lsSql & " And IsCornerPlot IN (" & sCaseType & ")"
+                lsSql = lsSql & " And IsCornerPlot IN (" & RequireNumberList(sCaseType, "sCaseType") & ")"
             End If
             If Len(Trim(pdtFromDate)) = 0 Then
                 pdtFromDate = #1/1/1900#
@@ -146,7 +146,7 @@ Partial Public Class Reports
             sSQL.Append(" (sum(InwardClerk) + sum(DE) + sum(JE) + sum(AE) + sum(CE) + sum(COMM)) as Total ")
             sSQL.Append(" FROM VW_OfficerPendingProposals where 1=1 ")
             If Not Trim(sCaseType) = "" Then
-                sSQL.Append(" And IsCornerPlot In (").Append(sCaseType).Append(")")
+                sSQL.Append(" And IsCornerPlot In (").Append(RequireNumberList(sCaseType, "sCaseType")).Append(")")
             End If
             If Len(Trim(pdtFromDate)) = 0 Then
                 pdtFromDate = #1/1/1900#
@@ -196,28 +196,28 @@ And ChallanType=1 And PaymentStatus=0) ")
                 pdtToDate = Now
             End If
             If Not psCaseType = "ALL" Then
-                sSQL.Append(" AND BP.CaseType = ").Append(psCaseType)
+                sSQL.Append(" AND BP.CaseType = ").Append(RequireNumberList(psCaseType, "psCaseType"))
             End If
             If Not psCreatedOfficeId = "-1" Then
-                sSQL.Append(" AND BP.CreatedOfficeId = ").Append(psCreatedOfficeId)
+                sSQL.Append(" AND BP.CreatedOfficeId = ").Append(RequireNumberList(psCreatedOfficeId, "psCreatedOfficeId"))
             End If
             If Not psDwgSubStatus = "ALL" Then
-                sSQL.Append(" And BPS.DwgSubStatus in(").Append(psDwgSubStatus).Append(")")
+                sSQL.Append(" And BPS.DwgSubStatus in(").Append(RequireNumberList(psDwgSubStatus, "psDwgSubStatus")).Append(")")
             End If
             If Not psDocSubStatus = "ALL" Then
-                sSQL.Append(" And BPS.DocSubStatus in(").Append(psDocSubStatus).Append(")")
+                sSQL.Append(" And BPS.DocSubStatus in(").Append(RequireNumberList(psDocSubStatus, "psDocSubStatus")).Append(")")
             End If
             If Not psSiteSubStatus = "ALL" Then
-                sSQL.Append(" And BPS.SiteSubStatus in(").Append(psSiteSubStatus).Append(")")
+                sSQL.Append(" And BPS.SiteSubStatus in(").Append(RequireNumberList(psSiteSubStatus, "psSiteSubStatus")).Append(")")
             End If
             If Not piCurrentDesig = "-1" Then
-                sSQL.Append(" AND Msg.CurrentDesignationId in( ").Append(piCurrentDesig).Append(")")
+                sSQL.Append(" AND Msg.CurrentDesignationId in( ").Append(RequireNumberList(piCurrentDesig, "piCurrentDesig")).Append(")")
             End If
             If Not psMsgState = "ALL" Then
-                sSQL.Append(" AND Msg.state  in (").Append(psMsgState).Append(")")
+                sSQL.Append(" AND Msg.state  in (").Append(RequireNumberList(psMsgState, "psMsgState")).Append(")")
             End If
             If Not psArcID = "ALL" Then
-                sSQL.Append(" AND BP.ApplicantId  in (").Append(psArcID).Append(")")
+                sSQL.Append(" AND BP.ApplicantId  in (").Append(RequireNumberList(psArcID, "psArcID")).Append(")")
             End If
             If menFilterBy = enFiterType.SubDivisionLayoutDate Then
                 If menDateBetween = enFiterDateType.Consultant_submitted Then
@@ -232,7 +232,10 @@ And ChallanType=1 And PaymentStatus=0) ")
                     sSQL.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "BPS.DocReceiveDate", " AND ", " BETWEEN "))
                 End If
             End If
-            sSQL.Append(" Order by ").Append(psSortOnColumn)
+            sSQL.Append(" Order by ").Append(SqlSortColumn(psSortOnColumn))
+            If SortBy <> SortOrd.ASCENDING Then
+                sSQL.Append(" DESC ")
+            End If
             GetFileInwardDetails = GetData(sSQL.ToString, "", Nothing, "TCDataSource")
         Catch ex As Exception
             ErrorLog(Today, "RALNETEC.BPAMS.FormTemplates", "Reports", "GetFileInwardDetails", ex.Message)
@@ -269,6 +272,7 @@ And ChallanType=1 And PaymentStatus=0) ")
             If pdtToDate = #1/1/1900# Then
                 pdtToDate = Now
             End If
+            sSQL.Append(" And MsgCreateDt >=").Append(GetQuote(pdtFromDate.ToString("MM-dd-yyyy 00:00:00.000"), False))
             sSQL.Append(" And MsgCreateDt <=").Append(GetQuote(pdtToDate.ToString("MM-dd-yyyy 23:59:59.000"), False))
             sSQL.Append(" Group By ConsoleName, DesignID, POSTID  Order By DesignID, ConsoleName ")
             GetConsoleWiseList = GetData(sSQL.ToString(), "", Nothing, "TCDataSource")

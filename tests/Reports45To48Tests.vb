@@ -477,7 +477,7 @@ Public Class Reports45To48Tests
     End Sub
 
     <Fact>
-    Public Sub GetConsoleWiseList_CountsTheConsoleFilesUpToTheDate()
+    Public Sub GetConsoleWiseList_CountsTheConsoleFilesInTheRange()
         Reset("vw_consolewisedetail")
         Const Cols As String = "consolename, postid, designid, totalinward, hardcopynotreceived, inprocess, rejected, approved, finalapproved, msgcreatedt"
         Insert("vw_consolewisedetail", Cols, "DE Desk", 123, 3, 2, 1, 1, 0, 0, 0, New Date(2024, 1, 5))
@@ -487,9 +487,9 @@ Public Class Reports45To48Tests
 
         Dim loRows = Rows(moReports.GetConsoleWiseList(Mar1, Mar31))
 
-        Assert.Equal({"JE Desk", "DE Desk"}, Col(loRows, "ConsoleName"))
-        Assert.Equal(5, CInt(loRows(1)("TotalInward")))
-        Assert.Equal(5, CInt(loRows(1)("TotalFiles")))
+        Assert.Equal({"DE Desk"}, Col(loRows, "ConsoleName"))
+        Assert.Equal(3, CInt(loRows(0)("TotalInward")))
+        Assert.Equal(3, CInt(loRows(0)("TotalFiles")))
     End Sub
 
     <Fact>
