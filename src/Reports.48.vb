@@ -236,9 +236,9 @@ Partial Public Class Reports
 
             If isDateApplicable = True Then
                 ' The range covers whole days, from midnight of pdtFromDate to 23:59:59 of
-                ' pdtToDate. The dates are joined in as text, so their format follows the current
+                ' pdtToDate. The dates are joined in as yyyyMMdd text, whatever the current
                 ' culture.
-                lsSql = " EXEC DBO.APBASSummaryProcedure " & iLocationID & ",'" & pdtFromDate & " 00:00:00.000','" & pdtToDate & " 23:59:59.000'"
+                lsSql = " EXEC DBO.APBASSummaryProcedure " & iLocationID & ",'" & pdtFromDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & " 00:00:00.000','" & pdtToDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & " 23:59:59.000'"
             Else
                 ' Without dates, the range runs from 1900-01-01 to the current moment.
                 lsSql = " EXEC DBO.APBASSummaryProcedure " & iLocationID & ",'1900-01-01 00:00:00.000','" & Now & "'"
