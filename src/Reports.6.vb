@@ -89,7 +89,7 @@ Partial Public Class Reports
                                 " sum(TotalSendToLPA) as TotalSendToLPA,sum(TotalApproved) as TotalApproved," & vbCrLf &
                                 " sum(TotalInProcess) as TotalInProcess,sum(TotalSanctioned) as TotalSanctioned,  " & vbCrLf &
                                 " Upper(substring(To_Char(InwardDate,'month'),1,3)) || ' ' || DATEPART('yyyy',InwardDate)  as MonthYear, " & vbCrLf &
-                                " TO_NUMBER (DATEPART('yyyy',InwardDate) * 100 || DATEPART('m',InwardDate)) AS MonthYearInt " & vbCrLf &
+                                " TO_NUMBER (DATEPART('yyyy',InwardDate) * 100 + DATEPART('m',InwardDate)) AS MonthYearInt " & vbCrLf &
                                 " From vw_SummeryReport  Where 1=1 ")
                 ' The 1/1/1900 default means "up to now"; the from date defaults to 1/1/2004.
                 If pdtToDate = #1/1/1900# Then pdtToDate = Now
@@ -137,8 +137,8 @@ Partial Public Class Reports
                 ' conditions and before GROUP BY.
                 sBuilder.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "InwardDate", " AND ", " BETWEEN "))
                 sBuilder.Append(" group by Upper(substring(to_char(InwardDate,'month'),1,3)) || ' ' || DATEPART('yyyy',InwardDate), " &
-                                "TO_NUMBER (DATEPART('yyyy',InwardDate) * 100 || DATEPART('m',InwardDate)) ")
-                sBuilder.Append(" order by TO_NUMBER (DATEPART('yyyy',InwardDate) * 100 || DATEPART('m',InwardDate))")
+                                "TO_NUMBER (DATEPART('yyyy',InwardDate) * 100 + DATEPART('m',InwardDate)) ")
+                sBuilder.Append(" order by TO_NUMBER (DATEPART('yyyy',InwardDate) * 100 + DATEPART('m',InwardDate))")
             Else
                 sBuilder.Append(" select  " & vbCrLf &
                                 " sum(totalInward) as TotalInward,sum(TotalNotApproved) as TotalNotApproved," & vbCrLf &
