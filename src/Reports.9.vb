@@ -270,8 +270,8 @@ Partial Public Class Reports
         Try
 
             sSQL = " Select proposalID, BCPNo, INWARDDATE, WARDID, AREACODE, PROPOSALTYPE, APPLICANTNAME, ArchitectName, LocationName, ProposalStatus, DEID, DEName, EEID, EENAME, CaseType" & _
-                   " FROM  vw_ArchitectWiseSummaryReport  WHERE  "
-            sSQL = sSQL & "InwardDate between  '" & pdtFromDate & "'  AND  '" & pdtToDate & "'  "
+                   " FROM  vw_ArchitectWiseSummaryReport  WHERE 1=1 "
+            sSQL = sSQL & clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "InwardDate", " AND ", " BETWEEN ")
             If Not sZone = "ALL" Then sSQL = sSQL & " AND WardID IN (" & ToInListValues(sZone) & ")"
             If Not sWard = "ALL" Then sSQL = sSQL & " AND AreaCode IN (" & ToInListValues(sWard) & ")"
             If Not sPropTyp = "ALL" Then sSQL = sSQL & " AND PROPOSALTYPE='" & Replace(sPropTyp, "'", "''") & "'"
