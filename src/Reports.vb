@@ -122,7 +122,7 @@ Partial Public Class Reports
                     sSQL.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "InwardDate", " AND ", " BETWEEN "))
 
             End Select
-            If Len(Trim(psSortOnColumn)) = 0 Then
+            If Len(Trim(psSortOnColumn)) = 0 OrElse Not IsSortColumnList(psSortOnColumn) Then
                 psSortOnColumn = " SiteVisitDueDate,BCPNO "
             End If
             If Len(Trim(psSortOnColumn)) > 0 Then
@@ -245,7 +245,7 @@ Partial Public Class Reports
                 End If
             End If
 
-            If Len(Trim(psSortOnColumn)) = 0 Then
+            If Len(Trim(psSortOnColumn)) = 0 OrElse Not IsSortColumnList(psSortOnColumn) Then
                 psSortOnColumn = " ScrutinyDueDate,BCPNO "
             End If
             If Len(Trim(psSortOnColumn)) > 0 Then
@@ -359,6 +359,13 @@ Partial Public Class Reports
             End Select
             If blnDetails = False Then
                 sbSQL.Append("  Group by AREA,DEName, EEName, CaseTrack, CaseDept, DEID, EEID ,  LocationName, LocationShortName")
+            End If
+            If Len(Trim(psSortOnColumn)) > 0 AndAlso IsSortColumnList(psSortOnColumn) Then
+                If SortBy = SortOrd.ASCENDING Then
+                    sbSQL.Append(" order by " & psSortOnColumn & " ASC ")
+                Else
+                    sbSQL.Append(" order by  " & psSortOnColumn & " DESC ")
+                End If
             End If
             Return GetData(sbSQL.ToString, "", Nothing, "TCDataSource")
 
