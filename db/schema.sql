@@ -2695,7 +2695,7 @@ CREATE FUNCTION dbo.referbackprocess(integer, timestamp, timestamp) RETURNS inte
 
 -- Procedures.
 -- Pro_ProposalSummary(location, from, to[, proposal type (-1 all)][, case track ('' all)]): the location's
--- proposals of the period by the state of their message. A fourth argument in quotes is the case track.
+-- proposals of the period by the state of their message.
 -- The dates come as T-SQL strings (a time alone is that time on 1900-01-01).
 CREATE FUNCTION dbo.pro_proposalsummary(integer, text, text, integer DEFAULT -1, text DEFAULT '')
 RETURNS TABLE(locationid integer, locationname varchar, totalproposals integer, inprocess integer, approved integer, rejected integer)
@@ -2707,10 +2707,6 @@ LANGUAGE sql STABLE AS $$
   WHERE bp.createdofficeid = $1 AND bp.proposaldate BETWEEN $2::timestamp AND $3::timestamp
     AND ($4 = -1 OR bp.proposaltype = $4) AND ($5 = '' OR bp.casetrack = $5)
   GROUP BY rl.locationid, rl.locationname $$;
-
-CREATE FUNCTION dbo.pro_proposalsummary(integer, text, text, text)
-RETURNS TABLE(locationid integer, locationname varchar, totalproposals integer, inprocess integer, approved integer, rejected integer)
-LANGUAGE sql STABLE AS 'SELECT * FROM dbo.pro_proposalsummary($1, $2, $3, -1, $4)';
 
 -- Pro_AreaWisePendency(location, from, to[, proposal type (-1 all)][, case track ('' all)]): the location's
 -- proposals of the period still in process (state 1) and the longest wait in days.

@@ -64,12 +64,12 @@ Public Class clsCommonReports
                     End If
 
                 Case "ORACLE"
-                    lsSql = "Select BP.ProposalID,BP.Title,dbo.GetCaseType(BP.ProposalId) as CaseType,BP.RevisionNo," & _
-                  "CASE BP.Fileno WHEN '' THEN TEMPNO ELSE BP.Fileno END AS Fileno, DBO.GetProposalStatus(BP.ProposalId) as ProposalStatus,dbo.GetApplicationType(BP.ProposalId) as ApplicationType, " & _
-                  "Replace(P.Name,'$',' ') as ApplicantName, dbo.GetProposalEnteredDate(BP.DocId) as ProposalEnteredDate,dbo.GetTotalPendingDaysByMsgId(BP.DocId) as TotalPendingDays,dbo.ProposalPendingConsole(BP.DocId) as Layingwith , " & _
-                  "dbo.GetProjectType(BP.ProposalId) as ProjectType,BP.ProposalDate as ProposalDate,  " & _
-                  "BP.ApprovedOn,BP.ApprovedByID, BP.CreatedOfficeId,BP.DeveloperName,BP.DeveloperAddress,BP.OwnerName,BP.OwnerAddress,dbo.getPropertyAddress(BP.ProposalID) as PropertyAddress,BPS.DocStatus , Msg.MsgSubTypId, Msg.State, BPS.DocReceiveDate,BPS.DocSubStatus,Case Msg.State when  3 then BPs.Remark Else '' END as ApprovalRemark,  " & _
-                  " Isnull(BC.PlotArea,0) as PlotArea, RL.LocationName as LocationName " & _
+                    lsSql = "Select BP.ProposalID,BP.Title,GetCaseType(BP.ProposalId) as CaseType,BP.RevisionNo," & _
+                  "CASE BP.Fileno WHEN '' THEN TEMPNO ELSE BP.Fileno END AS Fileno, GetProposalStatus(BP.ProposalId) as ProposalStatus,GetApplicationType(BP.ProposalId) as ApplicationType, " & _
+                  "Replace(P.Name,'$',' ') as ApplicantName, GetProposalEnteredDate(BP.DocId) as ProposalEnteredDate,GetTotalPendingDaysByMsgId(BP.DocId) as TotalPendingDays,ProposalPendingConsole(BP.DocId) as Layingwith , " & _
+                  "GetProjectType(BP.ProposalId) as ProjectType,BP.ProposalDate as ProposalDate,  " & _
+                  "BP.ApprovedOn,BP.ApprovedByID, BP.CreatedOfficeId,BP.DeveloperName,BP.DeveloperAddress,BP.OwnerName,BP.OwnerAddress,getPropertyAddress(BP.ProposalID) as PropertyAddress,BPS.DocStatus , Msg.MsgSubTypId, Msg.State, BPS.DocReceiveDate,BPS.DocSubStatus,Case Msg.State when  3 then BPs.Remark Else '' END as ApprovalRemark,  " & _
+                  " NVL(BC.PlotArea,0) as PlotArea, RL.LocationName as LocationName " & _
                   "From B_ProjectDetails BP " & _
                   "Inner join Message Msg ON Msg.MsgId=BP.DocId " & _
                   "Inner Join BP_Proposal_Status BPS on BPS.ProposalID = BP.ProposalId " & _
@@ -269,7 +269,7 @@ Public Class clsCommonReports
                         If Not Trim(psProposalTypeNew) = "" Then
                             lsSql = " EXEC DBO.Pro_ProposalSummary " & iLocationID & ",'" & pdtFromDate & "','" & pdtToDate & "'," & psProposalTypeNew & ",'" & piCaseTrack & "'"
                         Else
-                            lsSql = " EXEC DBO.Pro_ProposalSummary " & iLocationID & ",'" & pdtFromDate & "','" & pdtToDate & "','" & piCaseTrack & "'"
+                            lsSql = " EXEC DBO.Pro_ProposalSummary " & iLocationID & ",'" & pdtFromDate & "','" & pdtToDate & "', " & psProposalType & ",'" & piCaseTrack & "'"
                         End If
                     Else
                         If Not Trim(psProposalTypeNew) = "" Then
@@ -295,7 +295,7 @@ Public Class clsCommonReports
                         If Not Trim(psProposalTypeNew) = "" Then
                             lsSql = " EXEC DBO.Pro_ProposalSummary " & iLocationID & ",'1900-01-01 00:00:00.000','" & Now() & "'," & psProposalTypeNew & ",'" & piCaseTrack & "'"
                         Else
-                            lsSql = " EXEC DBO.Pro_ProposalSummary " & iLocationID & ",'1900-01-01 00:00:00.000','" & Now() & "','" & piCaseTrack & "'"
+                            lsSql = " EXEC DBO.Pro_ProposalSummary " & iLocationID & ",'1900-01-01 00:00:00.000','" & Now() & "', " & psProposalType & ",'" & piCaseTrack & "'"
                         End If
                     Else
 
