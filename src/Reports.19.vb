@@ -216,7 +216,7 @@ Partial Public Class Reports
             If SancTpye = "1" Then
 
                 If psSanctioned <> "ALL" Then
-                    objStr.Append(" And abs(datediff(day,getdate(),StartDate)) <= (").Append(liSancDays).Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and StartDate)").Append(")")
+                    objStr.Append(" And abs(datediff(day,getdate(),StartDate)) <= (").Append(liSancDays).Append("+ (select count(*) from Record$Holiday where HolidayDate between StartDate and GetDate())").Append(")")
 
                 End If
 
@@ -225,17 +225,17 @@ Partial Public Class Reports
                 If psSanctioned <> "ALL" Then
                     If psNorReSub = "1" Then
                         'Normal proposals
-                        objStr.Append(" And abs(datediff(day,getdate(),StartDate)) > (").Append(liSancDays).Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and StartDate)").Append(")")
+                        objStr.Append(" And abs(datediff(day,getdate(),StartDate)) > (").Append(liSancDays).Append("+ (select count(*) from Record$Holiday where HolidayDate between StartDate and GetDate())").Append(")")
                         objStr.Append(" AND (ReservationId <= 0) ")
 
 
                     ElseIf psNorReSub = "2" Then
                         'Resubmitted proposals
-                        objStr.Append(" And abs(datediff(day,getdate(),StartDate)) > (").Append(liSancDays).Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and StartDate)").Append(")")
+                        objStr.Append(" And abs(datediff(day,getdate(),StartDate)) > (").Append(liSancDays).Append("+ (select count(*) from Record$Holiday where HolidayDate between StartDate and GetDate())").Append(")")
                         objStr.Append(" AND (ReservationId > 0) ")
 
                     Else
-                        objStr.Append(" And abs(datediff(day,getdate(),StartDate)) > (").Append(liSancDays).Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and StartDate)").Append(")")
+                        objStr.Append(" And abs(datediff(day,getdate(),StartDate)) > (").Append(liSancDays).Append("+ (select count(*) from Record$Holiday where HolidayDate between StartDate and GetDate())").Append(")")
 
                     End If
 
@@ -259,13 +259,13 @@ Partial Public Class Reports
 
                 Select Case psSancLimit
                     Case SanctionLimit.Normal
-                        objStr.Append(" AND abs(DateDiff(day,getdate(),StartDate)) <= (case CaseSubType when 0 then 3 when 1 then 30 when 2 then 60 else abs(DateDiff(day,getdate(),StartDate)) end + (select count(*) from Record$Holiday where HolidayDate between getdate() and StartDate)) ")
+                        objStr.Append(" AND abs(DateDiff(day,getdate(),StartDate)) <= (case CaseSubType when 0 then 3 when 1 then 30 when 2 then 60 else abs(DateDiff(day,getdate(),StartDate)) end + (select count(*) from Record$Holiday where HolidayDate between StartDate and getdate())) ")
 
                     Case SanctionLimit.Deviated
-                        objStr.Append(" AND abs(DateDiff(day,getdate(),StartDate)) > (case CaseSubType when 0 then 3 when 1 then 30 when 2 then 60 else abs(DateDiff(day,getdate(),StartDate)) end + (select count(*) from Record$Holiday where HolidayDate between getdate() and StartDate)) ")
+                        objStr.Append(" AND abs(DateDiff(day,getdate(),StartDate)) > (case CaseSubType when 0 then 3 when 1 then 30 when 2 then 60 else abs(DateDiff(day,getdate(),StartDate)) end + (select count(*) from Record$Holiday where HolidayDate between StartDate and getdate())) ")
 
                     Case SanctionLimit.DeliberatelyDeviated
-                        objStr.Append(" AND abs(DateDiff(day,getdate(),StartDate)) <= (case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(DateDiff(day,getdate(),StartDate)) end + (select count(*) from Record$Holiday where HolidayDate between getdate() and StartDate)) ")
+                        objStr.Append(" AND abs(DateDiff(day,getdate(),StartDate)) <= (case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(DateDiff(day,getdate(),StartDate)) end + (select count(*) from Record$Holiday where HolidayDate between StartDate and getdate())) ")
 
                 End Select
             End If

@@ -101,16 +101,16 @@ Partial Public Class Reports
 
             If psSactionedType <> "ALL" Then
                 If psSancTypeForInOut = "1" Then
-                    sbSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) <= (" & sSanctionedNumDate & "+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and MSG.StartDate)" & ")")
+                    sbSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) <= (" & sSanctionedNumDate & "+ (select count(*) from Record$Holiday where HolidayDate between MSG.StartDate and GetDate())" & ")")
                 ElseIf psSancTypeForInOut = "2" Then
                     If psNorReSub = "1" Then
-                        sbSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (" & sSanctionedNumDate & "+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and MSG.StartDate)" & ")")
+                        sbSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (" & sSanctionedNumDate & "+ (select count(*) from Record$Holiday where HolidayDate between MSG.StartDate and GetDate())" & ")")
                         sbSQL.Append(" AND (BP.ReservationId <= 0) ")
                     ElseIf psNorReSub = "2" Then
-                        sbSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (" & sSanctionedNumDate & "+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and MSG.StartDate)" & ")")
+                        sbSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (" & sSanctionedNumDate & "+ (select count(*) from Record$Holiday where HolidayDate between MSG.StartDate and GetDate())" & ")")
                         sbSQL.Append(" AND (BP.ReservationId > 0) ")
                     Else
-                        sbSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (" & sSanctionedNumDate & "+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and MSG.StartDate)" & ")")
+                        sbSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (" & sSanctionedNumDate & "+ (select count(*) from Record$Holiday where HolidayDate between MSG.StartDate and GetDate())" & ")")
                     End If
                 End If
             End If
@@ -204,10 +204,10 @@ Partial Public Class Reports
             If psSactionedType <> "ALL" Then
                 If psSactionedType = "3" Then
                     'In Time - 24 Hrs (In Time)
-                    sbSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) <= (case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end + (select count(*) from Record$Holiday where HoliDayDate between GetDate() and MSG.StartDate))")
+                    sbSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) <= (case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end + (select count(*) from Record$Holiday where HoliDayDate between MSG.StartDate and GetDate()))")
                 ElseIf psSactionedType = "4" Then
                     'Out Time - 24 Hrs (Out Of Time)
-                    sbSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end + (select count(*) from Record$Holiday where HoliDayDate between GetDate() and MSG.StartDate))")
+                    sbSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end + (select count(*) from Record$Holiday where HoliDayDate between MSG.StartDate and GetDate()))")
                 Else
                     sbSQL.Append(" AND casesubtype = " & psSactionedType)
                     Select Case psSactionedType
@@ -273,16 +273,16 @@ Partial Public Class Reports
 
             If psSactionedType <> "ALL" Then
                 If psSancTypeForInOut = "1" Then
-                    sbSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) <= (" & sSanctionedNumDate & "+(select count(*) from Record$Holiday where HoliDayDate between GetDate() and MSG.StartDate))")
+                    sbSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) <= (" & sSanctionedNumDate & "+(select count(*) from Record$Holiday where HoliDayDate between MSG.StartDate and GetDate()))")
                 ElseIf psSancTypeForInOut = "2" Then
                     If psNorReSub = "1" Then
-                        sbSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (" & sSanctionedNumDate & "+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and MSG.StartDate)" & ")")
+                        sbSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (" & sSanctionedNumDate & "+ (select count(*) from Record$Holiday where HolidayDate between MSG.StartDate and GetDate())" & ")")
                         sbSQL.Append(" AND (BP.ReservationId <= 0) ")
                     ElseIf psNorReSub = "2" Then
-                        sbSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (" & sSanctionedNumDate & "+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and MSG.StartDate)" & ")")
+                        sbSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (" & sSanctionedNumDate & "+ (select count(*) from Record$Holiday where HolidayDate between MSG.StartDate and GetDate())" & ")")
                         sbSQL.Append(" AND (BP.ReservationId > 0) ")
                     Else
-                        sbSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (" & sSanctionedNumDate & "+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and MSG.StartDate)" & ")")
+                        sbSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (" & sSanctionedNumDate & "+ (select count(*) from Record$Holiday where HolidayDate between MSG.StartDate and GetDate())" & ")")
                     End If
                 End If
             End If

@@ -95,10 +95,10 @@ Partial Public Class Reports
             If psSactionedType <> "ALL" Then
                 If psSactionedType = "3" Then
                     lsQueries.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) <= " & _
-                       "(case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end + (select count(*) from Record$Holiday where HoliDayDate between GetDate() and MSG.StartDate))")
+                       "(case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end + (select count(*) from Record$Holiday where HoliDayDate between MSG.StartDate and GetDate()))")
                 ElseIf psSactionedType = "4" Then
                     lsQueries.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > " & _
-                       "(case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end + (select count(*) from Record$Holiday where HoliDayDate between GetDate() and MSG.StartDate))")
+                       "(case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end + (select count(*) from Record$Holiday where HoliDayDate between MSG.StartDate and GetDate()))")
                 Else
                     lsQueries.Append(" AND casesubtype = ").Append(psSactionedType)
                     Select Case psSactionedType
@@ -178,20 +178,20 @@ Partial Public Class Reports
                 If psSancTypeForInOut = "1" Then
                     'Inward Select query for file type
                     lsQueries.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) <= " & _
-                    "(" & days & "+(select count(*) from Record$Holiday where HoliDayDate between GetDate() and MSG.StartDate))")
+                    "(" & days & "+(select count(*) from Record$Holiday where HoliDayDate between MSG.StartDate and GetDate()))")
                 ElseIf psSancTypeForInOut = "2" Then
                     If psNorReSub = "1" Then
                         'Outward Select query for file type
                         lsQueries.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > " & _
-                         "(" & days & "+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and MSG.StartDate)" & ")")
+                         "(" & days & "+ (select count(*) from Record$Holiday where HolidayDate between MSG.StartDate and GetDate())" & ")")
                         lsQueries.Append(" AND (BP.ReservationId <= 0) ")
                     ElseIf psNorReSub = "2" Then
                         lsQueries.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > " & _
-                       "(" & days & "+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and MSG.StartDate)" & ")")
+                       "(" & days & "+ (select count(*) from Record$Holiday where HolidayDate between MSG.StartDate and GetDate())" & ")")
                         lsQueries.Append(" AND (BP.ReservationId > 0) ")
                     Else
                         lsQueries.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > " & _
-                       "(" & days & "+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and MSG.StartDate)" & ")")
+                       "(" & days & "+ (select count(*) from Record$Holiday where HolidayDate between MSG.StartDate and GetDate())" & ")")
                     End If
                 End If
 

@@ -61,9 +61,9 @@ Partial Public Class Reports
 
             If Not psSactionedType = "ALL" Then
                 If psSactionedType = "3" Then
-                    strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) <= (case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end + (select count(*) from Record$Holiday where HoliDayDate between GetDate() and MSG.StartDate))")
+                    strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) <= (case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end + (select count(*) from Record$Holiday where HoliDayDate between MSG.StartDate and GetDate()))")
                 ElseIf psSactionedType = "4" Then
-                    strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end + (select count(*) from Record$Holiday where HoliDayDate between GetDate() and MSG.StartDate))")
+                    strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end + (select count(*) from Record$Holiday where HoliDayDate between MSG.StartDate and GetDate()))")
                 Else
                     strSQL.Append(" AND casesubtype = ").Append(psSactionedType)
                     Select Case psSactionedType
@@ -168,16 +168,16 @@ Partial Public Class Reports
 
             If Not psSactionedType = "ALL" Then
                 If psSancTypeForInOut = "1" Then
-                    strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) <= (").Append(strDaysFilter).Append("+(select count(*) from Record$Holiday where HoliDayDate between GetDate() and MSG.StartDate))")
+                    strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) <= (").Append(strDaysFilter).Append("+(select count(*) from Record$Holiday where HoliDayDate between MSG.StartDate and GetDate()))")
                 ElseIf psSancTypeForInOut = "2" Then       'file delayed'
                     If psNorReSub = "1" Then           'Without resubmission'
-                        strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (").Append(strDaysFilter).Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and MSG.StartDate)").Append(")")
+                        strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (").Append(strDaysFilter).Append("+ (select count(*) from Record$Holiday where HolidayDate between MSG.StartDate and GetDate())").Append(")")
                         strSQL.Append(" AND (BP.ReservationId <= 0) ")
                     ElseIf psNorReSub = "2" Then       'resubmmitted'
-                        strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (").Append(strDaysFilter).Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and MSG.StartDate)").Append(")")
+                        strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (").Append(strDaysFilter).Append("+ (select count(*) from Record$Holiday where HolidayDate between MSG.StartDate and GetDate())").Append(")")
                         strSQL.Append(" AND (BP.ReservationId > 0) ")
                     Else
-                        strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (").Append(strDaysFilter).Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and MSG.StartDate)").Append(")")
+                        strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (").Append(strDaysFilter).Append("+ (select count(*) from Record$Holiday where HolidayDate between MSG.StartDate and GetDate())").Append(")")
                     End If
                 End If
             End If
@@ -232,9 +232,9 @@ Optional ByVal BlnCurrDesgTemp As Boolean = False, Optional ByVal psOrgShortName
 
             If Not psSactionedType = "ALL" Then
                 If psSactionedType = "3" Then
-                    strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) <= (case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end + (select count(*) from Record$Holiday where HoliDayDate between GetDate() and MSG.StartDate))")
+                    strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) <= (case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end + (select count(*) from Record$Holiday where HoliDayDate between MSG.StartDate and GetDate()))")
                 ElseIf psSactionedType = "4" Then
-                    strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end + (select count(*) from Record$Holiday where HoliDayDate between GetDate() and MSG.StartDate))")
+                    strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end + (select count(*) from Record$Holiday where HoliDayDate between MSG.StartDate and GetDate()))")
                 Else
                     strSQL.Append(" AND casesubtype = ").Append(psSactionedType)
                     Select Case psSactionedType
@@ -327,16 +327,16 @@ Optional ByVal BlnCurrDesgTemp As Boolean = False, Optional ByVal psOrgShortName
 
             If Not psSactionedType = "ALL" Then
                 If psSancTypeForInOut = "1" Then
-                    strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) <= (").Append(strDaysFilter).Append("+(select count(*) from Record$Holiday where HoliDayDate between GetDate() and MSG.StartDate))")
+                    strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) <= (").Append(strDaysFilter).Append("+(select count(*) from Record$Holiday where HoliDayDate between MSG.StartDate and GetDate()))")
                 ElseIf psSancTypeForInOut = "2" Then       'file delayed'
                     If psNorReSub = "1" Then           'Without resubmission'
-                        strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (").Append(strDaysFilter).Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and MSG.StartDate)").Append(")")
+                        strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (").Append(strDaysFilter).Append("+ (select count(*) from Record$Holiday where HolidayDate between MSG.StartDate and GetDate())").Append(")")
                         strSQL.Append(" AND (BP.ReservationId <= 0) ")
                     ElseIf psNorReSub = "2" Then       'resubmmitted'
-                        strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (").Append(strDaysFilter).Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and MSG.StartDate)").Append(")")
+                        strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (").Append(strDaysFilter).Append("+ (select count(*) from Record$Holiday where HolidayDate between MSG.StartDate and GetDate())").Append(")")
                         strSQL.Append(" AND (BP.ReservationId > 0) ")
                     Else
-                        strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (").Append(strDaysFilter).Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and MSG.StartDate)").Append(")")
+                        strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (").Append(strDaysFilter).Append("+ (select count(*) from Record$Holiday where HolidayDate between MSG.StartDate and GetDate())").Append(")")
                     End If
                 End If
             End If

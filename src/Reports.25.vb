@@ -89,18 +89,18 @@ Partial Public Class Reports
 
             If psSancInOver = "1" Then
                 If psSanctioned <> "ALL" Then
-                    lsCommand.Append(" And abs(datediff(day,getdate(),StartDate)) <= (").Append(TimeLimitForSancTime).Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and StartDate))")
+                    lsCommand.Append(" And abs(datediff(day,getdate(),StartDate)) <= (").Append(TimeLimitForSancTime).Append("+ (select count(*) from Record$Holiday where HolidayDate between StartDate and GetDate()))")
                 End If
             ElseIf psSancInOver = "2" Then
                 If psSanctioned <> "ALL" Then
                     If psNorReSub = "1" Then
-                        lsCommand.Append(" And abs(datediff(day,getdate(),StartDate)) > (").Append(TimeLimitForSancTime).Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and StartDate))")
+                        lsCommand.Append(" And abs(datediff(day,getdate(),StartDate)) > (").Append(TimeLimitForSancTime).Append("+ (select count(*) from Record$Holiday where HolidayDate between StartDate and GetDate()))")
                         lsCommand.Append(" AND (ReservationId <= 0) ")
                     ElseIf psNorReSub = "2" Then
-                        lsCommand.Append(" And abs(datediff(day,getdate(),StartDate)) > (").Append(TimeLimitForSancTime).Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and StartDate))")
+                        lsCommand.Append(" And abs(datediff(day,getdate(),StartDate)) > (").Append(TimeLimitForSancTime).Append("+ (select count(*) from Record$Holiday where HolidayDate between StartDate and GetDate()))")
                         lsCommand.Append(" AND (ReservationId > 0) ")
                     Else
-                        lsCommand.Append(" And abs(datediff(day,getdate(),StartDate)) > (").Append(TimeLimitForSancTime).Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and StartDate))")
+                        lsCommand.Append(" And abs(datediff(day,getdate(),StartDate)) > (").Append(TimeLimitForSancTime).Append("+ (select count(*) from Record$Holiday where HolidayDate between StartDate and GetDate()))")
                     End If
 
 

@@ -246,7 +246,7 @@ And ChallanType=1 And PaymentStatus=0) ")
                 If psSancTypeForInOut = "1" Then
                     'Within Sanction Time 
 
-                    msSQLQuery.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) <= (").Append(mstrSactypeId).Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and MSG.StartDate)").Append(")")
+                    msSQLQuery.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) <= (").Append(mstrSactypeId).Append("+ (select count(*) from Record$Holiday where HolidayDate between MSG.StartDate and GetDate())").Append(")")
 
                 ElseIf psSancTypeForInOut = "2" Then
                     'Outof Scrutiny Tyme
@@ -254,18 +254,18 @@ And ChallanType=1 And PaymentStatus=0) ")
                     If psNorReSub = "1" Then
                         'Normal Scrutiny
 
-                        msSQLQuery.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (").Append(mstrSactypeId).Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and MSG.StartDate)").Append(")")
+                        msSQLQuery.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (").Append(mstrSactypeId).Append("+ (select count(*) from Record$Holiday where HolidayDate between MSG.StartDate and GetDate())").Append(")")
 
                         msSQLQuery.Append(" AND (BP.ReservationId <= 0) ")
                     ElseIf psNorReSub = "2" Then
                         'Resubmission 
 
-                        msSQLQuery.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (").Append(mstrSactypeId).Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and MSG.StartDate)").Append(")")
+                        msSQLQuery.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (").Append(mstrSactypeId).Append("+ (select count(*) from Record$Holiday where HolidayDate between MSG.StartDate and GetDate())").Append(")")
 
                         msSQLQuery.Append(" AND (BP.ReservationId > 0) ")
                     Else
 
-                        msSQLQuery.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (").Append(mstrSactypeId).Append("+ (select count(*) from Record$Holiday where HolidayDate between GetDate() and MSG.StartDate)").Append(")")
+                        msSQLQuery.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (").Append(mstrSactypeId).Append("+ (select count(*) from Record$Holiday where HolidayDate between MSG.StartDate and GetDate())").Append(")")
 
                     End If
 
