@@ -26,7 +26,7 @@ Partial Public Class Reports
                         If iReportType = ReportType.case4 Then
                             osq.Append(" Select  Area, ")
                         End If
-                        osq.Append(" sum(SanactionCase) as TotalSanctionedCase,  " & vbCrLf & " sum(ResidentialArea) + sum(NonResidentialArea) as  TotalFSI,  " & vbCrLf & " sum(Tenaments) as Tenaments ,  " & vbCrLf & " sum(ResidentialArea) as ResidentialArea,  " & vbCrLf & " sum(NonResidentialArea) as  NonResidentialArea,  " & vbCrLf & " sum(ProfOffices) as ProfOffices,  " & vbCrLf & " sum(Offices) as Offices,  " & vbCrLf & " sum(Shops) as Shops,  " & vbCrLf & " sum(Units) as Units,  " & vbCrLf & " --sum(BuildingHeight) As BuildingHeight  " & vbCrLf & "")
+                        osq.Append(" sum(SanactionCase) as TotalSanctionedCase,  " & vbCrLf & " sum(ResidentialArea) + sum(NonResidentialArea) as  TotalArea,  " & vbCrLf & " sum(Tenaments) as Tenaments ,  " & vbCrLf & " sum(ResidentialArea) as ResidentialArea,  " & vbCrLf & " sum(NonResidentialArea) as  NonResidentialArea,  " & vbCrLf & " sum(ProfOffices) as ProfOffices,  " & vbCrLf & " sum(Offices) as Offices,  " & vbCrLf & " sum(Shops) as Shops,  " & vbCrLf & " sum(Units) as Units,  " & vbCrLf & " --sum(BuildingHeight) As BuildingHeight  " & vbCrLf & "")
                         If iReportType = ReportType.case4 Or iReportType = ReportType.AreaWiseSanactionReport Then
                             osq.Append(" LocationShortName, LocationName,")
                         End If
