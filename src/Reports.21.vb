@@ -287,7 +287,8 @@ Partial Public Class Reports
                 End If
             End If
 
-            sbSQL.Append(" Order by " & psSortOnColumn)
+            sbSQL.Append(" Order by " & SqlSortColumn(psSortOnColumn))
+            If SortBy <> SortOrd.ASCENDING Then sbSQL.Append(" DESC")
 
             dsReport = clsDataAccessFunctions.GetData(sbSQL.ToString, "", Nothing, "TCDataSource")
 
