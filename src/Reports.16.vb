@@ -146,15 +146,6 @@ Partial Public Class Reports
                         sbSQL.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "SanctionDate", " AND ", " BETWEEN "))
 
                 End Select
-                Select Case iReportType
-                    Case ReportType.MonthWiseSanctionReport
-                        sbSQL.Append(" GROUP BY MonthYear,SanctionYearInt ")
-                    Case ReportType.MonthLandLocationWiseReport
-                        sbSQL.Append(" GROUP BY MonthYear,SanctionYearInt, Area , LocationShortName, LocationName ")
-                    Case ReportType.AllApplicationCardTypeMonthWiseREport
-                    Case ReportType.LandLocationWiseReport
-                        sbSQL.Append(" GROUP BY Area, LocationShortName, LocationName ")
-                End Select
             Else
                 sbSQL.Append(" SELECT  ProposalID, 
  CCno,  
@@ -274,16 +265,6 @@ Partial Public Class Reports
                         sbSQL.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "ProposalDate", " AND ", " BETWEEN "))
                     Case DateType.SanctionedDate
                         sbSQL.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "SanctionDate", " AND ", " BETWEEN "))
-                End Select
-                Select Case iReportType
-
-                    Case ReportType.MonthWiseSanctionReport
-                        sbSQL.Append(" GROUP BY MonthYear,SanctionYearInt ")
-                    Case ReportType.MonthLandLocationWiseReport
-                        sbSQL.Append(" GROUP BY MonthYear,SanctionYearInt, Area , LocationShortName, LocationName ")
-                    Case ReportType.AllApplicationCardTypeMonthWiseREport
-                    Case ReportType.LandLocationWiseReport
-                        sbSQL.Append(" GROUP BY Area, LocationShortName, LocationName ")
                 End Select
 
             End If
