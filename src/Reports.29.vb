@@ -362,11 +362,11 @@ Partial Public Class Reports
                                 End If
                             End If
                         Else
-                            lsSql.Append("SELECT CASE BCPNo WHEN '' THEN TEMPNO ELSE BCPNO END AS BCPNO,CaseType,RevNo,ProposalType,ProposedProject, 
+                            lsSql.Append("SELECT CASE WHEN BCPNo IS NULL THEN TEMPNO ELSE BCPNO END AS BCPNO,CaseType,RevNo,ProposalType,ProposedProject, 
  to_char( InwardDate,'dd/mm/yyyy') as InwardDate, PLOTNO, TIKANO, HISSANO, CTSNO, FINALPLOTNO, GUTNO, ArchitectTypeName, 
- OWNERFNAME as OWNERNAME , APPLICANTNAME , Isnull(Sector,0) as Sector , PlotNo, WardId, BD.Area as ChallanArea, 
+ OWNERFNAME as OWNERNAME , APPLICANTNAME , NVL(Sector,0) as Sector , PlotNo, WardId, BD.Area as ChallanArea, 
  ChallanNo, to_char( ChallanDate,'dd/mm/yyyy') as ChallanDate,TotalChallanAmount, Amount as BudgetAmount,ChallanStatus,
- PLOTAREA,Prop.ProposalID as ProposalID,TC.ChallanID as ChallanID,BudgetID, PaymentMode, Isnull(CaseSubType,'') as CaseSubType ")
+ PLOTAREA,Prop.ProposalID as ProposalID,TC.ChallanID as ChallanID,BudgetID, PaymentMode, NVL(CaseSubType,'') as CaseSubType ")
                             lsSql.Append(" From ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_TemplateChallan TC " & _
                                          "Inner Join ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_ChallanBudgetDetails BD On  TC.ChallanID = BD.ChallanID " & _
                                          "Left Outer Join ").Append(msTCDataBaseName).Append("." & DBUser & " BPPMC_TemplateProposals Prop On Prop.ProposalID = TC.ProposalID ").Append(" Where 1 = 1 AND Amount > 0 ")
@@ -472,11 +472,11 @@ Partial Public Class Reports
                     Else
 
                         If iPaymentStatus = ChallanPaymentStatus.PAID Then
-                            lsSql.Append("SELECT CASE BCPNo WHEN '' THEN TEMPNO ELSE BCPNO END AS BCPNO,CaseType,RevNo,ProposalType,ProposedProject, 
+                            lsSql.Append("SELECT CASE WHEN BCPNo IS NULL THEN TEMPNO ELSE BCPNO END AS BCPNO,CaseType,RevNo,ProposalType,ProposedProject, 
  to_char( InwardDate,'dd/mm/yyyy') as InwardDate, PLOTNO, TIKANO, HISSANO, CTSNO, FINALPLOTNO, GUTNO, ArchitectTypeName, 
- OWNERFNAME as OWNERNAME , APPLICANTNAME , Isnull(Sector,0) as Sector , PlotNo, WardId, BD.Area as ChallanArea, 
+ OWNERFNAME as OWNERNAME , APPLICANTNAME , NVL(Sector,0) as Sector , PlotNo, WardId, BD.Area as ChallanArea, 
  ChallanNo,to_char( ChallanDate,'dd/mm/yyyy') as ChallanDate,TotalChallanAmount, Amount as BudgetAmount,ChallanStatus,
- PLOTAREA,Prop.ProposalID as ProposalID,TC.ChallanID as ChallanID,Mst1.Id as BudgetID, PaymentMode, Isnull(CaseSubType,'') as CaseSubType ")
+ PLOTAREA,Prop.ProposalID as ProposalID,TC.ChallanID as ChallanID,Mst1.Id as BudgetID, PaymentMode, NVL(CaseSubType,'') as CaseSubType ")
                             lsSql.Append(" From ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_TemplateChallan TC " & _
                                          "Inner Join ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_ChallanBudgetDetails BD On  TC.ChallanID = BD.ChallanID inner join ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_BudgetMaster A ON A.Id=BD.BudgetId " & _
                                          "Left Outer Join ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_BudgetMaster Mst1 On Mst1.Id = Case A.ParentID WHEN 0 THEN  A.ID ELSE A.ParentID  END " & _
@@ -584,15 +584,15 @@ Partial Public Class Reports
 
                         Else
 
-                            lsSql.Append("SELECT CASE BCPNo WHEN '' THEN TEMPNO ELSE BCPNO END AS BCPNO,CaseType,RevNo,ProposalType,ProposedProject, 
+                            lsSql.Append("SELECT CASE WHEN BCPNo IS NULL THEN TEMPNO ELSE BCPNO END AS BCPNO,CaseType,RevNo,ProposalType,ProposedProject, 
  to_char( InwardDate,'dd/mm/yyyy') as InwardDate, PLOTNO, TIKANO, HISSANO, CTSNO, FINALPLOTNO, GUTNO, ArchitectTypeName, 
- OWNERFNAME as OWNERNAME , APPLICANTNAME , Isnull(Sector,0) as Sector , PlotNo, WardId, BD.Area as ChallanArea, 
+ OWNERFNAME as OWNERNAME , APPLICANTNAME , NVL(Sector,0) as Sector , PlotNo, WardId, BD.Area as ChallanArea, 
  ChallanNo,to_char( ChallanDate,'dd/mm/yyyy') as ChallanDate,TotalChallanAmount, Amount as BudgetAmount,ChallanStatus,
- PLOTAREA,Prop.ProposalID as ProposalID,TC.ChallanID as ChallanID,Mst1.Id as BudgetID, PaymentMode, Isnull(CaseSubType,'') as CaseSubType ")
-                            lsSql.Append(" From ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_TemplateChallan as TC " & _
-                                         "Inner Join ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_ChallanBudgetDetails as BD On  TC.ChallanID = BD.ChallanID inner join ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_BudgetMaster A ON A.Id=BD.BudgetId " & _
+ PLOTAREA,Prop.ProposalID as ProposalID,TC.ChallanID as ChallanID,Mst1.Id as BudgetID, PaymentMode, NVL(CaseSubType,'') as CaseSubType ")
+                            lsSql.Append(" From ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_TemplateChallan TC " & _
+                                         "Inner Join ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_ChallanBudgetDetails BD On  TC.ChallanID = BD.ChallanID inner join ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_BudgetMaster A ON A.Id=BD.BudgetId " & _
                                          "Left Outer Join ").Append(msTCDataBaseName).Append("." & DBUser & " BPTMC_BudgetMaster Mst1 On Mst1.Id = Case A.ParentID WHEN 0 THEN  A.ID ELSE A.ParentID  END " & _
-                                         "Left Outer Join ").Append(msTCDataBaseName).Append("." & DBUser & " BPPMC_TemplateProposals as Prop On Prop.ProposalID = TC.ProposalID ").Append(" Where 1 = 1 AND Amount > 0 ")
+                                         "Left Outer Join ").Append(msTCDataBaseName).Append("." & DBUser & " BPPMC_TemplateProposals Prop On Prop.ProposalID = TC.ProposalID ").Append(" Where 1 = 1 AND Amount > 0 ")
 
                             If Not UCase(sPropTyp) = "ALL" Then
                                 If InStr(1, sPropTyp, ",") > 0 Then
