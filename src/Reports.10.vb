@@ -31,7 +31,7 @@ Partial Public Class Reports
         Return psValues
     End Function
 
-    Private Shared Function SqlDateText(ByVal pdtValue As DateTime) As String
+    Friend Shared Function SqlDateText(ByVal pdtValue As DateTime) As String
         Return pdtValue.ToString("yyyyMMdd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
     End Function
 

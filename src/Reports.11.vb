@@ -38,7 +38,7 @@ Partial Public Class Reports
            sb.Append(" Inner Join " & msDataBaseName & "." & DBUser & "Message_Flow_Target MFT on MSG.MSGID=MFT.MSGID  ")
            sb.Append(" Inner Join " & msDataBaseName & "." & DBUser & "Person P On P.PostID = MFT.TargetPostID  ")
            sb.Append(" Where MFT.FLOWID IN ( select Top 1 (FlowID) From " & msDataBaseName & "." & DBUser & "Message_Flow_Target MT ").Append(" Where MT.MSGID=msg.MSGID Order By FlowID DESC) ").Append(" And  Msg.CurrentDesignationID=" & miDesgID).Append(" And PROP.AreaCode=" & miWardID).Append(" And Proposalstatus = 1 ")
-           sb.Append(" AND PROP.INWARDDATE BETWEEN '" & pdtFromDate & "' AND '" & pdtToDate & "' Order By INWARDDATE ")
+           sb.Append(" AND PROP.INWARDDATE BETWEEN '" & SqlDateText(pdtFromDate) & "' AND '" & SqlDateText(pdtToDate) & "' Order By INWARDDATE ")
            GetDesignationWisePendencyProposal_KMC = GetData(sb.ToString)
        Catch ex As Exception
            ErrorLog(Today, "RALNETEC.BPAMS.Reports", "clsReports", "GetDesignationWisePendencyProposal_KMC", ex.Message)
@@ -137,7 +137,7 @@ Partial Public Class Reports
                    If Len(Trim(pdtToDate)) = 0 Then pdtToDate = Now
                    If pdtToDate = #1/1/1900# Then pdtToDate = Now
 
-                   sb.Append(" AND TO_Date(INWARDDATE) BETWEEN '" & pdtFromDate & "' AND '" & pdtToDate & "' ")
+                   sb.Append(" AND TO_Date(INWARDDATE) BETWEEN TO_DATE('" & pdtFromDate.ToString("yyyy-MM-dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "','YYYY-MM-DD HH24:MI:SS') AND TO_DATE('" & pdtToDate.ToString("yyyy-MM-dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "','YYYY-MM-DD HH24:MI:SS') ")
 
                    psSortOnColumn = ToSortColumns(psSortOnColumn)
                    If Len(Trim(psSortOnColumn)) = 0 Then psSortOnColumn = " "

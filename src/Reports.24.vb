@@ -41,7 +41,7 @@ Partial Public Class Reports
                         End If
                         If pdtToDate = #1/1/1900# Then
                         Else
-                            lsSQL.Append(" AND BT." & msFilterOn & " Between '" & pdtFromDate & "' AND '" & pdtToDate & "'")
+                            lsSQL.Append(" AND BT." & msFilterOn & " Between '" & SqlDateText(pdtFromDate) & "' AND '" & SqlDateText(pdtToDate) & "'")
                         End If
                         lsSQL.Append(" group by A.Id,A.Description order by A.Description")
                     Else
@@ -78,7 +78,7 @@ Partial Public Class Reports
                         End If
                         If pdtToDate = #1/1/1900# Then
                         Else
-                            lsSQL.Append(" AND BT." & msFilterOn & " Between '" & pdtFromDate & "' AND '" & pdtToDate & "'")
+                            lsSQL.Append(" AND BT." & msFilterOn & " Between '" & SqlDateText(pdtFromDate) & "' AND '" & SqlDateText(pdtToDate) & "'")
                         End If
                         lsSQL.Append(" group by Mst1.Id,Mst1.Description order by Mst1.Description")
                     End If

@@ -287,7 +287,7 @@ Partial Public Class Reports
                         pdtToDate = Now()
                     End If
 
-                    sSql.Append(" AND CONVERT(datetime,INWARDDATE) BETWEEN '" & pdtFromDate & "' AND '" & pdtToDate & "' ")
+                    sSql.Append(" AND CONVERT(datetime,INWARDDATE) BETWEEN '" & SqlDateText(pdtFromDate) & "' AND '" & SqlDateText(pdtToDate) & "' ")
 
                     If Len(Trim(psSortOnColumn)) = Nothing Then
                         psSortOnColumn = " "

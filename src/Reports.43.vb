@@ -118,7 +118,7 @@ Partial Public Class Reports
         Try
             Dim liHoliday As Integer
 
-            lsSQL = "Select dbo.getHoliday('" & pdtFromDate & "','" & pdtToDate & "')"
+            lsSQL = "Select dbo.getHoliday('" & SqlDateText(pdtFromDate) & "','" & SqlDateText(pdtToDate) & "')"
             liHoliday = GetValue(lsSQL, "DataSource")
 
             If liHoliday > 0 Then
@@ -126,7 +126,7 @@ Partial Public Class Reports
                 pdtFromDate = DateAdd(DateInterval.Day, 0 - liHoliday, ldtDate)
 
                 lsSQL = ""
-                lsSQL = "Select dbo.getHoliday('" & ldtDate & "','" & pdtFromDate & "')"
+                lsSQL = "Select dbo.getHoliday('" & SqlDateText(ldtDate) & "','" & SqlDateText(pdtFromDate) & "')"
                 liHoliday = GetValue(lsSQL, "DataSource")
                 If liHoliday > 0 Then
                     pdtFromDate = DateAdd(DateInterval.Day, 0 - liHoliday, pdtFromDate)

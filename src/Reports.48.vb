@@ -241,7 +241,7 @@ Partial Public Class Reports
                 lsSql = " EXEC DBO.APBASSummaryProcedure " & iLocationID & ",'" & pdtFromDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & " 00:00:00.000','" & pdtToDate.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & " 23:59:59.000'"
             Else
                 ' Without dates, the range runs from 1900-01-01 to the current moment.
-                lsSql = " EXEC DBO.APBASSummaryProcedure " & iLocationID & ",'1900-01-01 00:00:00.000','" & Now & "'"
+                lsSql = " EXEC DBO.APBASSummaryProcedure " & iLocationID & ",'1900-01-01 00:00:00.000','" & SqlDateText(Now) & "'"
             End If
 
 

@@ -333,9 +333,9 @@ Public Class clsReports
                         Dim sDataSourceType As String = UCase(clsDataAccessFunctions.GetDataSourceType)
 
                         If sDataSourceType = "ORACLE" Then
-                            ssql.Append(" AND TO_CHAR(PROP.CCDate,'MM-dd-yyyy') = TO_Date('" & pdtCCData & "' ,'MM-dd-yyyy')")
+                            ssql.Append(" AND TO_CHAR(PROP.CCDate,'MM-dd-yyyy') = TO_Date('" & pdtCCData.ToString("MM-dd-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "' ,'MM-dd-yyyy')")
                         Else
-                            ssql.Append(" AND Convert(varchar(11), PROP.CCDate) = Convert(varchar(11), Convert(DateTime,'" & pdtCCData & "'))")
+                            ssql.Append(" AND Convert(varchar(11), PROP.CCDate) = Convert(varchar(11), Convert(DateTime,'" & Reports.SqlDateText(pdtCCData) & "'))")
 
                         End If
                     End If
@@ -514,9 +514,9 @@ Public Class clsReports
                         Dim sDataSourceType As String = UCase(clsDataAccessFunctions.GetDataSourceType)
 
                         If sDataSourceType = "ORACLE" Then
-                            ssql.Append(" AND TO_CHAR(PROP.CCDate,'MM-dd-yyyy') = TO_Date('" & pdtCCData & "' ,'MM-dd-yyyy')")
+                            ssql.Append(" AND TO_CHAR(PROP.CCDate,'MM-dd-yyyy') = TO_Date('" & pdtCCData.ToString("MM-dd-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "' ,'MM-dd-yyyy')")
                         Else
-                            ssql.Append(" AND Convert(varchar(11), PROP.CCDate) = Convert(varchar(11), Convert(DateTime,'" & pdtCCData & "'))")
+                            ssql.Append(" AND Convert(varchar(11), PROP.CCDate) = Convert(varchar(11), Convert(DateTime,'" & Reports.SqlDateText(pdtCCData) & "'))")
 
                         End If
                     End If
@@ -1663,9 +1663,9 @@ Public Class clsReports
                         Dim sDataSourceType As String = UCase(clsDataAccessFunctions.GetDataSourceType)
 
                         If sDataSourceType = "ORACLE" Then
-                            ssql.Append(" AND TO_CHAR(PROP.CCDate,'MM-dd-yyyy') = TO_Date('" & pdtCCData & "' ,'MM-dd-yyyy')")
+                            ssql.Append(" AND TO_CHAR(PROP.CCDate,'MM-dd-yyyy') = TO_Date('" & pdtCCData.ToString("MM-dd-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "' ,'MM-dd-yyyy')")
                         Else
-                            ssql.Append(" AND Convert(varchar(11), PROP.CCDate) = Convert(varchar(11), Convert(DateTime,'" & pdtCCData & "'))")
+                            ssql.Append(" AND Convert(varchar(11), PROP.CCDate) = Convert(varchar(11), Convert(DateTime,'" & Reports.SqlDateText(pdtCCData) & "'))")
 
                         End If
                     End If
