@@ -287,6 +287,14 @@ Public Class Reports08To13Tests
         Assert.Equal("North", loRow("LocationName"))
         Assert.Equal(5, CInt(loRow("CLERK")))
         Assert.Equal(5 + 2 + 5 + 0 + 0 + 0 + 2 + 2 + 0 + 2, CInt(loRow("Total")))
+        ' A day-first culture leaves the range as it is.
+        Dim loCulture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+        Try
+            Assert.Equal(5, CInt(Rows(moReports.GetPendencyProposal(D1, D2, "", -1, 1)).Single()("CLERK")))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = loCulture
+        End Try
     End Sub
 
     <Fact>
@@ -366,6 +374,8 @@ Public Class Reports08To13Tests
 
         Assert.Equal({"B2", "B1"}, Col(loRows, "BCPNo"))
         Assert.Equal("Approved", loRows(0)("Status"))
+        ' Case types and land uses may be comma lists.
+        Assert.Equal({"B4", "B2", "B1"}, Col(Rows(moReports.GetMonthWiseInwardCases_IMC(sPropTyp:="7,8", sCaseType:="2,3", pdtFromDate:=D1, pdtToDate:=D2, psSortOnColumn:="BCPNo", SortBy:=Reports.SortOrd.DESCENDING, piZone:=1, piWard:=5, psSantionedType:="1")), "BCPNo"))
     End Sub
 
     ' A ward (10 or 11) under sector 20 under zone 30 ("East Zone"), and zone 31.
@@ -580,6 +590,8 @@ Public Class Reports08To13Tests
         Assert.Equal(5, CInt(loRow("TotalInward")))
         Assert.Equal(2, CInt(loRow("TotalDocreceive")))
         Assert.Equal("Ward A", loRow("WardName"))
+        ' The default zone and ward 0 filter on neither.
+        Assert.Equal({"Ward A", "Ward B"}, Col(Rows(moReports.GetFileSummary(D1, D2)), "WardName").OrderBy(Function(s) s).ToArray())
     End Sub
 
     <Fact>

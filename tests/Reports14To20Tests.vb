@@ -55,6 +55,8 @@ Public Class Reports14To20Tests
         Assert.Equal("East", loRows(1)("LocationName"))
         Assert.Equal("", loRows(1)("AutoDCRKey"))
         Assert.Equal(New Date(2024, 3, 10), CDate(loRows(1)("SanctionDate")))
+        ' The default, month-wise report type groups by every selected column.
+        Assert.Equal({"J1"}, Col(Rows(moReports.GetJnnurmSanction(pdtFromDate:=New Date(2024, 1, 1), pdtToDate:=New Date(2024, 12, 31))), "BCPNo"))
     End Sub
 
     <Fact>
@@ -67,6 +69,7 @@ Public Class Reports14To20Tests
         Assert.Equal("Asha", loRows(0)("OwnerName"))
         Assert.Equal(0, CInt(loRows(0)("NoOfBasement")))
         Assert.Equal("12, East", loRows(0)("PropertyAddress"))
+        Assert.Equal({"J1"}, Col(Rows(moReports.GetNewJnnurmSanction(pdtFromDate:=New Date(2024, 1, 1), pdtToDate:=New Date(2024, 12, 31))), "BCPNo"))
     End Sub
 
     <Fact>
@@ -83,6 +86,7 @@ Public Class Reports14To20Tests
         Assert.Equal({"J1"}, Col(loRows, "BCPNo"))
         Assert.Equal(3, CInt(loRows(0)("FloorCount")))
         Assert.Equal("Yes", loRows(0)("IsBasement"))
+        Assert.Equal({"J1"}, Col(Rows(moReports.GetJnnurmSanction_IMC(pdtFromDate:=New Date(2024, 1, 1), pdtToDate:=New Date(2024, 12, 31))), "BCPNo"))
     End Sub
 
     <Fact>
@@ -180,6 +184,11 @@ Public Class Reports14To20Tests
         ' Within the 3 days of a case of sub-type 0 (SancTpyeInOut 1), or past them (2).
         Assert.Equal({"North"}, Col(Rows(moReports.GetZoneWisePendency(psSanctioned:="0", pdtFromDate:=New Date(2024, 1, 1), pdtToDate:=New Date(2024, 1, 31))), "ZoneName"))
         Assert.Equal({"South"}, Col(Rows(moReports.GetZoneWisePendency(psSanctioned:="0", SancTpyeInOut:="2", pdtFromDate:=New Date(2024, 1, 1), pdtToDate:=New Date(2024, 1, 31))), "ZoneName"))
+        ' Holidays since a file's start extend its days: seven bring South's ten within 3 + 7.
+        For liDay As Integer = 3 To 9
+            Insert("record$holiday", "holidaydate", Today.AddDays(-liDay))
+        Next
+        Assert.Empty(Rows(moReports.GetZoneWisePendency(psSanctioned:="0", SancTpyeInOut:="2", pdtFromDate:=New Date(2024, 1, 1), pdtToDate:=New Date(2024, 1, 31))))
 
         Dim lsCols As String = "architectid, architecttypename, architecttype, casetype, inwarddate, totrecfiles, totfor24hrs, totfordm"
         Insert("vwarcwisepend", lsCols, 9, "Arc Nine", 1, 1, New Date(2024, 1, 5), 2, 1, 4)

@@ -444,6 +444,9 @@ Public Class Reports28To33Tests
         Dim loParent = Db.Rows(moReports.GetBudgetHeadWiseFeeCollection(#1/1/2024#, #12/31/2024#, "1", msFilterOn:=Reports.DateType.ChallanDate, menBudgetHeadType:=Reports.BudgetHeadType.WithoutChild, psChallanType:="1")).Single()
         Assert.Equal(3, CInt(loParent("NoOfRec")))
         Assert.Equal(220D, CDec(loParent("TotAmount")))
+        ' A line charged to the listed parent head itself counts too.
+        Rows("b_proposalchallanheads", "challanid, budgetid, amountbyauthority", {1, 1, 30D})
+        Assert.Equal(250D, CDec(Db.Rows(moReports.GetBudgetHeadWiseFeeCollection(#1/1/2024#, #12/31/2024#, "1", msFilterOn:=Reports.DateType.ChallanDate, menBudgetHeadType:=Reports.BudgetHeadType.WithoutChild, psChallanType:="1")).Single()("TotAmount")))
     End Sub
 
     Private Shared Sub SeedBudgetHeads()

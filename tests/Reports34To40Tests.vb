@@ -298,6 +298,8 @@ Public Class Reports34To40Tests
         Assert.Equal({"Scrutiny"}, Col(loRows, "Description"))
         Assert.Equal(85D, CDec(loRows(0)("TotAmount")))
         Assert.Equal(3, CInt(loRows(0)("NoOfRec")))
+        ' A budget list names the top-level heads, whose child lines count toward them.
+        Assert.Equal(85D, CDec(Rows(moReports.B_GetBudgetHeadWiseFeeCollection(New Date(2023, 1, 1), New Date(2024, 2, 29), msBudgetID:="10", menBudgetHeadType:=Reports.BudgetHeadType.WithOutChild, iProposalId:=1, pbIsLeaveIntialFee:=True)).Single()("TotAmount")))
         ' A budget list that is no list of numbers is refused.
         Assert.Null(moReports.B_GetBudgetHeadWiseFeeCollection(msBudgetID:="1;drop"))
     End Sub

@@ -186,6 +186,8 @@ Public Class Reports41To44Tests
         Assert.Equal({"East"}, Col(loRows, "LocationName"))
         Assert.Equal(5, CInt(loRows(0)("TweentyFourdays_ReceivedBO")))
         Assert.Equal(5, CInt(loRows(0)("Sixtydays_DispatchedComm")))
+        ' Without an end date the range runs to today.
+        Assert.Equal({"East", "West"}, Col(Rows(moReports.GetFilesReceivedVsDispatched(D1)), "LocationName").OrderBy(Function(s) s).ToArray())
     End Sub
 
     <Fact>
