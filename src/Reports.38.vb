@@ -6,8 +6,6 @@ Partial Public Class Reports
       Optional ByVal msQueryString As String = "", _
       Optional ByVal menBudgetHeadType As BudgetHeadType = BudgetHeadType.WithChild) As DataSet
 
-        'w.r.t issue list generated on 21 August 2009
-
         Dim ssql As String
 
         Try
