@@ -15,7 +15,7 @@ Partial Public Class Reports
         Dim dsReport As DataSet
 
 
-        Dim sSanctionedNumDate As String ' For Sanctioned Type (In)
+        Dim sSanctionedNumDate As String = DaysAllowedBySubType ' For Sanctioned Type (In)
 
         Try
             sbSQL.Append(" select Distinct BP.ProposalID,Msg.MsgSubTypID,BP.DocID,msg.MsgCreateDt,MFT.TargetID,MFT.FlowID,BP.WardID,  " & vbCrLf & _
@@ -136,7 +136,7 @@ Partial Public Class Reports
         Dim objException As Exception
         Dim sbSQL As New StringBuilder
         Dim dsReport As DataSet
-        Dim sSanctionedNumDate As String ' For Sanctioned Type (In)
+        Dim sSanctionedNumDate As String = DaysAllowedBySubType ' For Sanctioned Type (In)
 
         Try
             sbSQL.Append(" select Distinct BP.ProposalID,Msg.MsgSubTypID,BP.DocID,msg.MsgCreateDt,MFT.TargetID,MFT.FlowID,BP.WardID,  " & vbCrLf & _

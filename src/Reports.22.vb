@@ -7,6 +7,9 @@ Imports System.Text
 #End Region
 Partial Public Class Reports
 
+    ' The days a file may take at its desk by its CaseSubType (0, 1, 2); any other sub-type is given the days it has taken.
+    Private Const DaysAllowedBySubType As String = "(case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end)"
+
     ''***************************************************************************************************************''
     ''****************************************Report By Sanctioning Time Frame*******************************************''
     ''***************************************************************************************************************''
@@ -25,7 +28,7 @@ Partial Public Class Reports
                Optional ByVal PreFormat As String = "ALL", Optional ByVal psScrBA As String = "ALL", Optional ByVal BlnCurrDesgTemp As Boolean = False, Optional ByVal psOrgShortName As String = "IMC", Optional ByVal psDateFilterField As String = "BP.InwardDate", Optional ByVal mdInwardDateFlag As Boolean = True, Optional ByVal msMsgSubTypID As String = "", Optional ByVal miBillNo As Integer = 0, Optional ByVal mdTransactionArea As Double = 0, Optional ByVal msBillStatus As String = "") As DataSet
         Dim dsReports As DataSet
         Dim lsQueries As StringBuilder = New Text.StringBuilder
-        Dim days As String = "(case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end)"
+        Dim days As String = DaysAllowedBySubType
         Try
 
             lsQueries.Append(" select Distinct BP.ProposalID,Msg.MsgSubTypID,BP.DocID,msg.MsgCreateDt,MFT.TargetID,MFT.FlowID,BP.WardID, Msg.BillNo, Msg.TransactionArea, Msg.BillDate, " & vbCrLf &

@@ -10,7 +10,7 @@ Partial Public Class Reports
     Optional ByVal psScrBA As String = "ALL", _
   Optional ByVal BlnCurrDesgTemp As Boolean = False, Optional ByVal psOrgShortName As String = "IMC", Optional ByVal psDateFilterField As String = "BP.InwardDate", Optional ByVal mdInwardDateFlag As Boolean = True, Optional ByVal msMsgSubTypID As String = "", Optional ByVal miBillNo As Integer = 0, Optional ByVal mdTransactionArea As Double = 0, Optional ByVal msBillStatus As String = "") As DataSet
         Dim strSQL As New System.Text.StringBuilder
-        Dim strDaysFilter As String
+        Dim strDaysFilter As String = DaysAllowedBySubType
         Try
 
             strSQL.Append(" select Distinct BP.ProposalID,Msg.MsgSubTypID,BP.DocID,msg.MsgCreateDt,MFT.TargetID,MFT.FlowID,BP.WardID, Msg.BillNo, Msg.TransactionArea, Msg.BillDate, " & vbCrLf & _
@@ -199,7 +199,7 @@ Optional ByVal psDocSubStatus As String = "ALL", Optional ByVal psSiteSubStatus 
 Optional ByVal psScrBA As String = "ALL", _
 Optional ByVal BlnCurrDesgTemp As Boolean = False, Optional ByVal psOrgShortName As String = "IMC", Optional ByVal psDateFilterField As String = "BP.InwardDate", Optional ByVal mdInwardDateFlag As Boolean = True) As DataSet
         Dim strSQL As New System.Text.StringBuilder
-        Dim strDaysFilter As String
+        Dim strDaysFilter As String = DaysAllowedBySubType
         Try
 
             strSQL.Append(" select Distinct BP.ProposalID,Msg.MsgSubTypID,BP.DocID,msg.MsgCreateDt,BP.WardID,  " & vbCrLf & _
