@@ -368,6 +368,7 @@ Partial Public Class Reports
             sQuery.Append(GetDateRangeFilteration(pdtFromDate, pdtToDate, psDateFilter, " AND ", " BETWEEN "))
 
             sQuery.Append(" Order by ").Append(SafeImcSortColumn(psSortOnColumn))
+            If SortBy <> SortOrd.ASCENDING Then sQuery.Append(" DESC")
 
 
             dtsResult = GetData(sQuery.ToString, "", Nothing, "TCDataSource")

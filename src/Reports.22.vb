@@ -200,6 +200,7 @@ Partial Public Class Reports
 
             End If
             lsQueries.Append(" Order by ").Append(SqlSortColumn(psSortOnColumn))
+            If SortBy <> SortOrd.ASCENDING Then lsQueries.Append(" DESC")
 
             dsReports = clsDataAccessFunctions.GetData(lsQueries.ToString, "", Nothing, "TCDataSource")
         Catch ex As Exception

@@ -182,7 +182,8 @@ Partial Public Class Reports
                 End If
             End If
 
-            strSQL.Append(" Order by ").Append(psSortOnColumn)
+            strSQL.Append(" Order by ").Append(SqlSortColumn(psSortOnColumn))
+            If SortBy <> SortOrd.ASCENDING Then strSQL.Append(" DESC")
             Return clsDataAccessFunctions.GetData(strSQL.ToString, "", Nothing, "TCDataSource")
         Catch ex As Exception
             clsFunctions.ErrorLog(Today(), "RALNETEC.BPAMS.FormTemplates", "Reports", "GetTransactionFileDetail", ex.Message)
@@ -341,7 +342,8 @@ Optional ByVal BlnCurrDesgTemp As Boolean = False, Optional ByVal psOrgShortName
                 End If
             End If
 
-            strSQL.Append(" Order by ").Append(psSortOnColumn)
+            strSQL.Append(" Order by ").Append(SqlSortColumn(psSortOnColumn))
+            If SortBy <> SortOrd.ASCENDING Then strSQL.Append(" DESC")
             Return clsDataAccessFunctions.GetData(strSQL.ToString, "", Nothing, "TCDataSource")
         Catch ex As Exception
             clsFunctions.ErrorLog(Today(), "RALNETEC.BPAMS.FormTemplates", "Reports", "GetSummary", ex.Message)

@@ -272,7 +272,8 @@ And ChallanType=1 And PaymentStatus=0) ")
 
                 End If
             End If
-            msSQLQuery.Append(" Order by ").Append(psSortOnColumn)
+            msSQLQuery.Append(" Order by ").Append(SqlSortColumn(psSortOnColumn))
+            If SortBy <> SortOrd.ASCENDING Then msSQLQuery.Append(" DESC")
 
 
             GetInwardDetailNGMC = clsDataAccessFunctions.GetData(msSQLQuery.ToString(), "", Nothing, "TCDataSource")
