@@ -308,7 +308,7 @@ Partial Public Class Reports
         Return psList
     End Function
 
-    Private Shared Function SqlSortColumn(ByVal psColumn As String) As String
+    Friend Shared Function SqlSortColumn(ByVal psColumn As String) As String
         Const sItem As String = "(\[[^\]]+\]|[A-Za-z_][\w.$]*|\d+)(\s+(ASC|DESC))?"
         If psColumn Is Nothing OrElse Not Regex.IsMatch(psColumn, "^\s*" & sItem & "(\s*,\s*" & sItem & ")*\s*$", RegexOptions.IgnoreCase) Then
             Throw New ArgumentException("Sort column is not valid.")

@@ -8,7 +8,7 @@ Public Class clsEnums
                 Dim lsOrderBy As String
                 Dim lsOrder As String = IIf(pbAscending, " ASC ", " DESC ")
 
-                lsOrderBy = Replace(psSortCols, ",", lsOrder & ", ") & lsOrder
+                lsOrderBy = Replace(Reports.SqlSortColumn(psSortCols), ",", lsOrder & ", ") & lsOrder
 
                 Return " Order By " & lsOrderBy
             End If

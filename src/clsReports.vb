@@ -34,7 +34,7 @@ Public Class clsReports
                     sCaseType = GetComma(sCaseType)
                     ssql.Append(" AND PROP.CaseType  in (").Append(sCaseType).Append(")")
                 Else
-                    ssql.Append(" AND PROP.CaseType ='").Append(sCaseType).Append("'")
+                    ssql.Append(" AND PROP.CaseType ='").Append(Replace(sCaseType, "'", "''")).Append("'")
                 End If
             End If
 
@@ -43,7 +43,7 @@ Public Class clsReports
                     sPropTyp = GetComma(sPropTyp)
                     ssql.Append(" AND PROP.ProposalType  in (").Append(sPropTyp).Append(")")
                 Else
-                    ssql.Append(" AND PROP.ProposalType ='").Append(sPropTyp).Append("'")
+                    ssql.Append(" AND PROP.ProposalType ='").Append(Replace(sPropTyp, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sProposedProject) <> "ALL" And Len(Trim(sProposedProject)) <> 0 Then
@@ -51,7 +51,7 @@ Public Class clsReports
                     sProposedProject = GetComma(sProposedProject)
                     ssql.Append(" AND PROP.ProposedProject in (").Append(sProposedProject).Append(")")
                 Else
-                    ssql.Append(" AND PROP.ProposedProject ='").Append(sProposedProject).Append("'")
+                    ssql.Append(" AND PROP.ProposedProject ='").Append(Replace(sProposedProject, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sSector) <> "ALL" Then
@@ -59,7 +59,7 @@ Public Class clsReports
                     sSector = GetComma(sSector)
                     ssql.Append(" AND PROP.Sector in (").Append(sSector).Append(")")
                 Else
-                    ssql.Append(" AND PROP.Sector  ='").Append(sSector).Append("'")
+                    ssql.Append(" AND PROP.Sector  ='").Append(Replace(sSector, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sWardNo) <> "ALL" Then
@@ -67,7 +67,7 @@ Public Class clsReports
                     sWardNo = GetComma(sWardNo)
                     ssql.Append(" AND PROP.WardID in (").Append(sWardNo).Append(")")
                 Else
-                    ssql.Append(" AND PROP.WardID ='").Append(sWardNo).Append("'")
+                    ssql.Append(" AND PROP.WardID ='").Append(Replace(sWardNo, "'", "''")).Append("'")
                 End If
             End If
             If piCategoryOfCase <> 0 Then
@@ -202,9 +202,9 @@ Public Class clsReports
                     End If
                     If Len(Trim(psSortOnColumn)) > 0 Then
                         If SortBy = SortOrd.ASCENDING Then
-                            ssql.Append(" order by " & psSortOnColumn & " ASC ")
+                            ssql.Append(" order by " & Reports.SqlSortColumn(psSortOnColumn) & " ASC ")
                         Else
-                            ssql.Append(" order by  " & psSortOnColumn & " DESC ")
+                            ssql.Append(" order by  " & Reports.SqlSortColumn(psSortOnColumn) & " DESC ")
                         End If
                     End If
                     Return GetData(ssql.ToString, "", Nothing, "TCDataSource")
@@ -217,7 +217,7 @@ Public Class clsReports
                             sSector = GetComma(sSector)
                             ssql.Append(" AND PROP.Sector in (").Append(sSector).Append(")")
                         Else
-                            ssql.Append(" AND PROP.Sector  ='").Append(sSector).Append("'")
+                            ssql.Append(" AND PROP.Sector  ='").Append(Replace(sSector, "'", "''")).Append("'")
                         End If
                     End If
 
@@ -226,7 +226,7 @@ Public Class clsReports
                             sWardNo = GetComma(sWardNo)
                             ssql.Append(" AND PROP.WardID in (").Append(sWardNo).Append(")")
                         Else
-                            ssql.Append(" AND PROP.WardID ='").Append(sWardNo).Append("'")
+                            ssql.Append(" AND PROP.WardID ='").Append(Replace(sWardNo, "'", "''")).Append("'")
                         End If
                     End If
                     If UCase(sVillage) <> "ALL" Then
@@ -234,7 +234,7 @@ Public Class clsReports
                             sVillage = GetComma(sVillage)
                             ssql.Append(" AND PROP.SectorVillage in (").Append(sVillage).Append(")")
                         Else
-                            ssql.Append(" AND PROP.SectorVillage ='").Append(sVillage).Append("'")
+                            ssql.Append(" AND PROP.SectorVillage ='").Append(Replace(sVillage, "'", "''")).Append("'")
                         End If
                     End If
 
@@ -245,9 +245,9 @@ Public Class clsReports
                     End If
                     If Len(Trim(psSortOnColumn)) > 0 Then
                         If SortBy = SortOrd.ASCENDING Then
-                            ssql.Append(" order by " & psSortOnColumn & " ASC ")
+                            ssql.Append(" order by " & Reports.SqlSortColumn(psSortOnColumn) & " ASC ")
                         Else
-                            ssql.Append(" order by  " & psSortOnColumn & " DESC ")
+                            ssql.Append(" order by  " & Reports.SqlSortColumn(psSortOnColumn) & " DESC ")
                         End If
                     End If
 
@@ -261,7 +261,7 @@ Public Class clsReports
                             sSector = GetComma(sSector)
                             ssql.Append(" AND PROP.Sector in (").Append(sSector).Append(")")
                         Else
-                            ssql.Append(" AND PROP.Sector  ='").Append(sSector).Append("'")
+                            ssql.Append(" AND PROP.Sector  ='").Append(Replace(sSector, "'", "''")).Append("'")
                         End If
                     End If
 
@@ -270,7 +270,7 @@ Public Class clsReports
                             sWardNo = GetComma(sWardNo)
                             ssql.Append(" AND PROP.WardID in (").Append(sWardNo).Append(")")
                         Else
-                            ssql.Append(" AND PROP.WardID ='").Append(sWardNo).Append("'")
+                            ssql.Append(" AND PROP.WardID ='").Append(Replace(sWardNo, "'", "''")).Append("'")
                         End If
                     End If
                     If UCase(sVillage) <> "ALL" Then
@@ -278,7 +278,7 @@ Public Class clsReports
                             sVillage = GetComma(sVillage)
                             ssql.Append(" AND PROP.SectorVillage in (").Append(sVillage).Append(")")
                         Else
-                            ssql.Append(" AND PROP.SectorVillage ='").Append(sVillage).Append("'")
+                            ssql.Append(" AND PROP.SectorVillage ='").Append(Replace(sVillage, "'", "''")).Append("'")
                         End If
                     End If
                     ssql.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "CCDate", " AND ", " BETWEEN "))
@@ -288,9 +288,9 @@ Public Class clsReports
                     End If
                     If Len(Trim(psSortOnColumn)) > 0 Then
                         If SortBy = SortOrd.ASCENDING Then
-                            ssql.Append(" order by " & psSortOnColumn & " ASC ")
+                            ssql.Append(" order by " & Reports.SqlSortColumn(psSortOnColumn) & " ASC ")
                         Else
-                            ssql.Append(" order by  " & psSortOnColumn & " DESC ")
+                            ssql.Append(" order by  " & Reports.SqlSortColumn(psSortOnColumn) & " DESC ")
                         End If
                     End If
 
@@ -305,7 +305,7 @@ Public Class clsReports
                             sCaseType = GetComma(sCaseType)
                             ssql.Append(" AND PROP.CaseType  in (").Append(sCaseType).Append(")")
                         Else
-                            ssql.Append(" AND PROP.CaseType ='").Append(sCaseType).Append("'")
+                            ssql.Append(" AND PROP.CaseType ='").Append(Replace(sCaseType, "'", "''")).Append("'")
                         End If
                     End If
 
@@ -344,7 +344,7 @@ Public Class clsReports
                             sPropTyp = GetComma(sPropTyp)
                             ssql.Append(" AND PROP.ProposalType  in (").Append(sPropTyp).Append(")")
                         Else
-                            ssql.Append(" AND PROP.ProposalType ='").Append(sPropTyp).Append("'")
+                            ssql.Append(" AND PROP.ProposalType ='").Append(Replace(sPropTyp, "'", "''")).Append("'")
                         End If
                     End If
                     If UCase(sProposedProject) <> "ALL" And Len(Trim(sProposedProject)) <> 0 Then
@@ -352,7 +352,7 @@ Public Class clsReports
                             sProposedProject = GetComma(sProposedProject)
                             ssql.Append(" AND PROP.ProposedProject in (").Append(sProposedProject).Append(")")
                         Else
-                            ssql.Append(" AND PROP.ProposedProject ='").Append(sProposedProject).Append("'")
+                            ssql.Append(" AND PROP.ProposedProject ='").Append(Replace(sProposedProject, "'", "''")).Append("'")
                         End If
                     End If
                     If UCase(sSector) <> "ALL" Then
@@ -360,7 +360,7 @@ Public Class clsReports
                             sSector = GetComma(sSector)
                             ssql.Append(" AND PROP.Sector in (").Append(sSector).Append(")")
                         Else
-                            ssql.Append(" AND PROP.Sector  ='").Append(sSector).Append("'")
+                            ssql.Append(" AND PROP.Sector  ='").Append(Replace(sSector, "'", "''")).Append("'")
                         End If
                     End If
                     If UCase(sWardNo) <> "ALL" Then
@@ -368,7 +368,7 @@ Public Class clsReports
                             sWardNo = GetComma(sWardNo)
                             ssql.Append(" AND PROP.WardID in (").Append(sWardNo).Append(")")
                         Else
-                            ssql.Append(" AND PROP.WardID ='").Append(sWardNo).Append("'")
+                            ssql.Append(" AND PROP.WardID ='").Append(Replace(sWardNo, "'", "''")).Append("'")
                         End If
                     End If
                     If UCase(sVillage) <> "ALL" Then
@@ -376,7 +376,7 @@ Public Class clsReports
                             sVillage = GetComma(sVillage)
                             ssql.Append(" AND PROP.SectorVillage in (").Append(sVillage).Append(")")
                         Else
-                            ssql.Append(" AND PROP.SectorVillage ='").Append(sVillage).Append("'")
+                            ssql.Append(" AND PROP.SectorVillage ='").Append(Replace(sVillage, "'", "''")).Append("'")
                         End If
                     End If
                     ssql.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "ApprovedDate", " AND ", " BETWEEN "))
@@ -426,9 +426,9 @@ Public Class clsReports
                     End If
                     If Len(Trim(psSortOnColumn)) > 0 Then
                         If SortBy = SortOrd.ASCENDING Then
-                            ssql.Append(" order by " & psSortOnColumn & " ASC ")
+                            ssql.Append(" order by " & Reports.SqlSortColumn(psSortOnColumn) & " ASC ")
                         Else
-                            ssql.Append(" order by  " & psSortOnColumn & " DESC ")
+                            ssql.Append(" order by  " & Reports.SqlSortColumn(psSortOnColumn) & " DESC ")
                         End If
                     End If
                     Return GetData(ssql.ToString, "", Nothing, "TCDataSource")
@@ -441,7 +441,7 @@ Public Class clsReports
                             sSector = GetComma(sSector)
                             ssql.Append(" AND PROP.Sector in (").Append(sSector).Append(")")
                         Else
-                            ssql.Append(" AND PROP.Sector  ='").Append(sSector).Append("'")
+                            ssql.Append(" AND PROP.Sector  ='").Append(Replace(sSector, "'", "''")).Append("'")
                         End If
                     End If
 
@@ -450,7 +450,7 @@ Public Class clsReports
                             sWardNo = GetComma(sWardNo)
                             ssql.Append(" AND PROP.WardID in (").Append(sWardNo).Append(")")
                         Else
-                            ssql.Append(" AND PROP.WardID ='").Append(sWardNo).Append("'")
+                            ssql.Append(" AND PROP.WardID ='").Append(Replace(sWardNo, "'", "''")).Append("'")
                         End If
                     End If
                     If UCase(sVillage) <> "ALL" Then
@@ -458,7 +458,7 @@ Public Class clsReports
                             sVillage = GetComma(sVillage)
                             ssql.Append(" AND PROP.SectorVillage in (").Append(sVillage).Append(")")
                         Else
-                            ssql.Append(" AND PROP.SectorVillage ='").Append(sVillage).Append("'")
+                            ssql.Append(" AND PROP.SectorVillage ='").Append(Replace(sVillage, "'", "''")).Append("'")
                         End If
                     End If
 
@@ -469,9 +469,9 @@ Public Class clsReports
                     End If
                     If Len(Trim(psSortOnColumn)) > 0 Then
                         If SortBy = SortOrd.ASCENDING Then
-                            ssql.Append(" order by " & psSortOnColumn & " ASC ")
+                            ssql.Append(" order by " & Reports.SqlSortColumn(psSortOnColumn) & " ASC ")
                         Else
-                            ssql.Append(" order by  " & psSortOnColumn & " DESC ")
+                            ssql.Append(" order by  " & Reports.SqlSortColumn(psSortOnColumn) & " DESC ")
                         End If
                     End If
 
@@ -486,7 +486,7 @@ Public Class clsReports
                             sCaseType = GetComma(sCaseType)
                             ssql.Append(" AND PROP.CaseType  in (").Append(sCaseType).Append(")")
                         Else
-                            ssql.Append(" AND PROP.CaseType ='").Append(sCaseType).Append("'")
+                            ssql.Append(" AND PROP.CaseType ='").Append(Replace(sCaseType, "'", "''")).Append("'")
                         End If
                     End If
 
@@ -525,7 +525,7 @@ Public Class clsReports
                             sPropTyp = GetComma(sPropTyp)
                             ssql.Append(" AND PROP.ProposalType  in (").Append(sPropTyp).Append(")")
                         Else
-                            ssql.Append(" AND PROP.ProposalType ='").Append(sPropTyp).Append("'")
+                            ssql.Append(" AND PROP.ProposalType ='").Append(Replace(sPropTyp, "'", "''")).Append("'")
                         End If
                     End If
                     If UCase(sProposedProject) <> "ALL" And Len(Trim(sProposedProject)) <> 0 Then
@@ -533,7 +533,7 @@ Public Class clsReports
                             sProposedProject = GetComma(sProposedProject)
                             ssql.Append(" AND PROP.ProposedProject in (").Append(sProposedProject).Append(")")
                         Else
-                            ssql.Append(" AND PROP.ProposedProject ='").Append(sProposedProject).Append("'")
+                            ssql.Append(" AND PROP.ProposedProject ='").Append(Replace(sProposedProject, "'", "''")).Append("'")
                         End If
                     End If
                     If UCase(sSector) <> "ALL" Then
@@ -541,7 +541,7 @@ Public Class clsReports
                             sSector = GetComma(sSector)
                             ssql.Append(" AND PROP.Sector in (").Append(sSector).Append(")")
                         Else
-                            ssql.Append(" AND PROP.Sector  ='").Append(sSector).Append("'")
+                            ssql.Append(" AND PROP.Sector  ='").Append(Replace(sSector, "'", "''")).Append("'")
                         End If
                     End If
                     If UCase(sWardNo) <> "ALL" Then
@@ -549,7 +549,7 @@ Public Class clsReports
                             sWardNo = GetComma(sWardNo)
                             ssql.Append(" AND PROP.WardID in (").Append(sWardNo).Append(")")
                         Else
-                            ssql.Append(" AND PROP.WardID ='").Append(sWardNo).Append("'")
+                            ssql.Append(" AND PROP.WardID ='").Append(Replace(sWardNo, "'", "''")).Append("'")
                         End If
                     End If
                     If UCase(sVillage) <> "ALL" Then
@@ -557,7 +557,7 @@ Public Class clsReports
                             sVillage = GetComma(sVillage)
                             ssql.Append(" AND PROP.SectorVillage in (").Append(sVillage).Append(")")
                         Else
-                            ssql.Append(" AND PROP.SectorVillage ='").Append(sVillage).Append("'")
+                            ssql.Append(" AND PROP.SectorVillage ='").Append(Replace(sVillage, "'", "''")).Append("'")
                         End If
                     End If
                     ssql.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "ApprovedDate", " AND ", " BETWEEN "))
@@ -730,7 +730,7 @@ Public Class clsReports
                     sCaseType = GetComma(sCaseType)
                     ssql.Append(" AND PROP.CaseType  in (").Append(sCaseType).Append(")")
                 Else
-                    ssql.Append(" AND PROP.CaseType ='").Append(sCaseType).Append("'")
+                    ssql.Append(" AND PROP.CaseType ='").Append(Replace(sCaseType, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sPropTyp) <> "ALL" Then
@@ -738,7 +738,7 @@ Public Class clsReports
                     sPropTyp = GetComma(sPropTyp)
                     ssql.Append(" AND PROP.ProposalType  in (").Append(sPropTyp).Append(")")
                 Else
-                    ssql.Append(" AND PROP.ProposalType ='").Append(sPropTyp).Append("'")
+                    ssql.Append(" AND PROP.ProposalType ='").Append(Replace(sPropTyp, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sProposedProject) <> "ALL" And Len(Trim(sProposedProject)) <> 0 Then
@@ -746,7 +746,7 @@ Public Class clsReports
                     sProposedProject = GetComma(sProposedProject)
                     ssql.Append(" AND PROP.ProposedProject in (").Append(sProposedProject).Append(")")
                 Else
-                    ssql.Append(" AND PROP.ProposedProject ='").Append(sProposedProject).Append("'")
+                    ssql.Append(" AND PROP.ProposedProject ='").Append(Replace(sProposedProject, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sSector) <> "ALL" Then
@@ -754,7 +754,7 @@ Public Class clsReports
                     sSector = GetComma(sSector)
                     ssql.Append(" AND PROP.Sector in (").Append(sSector).Append(")")
                 Else
-                    ssql.Append(" AND PROP.Sector  ='").Append(sSector).Append("'")
+                    ssql.Append(" AND PROP.Sector  ='").Append(Replace(sSector, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sWardNo) <> "ALL" Then
@@ -762,7 +762,7 @@ Public Class clsReports
                     sWardNo = GetComma(sWardNo)
                     ssql.Append(" AND PROP.WardID in (").Append(sWardNo).Append(")")
                 Else
-                    ssql.Append(" AND PROP.WardID ='").Append(sWardNo).Append("'")
+                    ssql.Append(" AND PROP.WardID ='").Append(Replace(sWardNo, "'", "''")).Append("'")
                 End If
             End If
             If Len(Trim(pdtFromDate)) = 0 Then
@@ -945,7 +945,7 @@ Public Class clsReports
                     sCaseType = GetComma(sCaseType)
                     ssql.Append(" AND PROP.CaseType  in (").Append(sCaseType).Append(")")
                 Else
-                    ssql.Append(" AND PROP.CaseType ='").Append(sCaseType).Append("'")
+                    ssql.Append(" AND PROP.CaseType ='").Append(Replace(sCaseType, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sPropTyp) <> "ALL" Then
@@ -953,7 +953,7 @@ Public Class clsReports
                     sPropTyp = GetComma(sPropTyp)
                     ssql.Append(" AND PROP.ProposalType  in (").Append(sPropTyp).Append(")")
                 Else
-                    ssql.Append(" AND PROP.ProposalType ='").Append(sPropTyp).Append("'")
+                    ssql.Append(" AND PROP.ProposalType ='").Append(Replace(sPropTyp, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sProposedProject) <> "ALL" And Len(Trim(sProposedProject)) <> 0 Then
@@ -961,7 +961,7 @@ Public Class clsReports
                     sProposedProject = GetComma(sProposedProject)
                     ssql.Append(" AND PROP.ProposedProject in (").Append(sProposedProject).Append(")")
                 Else
-                    ssql.Append(" AND PROP.ProposedProject ='").Append(sProposedProject).Append("'")
+                    ssql.Append(" AND PROP.ProposedProject ='").Append(Replace(sProposedProject, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sSector) <> "ALL" Then
@@ -969,7 +969,7 @@ Public Class clsReports
                     sSector = GetComma(sSector)
                     ssql.Append(" AND PROP.Sector in (").Append(sSector).Append(")")
                 Else
-                    ssql.Append(" AND PROP.Sector  ='").Append(sSector).Append("'")
+                    ssql.Append(" AND PROP.Sector  ='").Append(Replace(sSector, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sWardNo) <> "ALL" Then
@@ -977,7 +977,7 @@ Public Class clsReports
                     sWardNo = GetComma(sWardNo)
                     ssql.Append(" AND PROP.WardID in (").Append(sWardNo).Append(")")
                 Else
-                    ssql.Append(" AND PROP.WardID ='").Append(sWardNo).Append("'")
+                    ssql.Append(" AND PROP.WardID ='").Append(Replace(sWardNo, "'", "''")).Append("'")
                 End If
             End If
             If Len(Trim(pdtFromDate)) = 0 Then
@@ -1041,7 +1041,7 @@ Public Class clsReports
                     sCaseType = GetComma(sCaseType)
                     ssql.Append(" AND PROP.CaseType  in (").Append(sCaseType).Append(")")
                 Else
-                    ssql.Append(" AND PROP.CaseType ='").Append(sCaseType).Append("'")
+                    ssql.Append(" AND PROP.CaseType ='").Append(Replace(sCaseType, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sPropTyp) <> "ALL" Then
@@ -1049,7 +1049,7 @@ Public Class clsReports
                     sPropTyp = GetComma(sPropTyp)
                     ssql.Append(" AND PROP.ProposalType  in (").Append(sPropTyp).Append(")")
                 Else
-                    ssql.Append(" AND PROP.ProposalType ='").Append(sPropTyp).Append("'")
+                    ssql.Append(" AND PROP.ProposalType ='").Append(Replace(sPropTyp, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sProposedProject) <> "ALL" And Len(Trim(sProposedProject)) <> 0 Then
@@ -1057,7 +1057,7 @@ Public Class clsReports
                     sProposedProject = GetComma(sProposedProject)
                     ssql.Append(" AND PROP.ProposedProject in (").Append(sProposedProject).Append(")")
                 Else
-                    ssql.Append(" AND PROP.ProposedProject ='").Append(sProposedProject).Append("'")
+                    ssql.Append(" AND PROP.ProposedProject ='").Append(Replace(sProposedProject, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sSector) <> "ALL" Then
@@ -1065,7 +1065,7 @@ Public Class clsReports
                     sSector = GetComma(sSector)
                     ssql.Append(" AND PROP.Sector in (").Append(sSector).Append(")")
                 Else
-                    ssql.Append(" AND PROP.Sector  ='").Append(sSector).Append("'")
+                    ssql.Append(" AND PROP.Sector  ='").Append(Replace(sSector, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sWardNo) <> "ALL" Then
@@ -1073,7 +1073,7 @@ Public Class clsReports
                     sWardNo = GetComma(sWardNo)
                     ssql.Append(" AND PROP.WardID in (").Append(sWardNo).Append(")")
                 Else
-                    ssql.Append(" AND PROP.WardID ='").Append(sWardNo).Append("'")
+                    ssql.Append(" AND PROP.WardID ='").Append(Replace(sWardNo, "'", "''")).Append("'")
                 End If
             End If
             If Len(Trim(pdtFromDate)) = 0 Then
@@ -1153,7 +1153,7 @@ Public Class clsReports
                     mlDesignationID = GetComma(mlDesignationID)
                     ssql.Append(" AND EFF.TargetDesignationId  in (").Append(mlDesignationID).Append(")")
                 Else
-                    ssql.Append(" AND EFF.TargetDesignationId ='").Append(mlDesignationID).Append("'")
+                    ssql.Append(" AND EFF.TargetDesignationId ='").Append(Replace(mlDesignationID, "'", "''")).Append("'")
                 End If
             End If
 
@@ -1162,7 +1162,7 @@ Public Class clsReports
                     mlTargetID = GetComma(mlTargetID)
                     ssql.Append(" AND EFF.TargetId  in (").Append(mlTargetID).Append(")")
                 Else
-                    ssql.Append(" AND EFF.TargetId ='").Append(mlTargetID).Append("'")
+                    ssql.Append(" AND EFF.TargetId ='").Append(Replace(mlTargetID, "'", "''")).Append("'")
                 End If
             End If
 
@@ -1173,7 +1173,7 @@ Public Class clsReports
                     sCaseType = GetComma(sCaseType)
                     ssql.Append(" AND PROP.CaseType  in (").Append(sCaseType).Append(")")
                 Else
-                    ssql.Append(" AND PROP.CaseType ='").Append(sCaseType).Append("'")
+                    ssql.Append(" AND PROP.CaseType ='").Append(Replace(sCaseType, "'", "''")).Append("'")
                 End If
             End If
             'PROPOSAL TYPE
@@ -1182,7 +1182,7 @@ Public Class clsReports
                     sPropTyp = GetComma(sPropTyp)
                     ssql.Append(" AND PROP.ProposalType  in (").Append(sPropTyp).Append(")")
                 Else
-                    ssql.Append(" AND PROP.ProposalType ='").Append(sPropTyp).Append("'")
+                    ssql.Append(" AND PROP.ProposalType ='").Append(Replace(sPropTyp, "'", "''")).Append("'")
                 End If
             End If
             ' PROPOSAL PROJECT
@@ -1191,7 +1191,7 @@ Public Class clsReports
                     sProposedProject = GetComma(sProposedProject)
                     ssql.Append(" AND PROP.ProposedProject in (").Append(sProposedProject).Append(")")
                 Else
-                    ssql.Append(" AND PROP.ProposedProject ='").Append(sProposedProject).Append("'")
+                    ssql.Append(" AND PROP.ProposedProject ='").Append(Replace(sProposedProject, "'", "''")).Append("'")
                 End If
             End If
             'SECTOR
@@ -1200,7 +1200,7 @@ Public Class clsReports
                     sSector = GetComma(sSector)
                     ssql.Append(" AND PROP.Sector in (").Append(sSector).Append(")")
                 Else
-                    ssql.Append(" AND PROP.Sector  ='").Append(sSector).Append("'")
+                    ssql.Append(" AND PROP.Sector  ='").Append(Replace(sSector, "'", "''")).Append("'")
                 End If
             End If
             'WARD NO
@@ -1209,7 +1209,7 @@ Public Class clsReports
                     sWardNo = GetComma(sWardNo)
                     ssql.Append(" AND PROP.WardID in (").Append(sWardNo).Append(")")
                 Else
-                    ssql.Append(" AND PROP.WardID ='").Append(sWardNo).Append("'")
+                    ssql.Append(" AND PROP.WardID ='").Append(Replace(sWardNo, "'", "''")).Append("'")
                 End If
             End If
             'PROPOSAL DATE
@@ -1256,7 +1256,7 @@ Public Class clsReports
                     sCaseType = GetComma(sCaseType)
                     ssql.Append(" AND PROP.CaseType  in (").Append(sCaseType).Append(")")
                 Else
-                    ssql.Append(" AND PROP.CaseType ='").Append(sCaseType).Append("'")
+                    ssql.Append(" AND PROP.CaseType ='").Append(Replace(sCaseType, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sProposedProject) <> "ALL" Then
@@ -1264,7 +1264,7 @@ Public Class clsReports
                     sProposedProject = GetComma(sProposedProject)
                     ssql.Append(" AND PROP.ProposalType  in (").Append(sProposedProject).Append(")")
                 Else
-                    ssql.Append(" AND PROP.ProposalType ='").Append(sProposedProject).Append("'")
+                    ssql.Append(" AND PROP.ProposalType ='").Append(Replace(sProposedProject, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sDistrictID) <> "ALL" Then
@@ -1272,7 +1272,7 @@ Public Class clsReports
                     sDistrictID = GetComma(sDistrictID)
                     ssql.Append(" AND PROP.WardID in (").Append(sDistrictID).Append(")")
                 Else
-                    ssql.Append(" AND PROP.WardID  ='").Append(sDistrictID).Append("'")
+                    ssql.Append(" AND PROP.WardID  ='").Append(Replace(sDistrictID, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sSPAID) <> "ALL" Then
@@ -1280,7 +1280,7 @@ Public Class clsReports
                     sSPAID = GetComma(sSPAID)
                     ssql.Append(" AND PROP.AreaCode in (").Append(sSPAID).Append(")")
                 Else
-                    ssql.Append(" AND PROP.AreaCode ='").Append(sSPAID).Append("'")
+                    ssql.Append(" AND PROP.AreaCode ='").Append(Replace(sSPAID, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sIndusAreaID) <> "ALL" Then
@@ -1288,7 +1288,7 @@ Public Class clsReports
                     sIndusAreaID = GetComma(sIndusAreaID)
                     ssql.Append(" AND PROP.Pahpeth in (").Append(sIndusAreaID).Append(")")
                 Else
-                    ssql.Append(" AND PROP.Pahpeth ='").Append(sIndusAreaID).Append("'")
+                    ssql.Append(" AND PROP.Pahpeth ='").Append(Replace(sIndusAreaID, "'", "''")).Append("'")
                 End If
             End If
             If UCase(msProposalStatusID) <> "ALL" Then
@@ -1296,7 +1296,7 @@ Public Class clsReports
                     msProposalStatusID = GetComma(msProposalStatusID)
                     ssql.Append(" AND PROP.ProposalStatus in (").Append(msProposalStatusID).Append(")")
                 Else
-                    ssql.Append(" AND PROP.ProposalStatus ='").Append(msProposalStatusID).Append("'")
+                    ssql.Append(" AND PROP.ProposalStatus ='").Append(Replace(msProposalStatusID, "'", "''")).Append("'")
                 End If
             End If
             ssql.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "InwardDate", " AND ", " BETWEEN "))
@@ -1321,10 +1321,10 @@ Public Class clsReports
         sSql = sSql & " WHERE(1=1) "
 
         If sVPNo <> "ALL" Then
-            sSql = sSql & " AND  CaseNo IN ('" & sVPNo & "')"
+            sSql = sSql & " AND  CaseNo IN ('" & Replace(sVPNo, "'", "''") & "')"
         End If
         If sNoticeNo <> "ALL" Then
-            sSql = sSql & " AND  DemandType IN ('" & sNoticeNo & "')"
+            sSql = sSql & " AND  DemandType IN ('" & Replace(sNoticeNo, "'", "''") & "')"
         End If
 
         sSql = sSql & clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "FiledOn", " AND ", " BETWEEN ")
@@ -1343,7 +1343,7 @@ Public Class clsReports
                     sCaseType = GetComma(sCaseType)
                     ssql.Append(" AND PROP.CaseType  in (").Append(sCaseType).Append(")")
                 Else
-                    ssql.Append(" AND PROP.CaseType ='").Append(sCaseType).Append("'")
+                    ssql.Append(" AND PROP.CaseType ='").Append(Replace(sCaseType, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sPropTyp) <> "ALL" Then
@@ -1351,7 +1351,7 @@ Public Class clsReports
                     sPropTyp = GetComma(sPropTyp)
                     ssql.Append(" AND PROP.ProposalType  in (").Append(sPropTyp).Append(")")
                 Else
-                    ssql.Append(" AND PROP.ProposalType ='").Append(sPropTyp).Append("'")
+                    ssql.Append(" AND PROP.ProposalType ='").Append(Replace(sPropTyp, "'", "''")).Append("'")
                 End If
             End If
             If UCase(sProposedProject) <> "ALL" And Len(Trim(sProposedProject)) <> 0 Then
@@ -1359,7 +1359,7 @@ Public Class clsReports
                     sProposedProject = GetComma(sProposedProject)
                     ssql.Append(" AND PROP.ProposedProject in (").Append(sProposedProject).Append(")")
                 Else
-                    ssql.Append(" AND PROP.ProposedProject ='").Append(sProposedProject).Append("'")
+                    ssql.Append(" AND PROP.ProposedProject ='").Append(Replace(sProposedProject, "'", "''")).Append("'")
                 End If
             End If
             If UCase(AreaCode) <> "ALL" Then
@@ -1367,7 +1367,7 @@ Public Class clsReports
                     AreaCode = GetComma(AreaCode)
                     ssql.Append(" AND PROP.AreaCode in (").Append(AreaCode).Append(")")
                 Else
-                    ssql.Append(" AND PROP.AreaCode  ='").Append(AreaCode).Append("'")
+                    ssql.Append(" AND PROP.AreaCode  ='").Append(Replace(AreaCode, "'", "''")).Append("'")
                 End If
             End If
             If UCase(WardID) <> "ALL" Then
@@ -1375,7 +1375,7 @@ Public Class clsReports
                     WardID = GetComma(WardID)
                     ssql.Append(" AND PROP.WardID in (").Append(WardID).Append(")")
                 Else
-                    ssql.Append(" AND PROP.WardID ='").Append(WardID).Append("'")
+                    ssql.Append(" AND PROP.WardID ='").Append(Replace(WardID, "'", "''")).Append("'")
                 End If
             End If
 
@@ -1384,7 +1384,7 @@ Public Class clsReports
                     Sector = GetComma(Sector)
                     ssql.Append(" AND PROP.Sector in (").Append(Sector).Append(")")
                 Else
-                    ssql.Append(" AND PROP.Sector ='").Append(Sector).Append("'")
+                    ssql.Append(" AND PROP.Sector ='").Append(Replace(Sector, "'", "''")).Append("'")
                 End If
             End If
             ssql.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "CCDate", " AND ", " BETWEEN "))
@@ -1424,12 +1424,12 @@ Public Class clsReports
                     CaesType = GetComma(CaesType)
                     ssql.Append(" AND Msg.MsgTYPID=3 And Msg.MsgsubTypID  in (").Append(CaesType).Append(")")
                 Else
-                    ssql.Append(" AND Msg.MsgTYPID=3 And Msg.MsgsubTypID ='").Append(CaesType).Append("'")
+                    ssql.Append(" AND Msg.MsgTYPID=3 And Msg.MsgsubTypID ='").Append(Replace(CaesType, "'", "''")).Append("'")
                 End If
             End If
 
             If UCase(Status) <> "ALL" Then
-                ssql.Append(" AND Msg.State=").Append(Status)
+                ssql.Append(" AND Msg.State=").Append(CInt(Status))
             End If
 
 
@@ -1508,12 +1508,12 @@ Public Class clsReports
                     Process = GetComma(Process)
                     ssql.Append(" AND Msg.MsgTYPID=3 And Msg.MsgsubTypID  in (").Append(Process).Append(") ")
                 Else
-                    ssql.Append(" AND Msg.MsgTYPID=3 And Msg.MsgsubTypID ='").Append(Process).Append("' ")
+                    ssql.Append(" AND Msg.MsgTYPID=3 And Msg.MsgsubTypID ='").Append(Replace(Process, "'", "''")).Append("' ")
                 End If
             End If
 
             If UCase(Status) <> "ALL" Then
-                ssql.Append(" AND Msg.State in (").Append(Status).Append(") ")
+                ssql.Append(" AND Msg.State in (").Append(GetComma(Status)).Append(") ")
             End If
             ssql.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "MSG.StartDate", " AND ", " BETWEEN "))
 
@@ -1565,9 +1565,9 @@ Public Class clsReports
                     End If
                     If Len(Trim(psSortOnColumn)) > 0 Then
                         If SortBy = SortOrd.ASCENDING Then
-                            ssql.Append(" order by " & psSortOnColumn & " ASC ")
+                            ssql.Append(" order by " & Reports.SqlSortColumn(psSortOnColumn) & " ASC ")
                         Else
-                            ssql.Append(" order by  " & psSortOnColumn & " DESC ")
+                            ssql.Append(" order by  " & Reports.SqlSortColumn(psSortOnColumn) & " DESC ")
                         End If
                     End If
                     Return GetData(ssql.ToString, "", Nothing, "TCDataSource")
@@ -1579,7 +1579,7 @@ Public Class clsReports
                             sSector = GetComma(sSector)
                             ssql.Append(" AND PROP.Sector in (").Append(sSector).Append(")")
                         Else
-                            ssql.Append(" AND PROP.Sector  ='").Append(sSector).Append("'")
+                            ssql.Append(" AND PROP.Sector  ='").Append(Replace(sSector, "'", "''")).Append("'")
                         End If
                     End If
 
@@ -1588,7 +1588,7 @@ Public Class clsReports
                             sWardNo = GetComma(sWardNo)
                             ssql.Append(" AND PROP.WardID in (").Append(sWardNo).Append(")")
                         Else
-                            ssql.Append(" AND PROP.WardID ='").Append(sWardNo).Append("'")
+                            ssql.Append(" AND PROP.WardID ='").Append(Replace(sWardNo, "'", "''")).Append("'")
                         End If
                     End If
                     If UCase(sVillage) <> "ALL" Then
@@ -1596,7 +1596,7 @@ Public Class clsReports
                             sVillage = GetComma(sVillage)
                             ssql.Append(" AND PROP.SectorVillage in (").Append(sVillage).Append(")")
                         Else
-                            ssql.Append(" AND PROP.SectorVillage ='").Append(sVillage).Append("'")
+                            ssql.Append(" AND PROP.SectorVillage ='").Append(Replace(sVillage, "'", "''")).Append("'")
                         End If
                     End If
                     If UCase(sCaseType) <> "ALL" Then
@@ -1604,9 +1604,9 @@ Public Class clsReports
                     End If
                     If UCase(sProposalType) <> "ALL" Then
                         ssql.Append(" And (GutNo in ")
-                        ssql.Append("(select PlotId from BP_colony_Plots where landuse=" & sProposalType & ")")
+                        ssql.Append("(select PlotId from BP_colony_Plots where landuse=" & CInt(sProposalType) & ")")
                         ssql.Append(" or GutNo in")
-                        ssql.Append("(select Id from BP_Misc where ParentId=" & sProposalType & "))")
+                        ssql.Append("(select Id from BP_Misc where ParentId=" & CInt(sProposalType) & "))")
                     End If
                     If UCase(sSanctionedType) <> "ALL" Then
                         ssql.Append(" AND SanctionType =" & CInt(sSanctionedType))
@@ -1618,9 +1618,9 @@ Public Class clsReports
                     End If
                     If Len(Trim(psSortOnColumn)) > 0 Then
                         If SortBy = SortOrd.ASCENDING Then
-                            ssql.Append(" order by " & psSortOnColumn & " ASC ")
+                            ssql.Append(" order by " & Reports.SqlSortColumn(psSortOnColumn) & " ASC ")
                         Else
-                            ssql.Append(" order by  " & psSortOnColumn & " DESC ")
+                            ssql.Append(" order by  " & Reports.SqlSortColumn(psSortOnColumn) & " DESC ")
                         End If
                     End If
 
@@ -1635,7 +1635,7 @@ Public Class clsReports
                             sCaseType = GetComma(sCaseType)
                             ssql.Append(" AND PROP.CaseType  in (").Append(sCaseType).Append(")")
                         Else
-                            ssql.Append(" AND PROP.CaseType ='").Append(sCaseType).Append("'")
+                            ssql.Append(" AND PROP.CaseType ='").Append(Replace(sCaseType, "'", "''")).Append("'")
                         End If
                     End If
 
@@ -1675,7 +1675,7 @@ Public Class clsReports
                             sPropTyp = GetComma(sPropTyp)
                             ssql.Append(" AND PROP.ProposalType  in (").Append(sPropTyp).Append(")")
                         Else
-                            ssql.Append(" AND PROP.ProposalType ='").Append(sPropTyp).Append("'")
+                            ssql.Append(" AND PROP.ProposalType ='").Append(Replace(sPropTyp, "'", "''")).Append("'")
                         End If
                     End If
                     If UCase(sProposedProject) <> "ALL" And Len(Trim(sProposedProject)) <> 0 Then
@@ -1683,7 +1683,7 @@ Public Class clsReports
                             sProposedProject = GetComma(sProposedProject)
                             ssql.Append(" AND PROP.ProposedProject in (").Append(sProposedProject).Append(")")
                         Else
-                            ssql.Append(" AND PROP.ProposedProject ='").Append(sProposedProject).Append("'")
+                            ssql.Append(" AND PROP.ProposedProject ='").Append(Replace(sProposedProject, "'", "''")).Append("'")
                         End If
                     End If
                     If UCase(sSector) <> "ALL" Then
@@ -1691,7 +1691,7 @@ Public Class clsReports
                             sSector = GetComma(sSector)
                             ssql.Append(" AND PROP.Sector in (").Append(sSector).Append(")")
                         Else
-                            ssql.Append(" AND PROP.Sector  ='").Append(sSector).Append("'")
+                            ssql.Append(" AND PROP.Sector  ='").Append(Replace(sSector, "'", "''")).Append("'")
                         End If
                     End If
                     If UCase(sWardNo) <> "ALL" Then
@@ -1699,7 +1699,7 @@ Public Class clsReports
                             sWardNo = GetComma(sWardNo)
                             ssql.Append(" AND PROP.WardID in (").Append(sWardNo).Append(")")
                         Else
-                            ssql.Append(" AND PROP.WardID ='").Append(sWardNo).Append("'")
+                            ssql.Append(" AND PROP.WardID ='").Append(Replace(sWardNo, "'", "''")).Append("'")
                         End If
                     End If
                     If UCase(sVillage) <> "ALL" Then
@@ -1707,11 +1707,11 @@ Public Class clsReports
                             sVillage = GetComma(sVillage)
                             ssql.Append(" AND PROP.SectorVillage in (").Append(sVillage).Append(")")
                         Else
-                            ssql.Append(" AND PROP.SectorVillage ='").Append(sVillage).Append("'")
+                            ssql.Append(" AND PROP.SectorVillage ='").Append(Replace(sVillage, "'", "''")).Append("'")
                         End If
                     End If
                     If UCase(sSanctionedType) <> "ALL" Then
-                        ssql.Append(" AND PROP.CaseSubType =").Append(sSanctionedType).Append("")
+                        ssql.Append(" AND PROP.CaseSubType =").Append(CInt(sSanctionedType)).Append("")
                     End If
                     ssql.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "ApprovedDate", " AND ", " BETWEEN "))
 

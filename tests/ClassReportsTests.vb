@@ -321,12 +321,14 @@ Public Class ClassReportsTests
         Insert("c_casedetails", lsCols, 1, "LC-1", "Civil", "Shah", New Date(2024, 3, 4), "N1", 1000D, "Open")
         Insert("c_casedetails", lsCols, 2, "LC-1", "Civil", "Shah", New Date(2024, 5, 4), "N1", 500D, "Open")
         Insert("c_casedetails", lsCols, 3, "LC-2", "Civil", "Rao", New Date(2024, 3, 4), "N1", 700D, "Open")
+        Insert("c_casedetails", lsCols, 4, "LC-3 (D'Souza)", "Civil", "D'Souza", New Date(2024, 3, 6), "N1", 900D, "Open")
 
         Dim loRow = Rows(moReports.GetLegalInformation("LC-1", "N1", March1, March31)).Single()
 
         Assert.Equal(1, CInt(loRow("CaseId")))
         Assert.Equal("Shah", loRow("PetitionerName"))
         Assert.Equal(1000D, CDec(loRow("Amount")))
+        Assert.Equal(4, CInt(Rows(moReports.GetLegalInformation("LC-3 (D'Souza)", "N1", March1, March31)).Single()("CaseId")))
     End Sub
 
     <Fact>
@@ -547,6 +549,7 @@ Public Class ClassReportsTests
         Insert("vw_challanreport", lsCols, "C3", New Date(2024, 3, 5), 4, "Old", "R")
 
         Assert.Equal({"C1", "C2"}, Col(Rows(moReports.GetChallanReport(sCaseType:="O'Neil,New", psSortOnColumn:="ChallanNo")), "ChallanNo"))
+        Assert.Equal({"C1"}, Col(Rows(moReports.GetChallanReport(sCaseType:="O'Neil")), "ChallanNo"))
         Assert.Equal({"C2"}, Col(Rows(moReports.GetChallanReport(sCaseType:="new,New", sPropTyp:="C")), "ChallanNo"))
         Assert.Equal({"C1", "C3"}, Col(Rows(moReports.GetChallanReport(sPropTyp:="R,X", sProposedProject:="", psSortOnColumn:="ChallanNo")), "ChallanNo"))
     End Sub
