@@ -97,9 +97,9 @@ Partial Public Class Reports
                     If Len(Trim(psSortOnColumn)) = 0 Then psSortOnColumn = " "
                     If Len(Trim(psSortOnColumn)) > 0 Then
                         If SortBy = SortOrd.ASCENDING Then
-                            strSQL.Append(" order by " & psSortOnColumn & " ASC ")
+                            strSQL.Append(" order by " & SqlSortColumn(psSortOnColumn) & " ASC ")
                         Else
-                            strSQL.Append(" order by  " & psSortOnColumn & " DESC ")
+                            strSQL.Append(" order by  " & SqlSortColumn(psSortOnColumn) & " DESC ")
                         End If
                     End If
 
@@ -195,9 +195,9 @@ Partial Public Class Reports
                     If Len(Trim(psSortOnColumn)) = 0 Then psSortOnColumn = " "
                     If Len(Trim(psSortOnColumn)) > 0 Then
                         If SortBy = SortOrd.ASCENDING Then
-                            strSQL.Append(" order by " & psSortOnColumn & " ASC ")
+                            strSQL.Append(" order by " & SqlSortColumn(psSortOnColumn) & " ASC ")
                         Else
-                            strSQL.Append(" order by  " & psSortOnColumn & " DESC ")
+                            strSQL.Append(" order by  " & SqlSortColumn(psSortOnColumn) & " DESC ")
                         End If
                     End If
             End Select

@@ -243,9 +243,9 @@ Partial Public Class Reports
             End If
             If Len(Trim(psSortOnColumn)) > 0 Then
                 If SortBy = SortOrd.ASCENDING Then
-                    strSqlString.Append(" order by " + psSortOnColumn + " ASC ")
+                    strSqlString.Append(" order by " + SqlSortColumn(psSortOnColumn) + " ASC ")
                 Else
-                    strSqlString.Append(" order by  " + psSortOnColumn + " DESC ")
+                    strSqlString.Append(" order by  " + SqlSortColumn(psSortOnColumn) + " DESC ")
                 End If
             End If
             dsJnnurmSanction = GetData(strSqlString.ToString, "", Nothing, "TCDataSource")

@@ -244,9 +244,9 @@ Partial Public Class Reports
                         If Len(Trim(psSortOnColumn)) = 0 Then psSortOnColumn = " "
                         If Len(Trim(psSortOnColumn)) > 0 Then
                             If SortBy = SortOrd.ASCENDING Then
-                                lsSql.Append(" order by " & psSortOnColumn & " ASC ")
+                                lsSql.Append(" order by " & SqlSortColumn(psSortOnColumn) & " ASC ")
                             Else
-                                lsSql.Append(" order by  " & psSortOnColumn & " DESC ")
+                                lsSql.Append(" order by  " & SqlSortColumn(psSortOnColumn) & " DESC ")
                             End If
                         End If
                     End If
@@ -356,9 +356,9 @@ Partial Public Class Reports
                             If Len(Trim(psSortOnColumn)) = 0 Then psSortOnColumn = " "
                             If Len(Trim(psSortOnColumn)) > 0 Then
                                 If SortBy = SortOrd.ASCENDING Then
-                                    lsSql.Append(" order by " & psSortOnColumn & " ASC ")
+                                    lsSql.Append(" order by " & SqlSortColumn(psSortOnColumn) & " ASC ")
                                 Else
-                                    lsSql.Append(" order by  " & psSortOnColumn & " DESC ")
+                                    lsSql.Append(" order by  " & SqlSortColumn(psSortOnColumn) & " DESC ")
                                 End If
                             End If
                         Else
@@ -463,9 +463,9 @@ Partial Public Class Reports
                             If Len(Trim(psSortOnColumn)) = 0 Then psSortOnColumn = " "
                             If Len(Trim(psSortOnColumn)) > 0 Then
                                 If SortBy = SortOrd.ASCENDING Then
-                                    lsSql.Append(" order by " & psSortOnColumn & " ASC ")
+                                    lsSql.Append(" order by " & SqlSortColumn(psSortOnColumn) & " ASC ")
                                 Else
-                                    lsSql.Append(" order by  " & psSortOnColumn & " DESC ")
+                                    lsSql.Append(" order by  " & SqlSortColumn(psSortOnColumn) & " DESC ")
                                 End If
                             End If
                         End If
@@ -576,9 +576,9 @@ Partial Public Class Reports
                             If Len(Trim(psSortOnColumn)) = 0 Then psSortOnColumn = " "
                             If Len(Trim(psSortOnColumn)) > 0 Then
                                 If SortBy = SortOrd.ASCENDING Then
-                                    lsSql.Append(" order by " & psSortOnColumn & " ASC ")
+                                    lsSql.Append(" order by " & SqlSortColumn(psSortOnColumn) & " ASC ")
                                 Else
-                                    lsSql.Append(" order by  " & psSortOnColumn & " DESC ")
+                                    lsSql.Append(" order by  " & SqlSortColumn(psSortOnColumn) & " DESC ")
                                 End If
                             End If
 
@@ -686,9 +686,9 @@ Partial Public Class Reports
                             If Len(Trim(psSortOnColumn)) = 0 Then psSortOnColumn = " "
                             If Len(Trim(psSortOnColumn)) > 0 Then
                                 If SortBy = SortOrd.ASCENDING Then
-                                    lsSql.Append(" order by " & psSortOnColumn & " ASC ")
+                                    lsSql.Append(" order by " & SqlSortColumn(psSortOnColumn) & " ASC ")
                                 Else
-                                    lsSql.Append(" order by  " & psSortOnColumn & " DESC ")
+                                    lsSql.Append(" order by  " & SqlSortColumn(psSortOnColumn) & " DESC ")
                                 End If
                             End If
 

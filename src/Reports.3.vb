@@ -126,9 +126,9 @@ Partial Public Class Reports
                     If Len(Trim(psSortOnColumn)) = 0 Then psSortOnColumn = " "
                     If Len(Trim(psSortOnColumn)) > 0 Then
                         If SortBy = SortOrd.ASCENDING Then
-                            oSB.Append(" order by " & psSortOnColumn & " ASC ")
+                            oSB.Append(" order by " & SqlSortColumn(psSortOnColumn) & " ASC ")
                         Else
-                            oSB.Append(" order by  " & psSortOnColumn & " DESC ")
+                            oSB.Append(" order by  " & SqlSortColumn(psSortOnColumn) & " DESC ")
                         End If
 
                     End If
@@ -245,9 +245,9 @@ Partial Public Class Reports
                     If Len(Trim(psSortOnColumn)) = 0 Then psSortOnColumn = " "
                     If Len(Trim(psSortOnColumn)) > 0 Then
                         If SortBy = SortOrd.ASCENDING Then
-                            oSB.Append(" order by " & psSortOnColumn & " ASC ")
+                            oSB.Append(" order by " & SqlSortColumn(psSortOnColumn) & " ASC ")
                         Else
-                            oSB.Append(" order by  " & psSortOnColumn & " DESC ")
+                            oSB.Append(" order by  " & SqlSortColumn(psSortOnColumn) & " DESC ")
                         End If
 
                     End If

@@ -192,7 +192,7 @@ Partial Public Class Reports
                 lsSQL.Append(" ) ")
 
                 If Len(Trim(psSortOnColumn)) > 0 Then
-                    lsSQL.Append(" order by ").Append(psSortOnColumn)
+                    lsSQL.Append(" order by ").Append(SqlSortColumn(psSortOnColumn))
                 Else
                     lsSQL.Append(" order by LocationShortName ")
                 End If
@@ -228,7 +228,7 @@ Partial Public Class Reports
                 lsSQL.Append(" ) ")
 
                 If Len(Trim(psSortOnColumn)) > 0 Then
-                    lsSQL.Append(" order by ").Append(psSortOnColumn)
+                    lsSQL.Append(" order by ").Append(SqlSortColumn(psSortOnColumn))
                 Else
                     lsSQL.Append(" order by LocationShortName ")
                 End If

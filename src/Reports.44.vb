@@ -118,9 +118,9 @@ Partial Public Class Reports
             End If
             If Len(Trim(psSortOnColumn)) > 0 Then
                 If SortBy = Reports.SortOrd.ASCENDING Then
-                    sSqlQuery = sSqlQuery + " Order by " & psSortOnColumn & " ASC "
+                    sSqlQuery = sSqlQuery + " Order by " & SqlSortColumn(psSortOnColumn) & " ASC "
                 Else
-                    sSqlQuery = sSqlQuery + " Order by  " & psSortOnColumn & " DESC "
+                    sSqlQuery = sSqlQuery + " Order by  " & SqlSortColumn(psSortOnColumn) & " DESC "
                 End If
 
             End If

@@ -183,9 +183,9 @@ Partial Public Class Reports
             End If
             If Len(Trim(psSortOnColumn)) > 0 Then
                 If SortBy = SortOrd.ASCENDING Then
-                    osq.Append(" order by " & psSortOnColumn & " ASC ")
+                    osq.Append(" order by " & SqlSortColumn(psSortOnColumn) & " ASC ")
                 Else
-                    osq.Append(" order by  " & psSortOnColumn & " DESC ")
+                    osq.Append(" order by  " & SqlSortColumn(psSortOnColumn) & " DESC ")
                 End If
             End If
             Return clsDataAccessFunctions.GetData(osq.ToString, "", Nothing, "TCDataSource")
@@ -347,11 +347,11 @@ Partial Public Class Reports
             End If
             If Len(Trim(psSortOnColumn)) > 0 Then
                 If SortBy = SortOrd.ASCENDING Then
-                    osq.Append(" order by " & psSortOnColumn & " ASC ")
+                    osq.Append(" order by " & SqlSortColumn(psSortOnColumn) & " ASC ")
 
                 Else
 
-                    osq.Append(" order by  " & psSortOnColumn & " DESC ")
+                    osq.Append(" order by  " & SqlSortColumn(psSortOnColumn) & " DESC ")
                 End If
             End If
             Return clsDataAccessFunctions.GetData(osq.ToString, "", Nothing, "TCDataSource")
