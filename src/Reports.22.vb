@@ -94,7 +94,7 @@ Partial Public Class Reports
                              " (select Top 1 (FlowID) From Message_Flow_Target MT Where MT.MSGID=msg.MSGID Order By FlowID DESC)  ")
 
             If pdtToDate = #1/1/1900# Then pdtToDate = Now
-            If psCaseType <> "ALL" Then lsQueries.Append(" AND BP.CaseType IN (").Append(psCaseType).Append(")")
+            If psCaseType <> "ALL" Then lsQueries.Append(" AND BP.CaseType IN (").Append(SqlIdList(psCaseType)).Append(")")
             If psSactionedType <> "ALL" Then
                 If psSactionedType = "3" Then
                     lsQueries.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) <= " & _
@@ -103,7 +103,7 @@ Partial Public Class Reports
                     lsQueries.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > " & _
                        "(case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end + (select count(*) from Record$Holiday where HoliDayDate between MSG.StartDate and GetDate()))")
                 Else
-                    lsQueries.Append(" AND casesubtype = ").Append(psSactionedType)
+                    lsQueries.Append(" AND casesubtype = ").Append(SqlIdList(psSactionedType))
                     Select Case psSactionedType
                         Case "0"
                             days = "1"
@@ -115,24 +115,24 @@ Partial Public Class Reports
                 End If
             End If
             'MsgSubTypID filter
-            If Trim(msMsgSubTypID) <> "" Then lsQueries.Append(" AND Msg.MsgSubTypID In (").Append(msMsgSubTypID).Append(")")
+            If Trim(msMsgSubTypID) <> "" Then lsQueries.Append(" AND Msg.MsgSubTypID In (").Append(SqlIdList(msMsgSubTypID)).Append(")")
 
             If miBillNo > 0 Then lsQueries.Append(" AND Msg.BillNo =").Append(miBillNo)
             If mdTransactionArea > 0 Then lsQueries.Append(" AND Msg.TransactionArea In (").Append(mdTransactionArea).Append(")")
-            If Trim(msBillStatus) <> "" Then lsQueries.Append(" AND Msg.BillStatus In (").Append(msBillStatus).Append(")")
-            If psZone <> "ALL" Then lsQueries.Append(" AND AreaCode = ").Append(psZone)
-            If psWard <> "ALL" Then lsQueries.Append(" AND WardId = ").Append(psWard)
-            If psProposalType <> "ALL" Then lsQueries.Append(" AND ProposalType = ").Append(psProposalType)
-            If psPropStatus <> "ALL" Then lsQueries.Append(" AND BP.ProposalStatus in (").Append(psPropStatus).Append(")")
+            If Trim(msBillStatus) <> "" Then lsQueries.Append(" AND Msg.BillStatus In (").Append(SqlIdList(msBillStatus)).Append(")")
+            If psZone <> "ALL" Then lsQueries.Append(" AND AreaCode = ").Append(SqlIdList(psZone))
+            If psWard <> "ALL" Then lsQueries.Append(" AND WardId = ").Append(SqlIdList(psWard))
+            If psProposalType <> "ALL" Then lsQueries.Append(" AND ProposalType = ").Append(SqlIdList(psProposalType))
+            If psPropStatus <> "ALL" Then lsQueries.Append(" AND BP.ProposalStatus in (").Append(SqlIdList(psPropStatus)).Append(")")
 
-            If psDwgSubStatus <> "ALL" Then lsQueries.Append(" And BPS.DwgSubStatus in(").Append(psDwgSubStatus).Append(")")
-            If psDocSubStatus <> "ALL" Then lsQueries.Append(" And BPS.DocSubStatus in(").Append(psDocSubStatus).Append(")")
-            If psSiteSubStatus <> "ALL" Then lsQueries.Append(" And BPS.SiteSubStatus in(").Append(psSiteSubStatus).Append(")")
+            If psDwgSubStatus <> "ALL" Then lsQueries.Append(" And BPS.DwgSubStatus in(").Append(SqlIdList(psDwgSubStatus)).Append(")")
+            If psDocSubStatus <> "ALL" Then lsQueries.Append(" And BPS.DocSubStatus in(").Append(SqlIdList(psDocSubStatus)).Append(")")
+            If psSiteSubStatus <> "ALL" Then lsQueries.Append(" And BPS.SiteSubStatus in(").Append(SqlIdList(psSiteSubStatus)).Append(")")
 
-            If piCurrentDesig <> -1 Then lsQueries.Append(" AND Msg.CurrentDesignationId in (").Append(piCurrentDesig).Append(")")
+            If piCurrentDesig <> -1 Then lsQueries.Append(" AND Msg.CurrentDesignationId in (").Append(SqlIdList(piCurrentDesig)).Append(")")
 
-            If psMsgState <> "ALL" Then lsQueries.Append(" AND Msg.state  in (").Append(psMsgState).Append(")")
-            If psArcID <> "ALL" Then lsQueries.Append(" AND BP.ArchitectId  in (").Append(psArcID).Append(")")
+            If psMsgState <> "ALL" Then lsQueries.Append(" AND Msg.state  in (").Append(SqlIdList(psMsgState)).Append(")")
+            If psArcID <> "ALL" Then lsQueries.Append(" AND BP.ArchitectId  in (").Append(SqlIdList(psArcID)).Append(")")
 
             If psOffType = "1" Then
                 lsQueries.Append(" AND BP.ProposalStatus in (1,50) AND Msg.State in (1,50)")
@@ -140,7 +140,7 @@ Partial Public Class Reports
                 lsQueries.Append(" AND BP.ProposalStatus=1 AND Msg.State=1")
             End If
 
-            If PreFormat <> "ALL" Then lsQueries.Append(" AND IsCheckedOut = ").Append(PreFormat)
+            If PreFormat <> "ALL" Then lsQueries.Append(" AND IsCheckedOut = ").Append(SqlIdList(PreFormat))
 
             ''If currDesgTempStage is checked then fetch file in particular status only 
             If (BlnCurrDesgTemp) Then

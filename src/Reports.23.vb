@@ -56,7 +56,7 @@ Partial Public Class Reports
             End If
 
             If Not psCaseType = "ALL" Then
-                strSQL.Append(" AND BP.CaseType IN (").Append(psCaseType).Append(")")
+                strSQL.Append(" AND BP.CaseType IN (").Append(SqlIdList(psCaseType)).Append(")")
             End If
 
             If Not psSactionedType = "ALL" Then
@@ -65,7 +65,7 @@ Partial Public Class Reports
                 ElseIf psSactionedType = "4" Then
                     strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end + (select count(*) from Record$Holiday where HoliDayDate between MSG.StartDate and GetDate()))")
                 Else
-                    strSQL.Append(" AND casesubtype = ").Append(psSactionedType)
+                    strSQL.Append(" AND casesubtype = ").Append(SqlIdList(psSactionedType))
                     Select Case psSactionedType
                         Case "0"
                             strDaysFilter = "1"
@@ -78,7 +78,7 @@ Partial Public Class Reports
             End If
 
             If Trim(msMsgSubTypID) <> "" Then
-                strSQL.Append(" AND Msg.MsgSubTypID In (").Append(msMsgSubTypID).Append(")")
+                strSQL.Append(" AND Msg.MsgSubTypID In (").Append(SqlIdList(msMsgSubTypID)).Append(")")
             End If
             If miBillNo > 0 Then
                 strSQL.Append(" AND Msg.BillNo =").Append(miBillNo)
@@ -87,46 +87,46 @@ Partial Public Class Reports
                 strSQL.Append(" AND Msg.TransactionArea In (").Append(mdTransactionArea).Append(")")
             End If
             If Trim(msBillStatus) <> "" Then
-                strSQL.Append(" AND Msg.BillStatus In (").Append(msBillStatus).Append(")")
+                strSQL.Append(" AND Msg.BillStatus In (").Append(SqlIdList(msBillStatus)).Append(")")
             End If
             If Not psZone = "ALL" Then
-                strSQL.Append(" AND AreaCode = ").Append(psZone)
+                strSQL.Append(" AND AreaCode = ").Append(SqlIdList(psZone))
             End If
 
             If Not psWard = "ALL" Then
-                strSQL.Append(" AND WardId = ").Append(psWard)
+                strSQL.Append(" AND WardId = ").Append(SqlIdList(psWard))
             End If
 
             If Not psProposalType = "ALL" Then
-                strSQL.Append(" AND ProposalType = ").Append(psProposalType)
+                strSQL.Append(" AND ProposalType = ").Append(SqlIdList(psProposalType))
             End If
 
             If Not psPropStatus = "ALL" Then
-                strSQL.Append(" AND BP.ProposalStatus in (").Append(psPropStatus).Append(")")
+                strSQL.Append(" AND BP.ProposalStatus in (").Append(SqlIdList(psPropStatus)).Append(")")
             End If
 
             If Not psDwgSubStatus = "ALL" Then
-                strSQL.Append(" And BPS.DwgSubStatus in(").Append(psDwgSubStatus).Append(")")
+                strSQL.Append(" And BPS.DwgSubStatus in(").Append(SqlIdList(psDwgSubStatus)).Append(")")
             End If
 
             If Not psDocSubStatus = "ALL" Then
-                strSQL.Append(" And BPS.DocSubStatus in(").Append(psDocSubStatus).Append(")")
+                strSQL.Append(" And BPS.DocSubStatus in(").Append(SqlIdList(psDocSubStatus)).Append(")")
             End If
 
             If Not psSiteSubStatus = "ALL" Then
-                strSQL.Append(" And BPS.SiteSubStatus in(").Append(psSiteSubStatus).Append(")")
+                strSQL.Append(" And BPS.SiteSubStatus in(").Append(SqlIdList(psSiteSubStatus)).Append(")")
             End If
 
             If piCurrentDesig <> -1 Then
-                strSQL.Append(" AND Msg.CurrentDesignationId in (").Append(piCurrentDesig).Append(")")
+                strSQL.Append(" AND Msg.CurrentDesignationId in (").Append(SqlIdList(piCurrentDesig)).Append(")")
             End If
 
             If Not psMsgState = "ALL" Then
-                strSQL.Append(" AND Msg.state  in (").Append(psMsgState).Append(")")
+                strSQL.Append(" AND Msg.state  in (").Append(SqlIdList(psMsgState)).Append(")")
             End If
 
             If Not psArcID = "ALL" Then
-                strSQL.Append(" AND BP.ArchitectId  in (").Append(psArcID).Append(")")
+                strSQL.Append(" AND BP.ArchitectId  in (").Append(SqlIdList(psArcID)).Append(")")
             End If
 
             If psOffType = "1" Then 'Official Approval Status 'file should also be updated
@@ -136,7 +136,7 @@ Partial Public Class Reports
             End If
 
             If Not PreFormat = "ALL" Then
-                strSQL.Append(" AND IsCheckedOut = ").Append(PreFormat)
+                strSQL.Append(" AND IsCheckedOut = ").Append(SqlIdList(PreFormat))
             End If
 
             If BlnCurrDesgTemp Then
@@ -228,7 +228,7 @@ Optional ByVal BlnCurrDesgTemp As Boolean = False, Optional ByVal psOrgShortName
             End If
 
             If Not psCaseType = "ALL" Then
-                strSQL.Append(" AND BP.CaseType IN (").Append(psCaseType).Append(")")
+                strSQL.Append(" AND BP.CaseType IN (").Append(SqlIdList(psCaseType)).Append(")")
             End If
 
             If Not psSactionedType = "ALL" Then
@@ -237,7 +237,7 @@ Optional ByVal BlnCurrDesgTemp As Boolean = False, Optional ByVal psOrgShortName
                 ElseIf psSactionedType = "4" Then
                     strSQL.Append(" AND abs(datediff(day,getdate(),MSG.StartDate)) > (case CaseSubType when 0 then 1 when 1 then 5 when 2 then 7 else abs(datediff(day,getdate(),MSG.StartDate)) end + (select count(*) from Record$Holiday where HoliDayDate between MSG.StartDate and GetDate()))")
                 Else
-                    strSQL.Append(" AND casesubtype = ").Append(psSactionedType)
+                    strSQL.Append(" AND casesubtype = ").Append(SqlIdList(psSactionedType))
                     Select Case psSactionedType
                         Case "0"
                             strDaysFilter = "1"
@@ -250,43 +250,43 @@ Optional ByVal BlnCurrDesgTemp As Boolean = False, Optional ByVal psOrgShortName
             End If
 
             If Not psZone = "ALL" Then
-                strSQL.Append(" AND AreaCode = ").Append(psZone)
+                strSQL.Append(" AND AreaCode = ").Append(SqlIdList(psZone))
             End If
 
             If Not psWard = "ALL" Then
-                strSQL.Append(" AND WardId = ").Append(psWard)
+                strSQL.Append(" AND WardId = ").Append(SqlIdList(psWard))
             End If
             If Not psProposalType = "ALL" Then
-                strSQL.Append(" AND ProposalType = ").Append(psProposalType)
+                strSQL.Append(" AND ProposalType = ").Append(SqlIdList(psProposalType))
             End If
 
 
             If Not psPropStatus = "ALL" Then
-                strSQL.Append(" AND BP.ProposalStatus in (").Append(psPropStatus).Append(")")
+                strSQL.Append(" AND BP.ProposalStatus in (").Append(SqlIdList(psPropStatus)).Append(")")
             End If
 
             If Not psDwgSubStatus = "ALL" Then
-                strSQL.Append(" And BPS.DwgSubStatus in(").Append(psDwgSubStatus).Append(")")
+                strSQL.Append(" And BPS.DwgSubStatus in(").Append(SqlIdList(psDwgSubStatus)).Append(")")
             End If
 
             If Not psDocSubStatus = "ALL" Then
-                strSQL.Append(" And BPS.DocSubStatus in(").Append(psDocSubStatus).Append(")")
+                strSQL.Append(" And BPS.DocSubStatus in(").Append(SqlIdList(psDocSubStatus)).Append(")")
             End If
 
             If Not psSiteSubStatus = "ALL" Then
-                strSQL.Append(" And BPS.SiteSubStatus in(").Append(psSiteSubStatus).Append(")")
+                strSQL.Append(" And BPS.SiteSubStatus in(").Append(SqlIdList(psSiteSubStatus)).Append(")")
             End If
 
             If piCurrentDesig <> -1 Then
-                strSQL.Append(" AND Msg.CurrentDesignationId in (").Append(piCurrentDesig).Append(")")
+                strSQL.Append(" AND Msg.CurrentDesignationId in (").Append(SqlIdList(piCurrentDesig)).Append(")")
             End If
 
             If Not psMsgState = "ALL" Then
-                strSQL.Append(" AND Msg.state  in (").Append(psMsgState).Append(")")
+                strSQL.Append(" AND Msg.state  in (").Append(SqlIdList(psMsgState)).Append(")")
             End If
 
             If Not psArcID = "ALL" Then
-                strSQL.Append(" AND BP.ArchitectId  in (").Append(psArcID).Append(")")
+                strSQL.Append(" AND BP.ArchitectId  in (").Append(SqlIdList(psArcID)).Append(")")
             End If
 
             If psOffType = "1" Then 'Official Approval Status 'file should also be updated
@@ -297,7 +297,7 @@ Optional ByVal BlnCurrDesgTemp As Boolean = False, Optional ByVal psOrgShortName
 
 
             If Not PreFormat = "ALL" Then
-                strSQL.Append(" AND IsCheckedOut = ").Append(PreFormat)
+                strSQL.Append(" AND IsCheckedOut = ").Append(SqlIdList(PreFormat))
             End If
 
             If BlnCurrDesgTemp Then

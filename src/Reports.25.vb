@@ -43,20 +43,20 @@ Partial Public Class Reports
 
             'Get Case Type       
             If psCaseType <> "ALL" Then
-                lsCommand.Append(" And CaseType=").Append(psCaseType)
+                lsCommand.Append(" And CaseType=").Append(SqlIdList(psCaseType))
             End If
 
 
             'Get Proposal Type
             If psProposalType <> "ALL" Then
-                lsCommand.Append(" And ProposalType=").Append(psProposalType)
+                lsCommand.Append(" And ProposalType=").Append(SqlIdList(psProposalType))
             End If
 
 
             'Get Sanctioned/ Not Sanctioned
 
             If psSanctioned <> "ALL" Then
-                lsCommand.Append(" And CaseSubType=").Append(psSanctioned)
+                lsCommand.Append(" And CaseSubType=").Append(SqlIdList(psSanctioned))
 
                 Select Case psSanctioned
 
@@ -75,7 +75,7 @@ Partial Public Class Reports
             'Get Zone Name
             If Trim(piZone) <> "" Then
                 If Trim(piZone) <> "0" Then
-                    lsCommand.Append(" AND VW.AreaCode IN ( ").Append(piZone).Append(")")
+                    lsCommand.Append(" AND VW.AreaCode IN ( ").Append(SqlIdList(piZone)).Append(")")
                 End If
             End If
 
@@ -83,7 +83,7 @@ Partial Public Class Reports
 
             If Trim(piWard) <> "" Then
                 If Trim(piWard) <> "0" Then
-                    lsCommand.Append(" AND VW.WardID IN ( ").Append(piWard).Append(")")
+                    lsCommand.Append(" AND VW.WardID IN ( ").Append(SqlIdList(piWard)).Append(")")
                 End If
             End If
 
@@ -109,12 +109,12 @@ Partial Public Class Reports
             'Get Pre Format Type
 
             If psPreFormat <> "ALL" Then
-                lsCommand.Append(" AND VW.PreFormat = ").Append(psPreFormat)
+                lsCommand.Append(" AND VW.PreFormat = ").Append(SqlIdList(psPreFormat))
             End If
 
             'Get case by DCR Cell Status
             If DCRCellStatus <> "ALL" Then
-                lsCommand.Append(" AND VW.DwgSubStatus in(").Append(DCRCellStatus).Append(")")
+                lsCommand.Append(" AND VW.DwgSubStatus in(").Append(SqlIdList(DCRCellStatus)).Append(")")
             End If
             'Get Date Range
 
@@ -123,7 +123,7 @@ Partial Public Class Reports
             lsCommand.Append(" Group by RL.LocationID, VW.AreaCode, RL.LocationName, RL.LocationShortName  ")
 
             If Len(Trim(psSortOnColumn)) > 0 Then
-                lsCommand.Append(" order by ").Append(psSortOnColumn)
+                lsCommand.Append(" order by ").Append(SqlSortColumn(psSortOnColumn))
             Else
                 lsCommand.Append(" order by RL.LocationShortName ")
             End If

@@ -132,9 +132,9 @@ Partial Public Class Reports
                 End If
                 If Len(Trim(psSortOnColumn)) > 0 Then
                     If SortBy = SortOrd.ASCENDING Then
-                        LsWhereSearchClause += " Order by " & psSortOnColumn & " ASC "
+                        LsWhereSearchClause += " Order by " & SqlSortColumn(psSortOnColumn) & " ASC "
                     Else
-                        LsWhereSearchClause += " Order by  " & psSortOnColumn & " DESC "
+                        LsWhereSearchClause += " Order by  " & SqlSortColumn(psSortOnColumn) & " DESC "
                     End If
                 End If
             Else
@@ -172,9 +172,9 @@ Partial Public Class Reports
                 End If
                 If Len(Trim(psSortOnColumn)) > 0 Then
                     If SortBy = SortOrd.ASCENDING Then
-                        LsWhereSearchClause += " Order by " & psSortOnColumn & " ASC "
+                        LsWhereSearchClause += " Order by " & SqlSortColumn(psSortOnColumn) & " ASC "
                     Else
-                        LsWhereSearchClause += " Order by  " & psSortOnColumn & " DESC "
+                        LsWhereSearchClause += " Order by  " & SqlSortColumn(psSortOnColumn) & " DESC "
                     End If
                 End If
             End If

@@ -15,50 +15,50 @@ Partial Public Class Reports
             " ON Msg.MsgID = MT.MsgID AND MF.FlowId = MT.FlowId Inner Join Person P ON P.PostId=MT.TargetPostID LEFT OUTER JOIN BPPMC_PrevSanctionData Prv On Prv.ProposalID = PROP.ProposalID INNER JOIN Record$Location RL on RL.LocationID = PROP.AreaCode LEFT OUTER JOIN BP_SanctionDetails Sac On Sac.ProposalID=PROP.ProposalID WHERE MsgClsId = 6 AND MsgSubClsId = 1 " & _
             " AND Msg.MsgTypId = 3 AND Msg.MsgSubTypId = 0 "
             If Not Trim(psProposalStatus) = "-1" Then
-                sSQL += " And PROP.ProposalStatus In (" & psProposalStatus & ")"
+                sSQL += " And PROP.ProposalStatus In (" & SafeInList(psProposalStatus) & ")"
             End If
             If Not Trim(psArchitectID) = "-1" Then
-                sSQL += " And PROP.ArchitectID In (" & psArchitectID & ") "
+                sSQL += " And PROP.ArchitectID In (" & SafeInList(psArchitectID) & ") "
             End If
             If Not Trim(msMouza) = "-1" Then
-                sSQL += " And PROP.AreaCode In (" & msMouza & ") "
+                sSQL += " And PROP.AreaCode In (" & SafeInList(msMouza) & ") "
             End If
             If Not Trim(msCaseType) = "" Then
-                sSQL += " And PROP.CaseType In (" & msCaseType & ") "
+                sSQL += " And PROP.CaseType In (" & SafeInList(msCaseType) & ") "
             End If
             If Not Trim(msProposalType) = "" Then
-                sSQL += " And PROP.ProposalType In (" & msProposalType & ") "
+                sSQL += " And PROP.ProposalType In (" & SafeInList(msProposalType) & ") "
             End If
             If Not Trim(msProposedProject) = "" Then
-                sSQL += " And PROP.ProposedProject In (" & msProposedProject & ") "
+                sSQL += " And PROP.ProposedProject In (" & SafeInList(msProposedProject) & ") "
             End If
             If Not Trim(msTargetPostId) = "" Then
-                sSQL += " And MT.TARGETPOSTID In (" & msTargetPostId & ") "
+                sSQL += " And MT.TARGETPOSTID In (" & SafeInList(msTargetPostId) & ") "
             End If
             If Not Trim(msNoofFloors) = "" Then
-                sSQL += " And " & "DBO.getNoOfFloorsCount(" & "Prop.ProposalID) " & msNoofFloors
+                sSQL += " And " & "DBO.getNoOfFloorsCount(" & "Prop.ProposalID) " & SafeCompare(msNoofFloors)
             End If
             If Not Trim(msBuildingUse) = "" Then
-                sSQL += " And DBO.getBldUse(PROP.ProposalId) In ( " & msBuildingUse & ")"
+                sSQL += " And DBO.getBldUse(PROP.ProposalId) In ( " & SafeInList(msBuildingUse) & ")"
             End If
             If Not Trim(mdBuiltupArea) = "" Then
-                sSQL += " And case when Isnull(Sac.TotalResi_NonResi,0) > 0 then Isnull(Sac.TotalResi_NonResi,0) else A1.HowManyTrees end " & mdBuiltupArea
+                sSQL += " And case when Isnull(Sac.TotalResi_NonResi,0) > 0 then Isnull(Sac.TotalResi_NonResi,0) else A1.HowManyTrees end " & SafeCompare(mdBuiltupArea)
             End If
             If Not Trim(msPlotArea) = "" Then
-                sSQL += " And case when Isnull(PRV.GrossPlotAreaMini,0) > 0 then Isnull(PRV.GrossPlotAreaMini,0) else A1.PlotActualArea end " & msPlotArea
+                sSQL += " And case when Isnull(PRV.GrossPlotAreaMini,0) > 0 then Isnull(PRV.GrossPlotAreaMini,0) else A1.PlotActualArea end " & SafeCompare(msPlotArea)
             End If
             If Not Trim(msDisposeDays) = "" Then
                 sSQL += " And " & "CASE MF.OutwardDate WHEN '1/1/1900 12:00:00 PM'   " & _
-                               "THEN NULL  ELSE (DATEDIFF(D,convert(datetime, Prop.PahLName),MF.OutwardDate)) END " & msDisposeDays
+                               "THEN NULL  ELSE (DATEDIFF(D,convert(datetime, Prop.PahLName),MF.OutwardDate)) END " & SafeCompare(msDisposeDays)
             End If
             If Not Trim(msPendingDays) = "" Then
-                sSQL += " And " & "CASE MF.OutwardDate WHEN '1/1/1900 12:00:00 PM'   THEN DATEDIFF(D,convert(datetime, Prop.PahLName),GETDATE()) - dbo.getHoliday(convert(datetime, Prop.PahLName),GETDATE())  ELSE NULL END " & msPendingDays
+                sSQL += " And " & "CASE MF.OutwardDate WHEN '1/1/1900 12:00:00 PM'   THEN DATEDIFF(D,convert(datetime, Prop.PahLName),GETDATE()) - dbo.getHoliday(convert(datetime, Prop.PahLName),GETDATE())  ELSE NULL END " & SafeCompare(msPendingDays)
             End If
             If Not (msNoOfObjections = "") Then
-                sSQL += " And DBO.GetShowcouseObjectionCount(MF.MsgId,3) " & msNoOfObjections
+                sSQL += " And DBO.GetShowcouseObjectionCount(MF.MsgId,3) " & SafeCompare(msNoOfObjections)
             End If
             If Not (msNoOfShowCouse = "") Then
-                sSQL += " And DBO.GetShowcouseObjectionCount(MF.MsgId,2) " & msNoOfShowCouse
+                sSQL += " And DBO.GetShowcouseObjectionCount(MF.MsgId,2) " & SafeCompare(msNoOfShowCouse)
             End If
             sSQL &= clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "convert(datetime, IsNull(PahLName,'01/01/1900'))", " AND ", " BETWEEN ")
             sSQL += " Order By  MT.TARGETPOSTID"
@@ -100,13 +100,13 @@ Partial Public Class Reports
             sSQL = "SELECT ArchitectId, Replace(P.Name,'$',' ') as Name,  Replace(P.Address,'$',' ') as Address, CaseType, BuildingUse as BuildingUse, ProposalType as ProposalType,NoOfFloors as NoOfFloors,sum(NoOfFlats) AS Totaldwelling, sum(TotalReceived) as TotalReceived, sum(TotalApproved) as TotalApproved, sum(TotalObjection) as TotalObjection, sum(TotalShowcause) as TotalShowcause, sum(TotalRejected) as TotalRejected, sum(TotalPending) as TotalPending, FloorCount, P.Mobile as MobileNo ,P.RegistrationNo as RegistrationNo, P.PanNumber as EmpanelNo, Exp.RelievingDate as ValidityDate FROM vw_GenRptArchitectWise VW Left Outer Join Person P On P.PersonId=VW.ArchitectId Left Outer Join Exp_ServiceDetails Exp On P.PersonId=Exp.ExpId Where 1=1"
             sSQL &= clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "ProposalDate", " AND ", " BETWEEN ")
             If Not Trim(msCaseType) = "" Then
-                sSQL += " And CaseType In (" & msCaseType & ") "
+                sSQL += " And CaseType In (" & SafeInList(msCaseType) & ") "
             End If
             If Not Trim(psArchitectID) = "-1" Then
-                sSQL += " And ArchitectID In (" & psArchitectID & ") "
+                sSQL += " And ArchitectID In (" & SafeInList(psArchitectID) & ") "
             End If
             If Not Trim(msNoofFloors) = "" Then
-                sSQL += " And FloorCount " & msNoofFloors
+                sSQL += " And FloorCount " & SafeCompare(msNoofFloors)
             End If
             Select Case menHardCopyReceived
                 Case Reports.HardCoprReceived.All
@@ -116,25 +116,25 @@ Partial Public Class Reports
                     sSQL += " And PahLName='' "
             End Select
             If Not Trim(msDivisionId) = "-1" Then
-                sSQL += " And Division In ( " & msDivisionId & ")"
+                sSQL += " And Division In ( " & SafeInList(msDivisionId) & ")"
             End If
             If Not Trim(msBuildingUse) = "" Then
-                sSQL += " And BuildingUse In ( " & msBuildingUse & ")"
+                sSQL += " And BuildingUse In ( " & SafeInList(msBuildingUse) & ")"
             End If
             If Not Trim(msNoofDewelling) = "" Then
-                sSQL += " And NoOfFlats  " & msNoofDewelling
+                sSQL += " And NoOfFlats  " & SafeCompare(msNoofDewelling)
             End If
             If Not Trim(msProposalType) = "" Then
-                sSQL += " And ProposalType In (" & msProposalType & ") "
+                sSQL += " And ProposalType In (" & SafeInList(msProposalType) & ") "
             End If
             If Not Trim(msProposedProject) = "" Then
-                sSQL += " And ProposedProject In (" & msProposedProject & ") "
+                sSQL += " And ProposedProject In (" & SafeInList(msProposedProject) & ") "
             End If
             If Not Trim(psProposalStatus) = "-1" Then
-                sSQL += " And ProposalStatus In (" & psProposalStatus & ")"
+                sSQL += " And ProposalStatus In (" & SafeInList(psProposalStatus) & ")"
             End If
             If Not Trim(msMouza) = "-1" Then
-                sSQL += " And AreaCode In (" & msMouza & ") "
+                sSQL += " And AreaCode In (" & SafeInList(msMouza) & ") "
             End If
             sSQL += " GROUP BY ArchitectId, P.Name,CaseType, ProposalType, BuildingUse, NoOfFloors,FloorCount,P.Address,P.Mobile,P.RegistrationNo,P.PanNumber,Exp.RelievingDate "
             sSQL += " Order by P.Name,CaseType, ProposalType, BuildingUse, NoOfFloors, P.Address,P.Mobile,P.RegistrationNo,P.PanNumber,Exp.RelievingDate  ASC "
@@ -154,16 +154,16 @@ Partial Public Class Reports
             sSQL = "SELECT AreaCode, Mouza, CaseType, BuildingUse as BuildingUse, ProposalType as ProposalType,NoOfFloors as NoOfFloors, sum(NoOfFlats) AS Totaldwelling, sum(TotalReceived) as TotalReceived, sum(TotalApproved) as TotalApproved, sum(TotalObjection) as TotalObjection, sum(TotalShowcause) as TotalShowcause, sum(TotalRejected) as TotalRejected, sum(TotalPending) as TotalPending, FloorCount FROM vw_GenRptMouzaWise Where 1=1"
             sSQL &= clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "ProposalDate", " AND ", " BETWEEN ")
             If Not Trim(msCaseType) = "" Then
-                sSQL += " And CaseType In (" & msCaseType & ") "
+                sSQL += " And CaseType In (" & SafeInList(msCaseType) & ") "
             End If
             If Not Trim(msMouza) = "-1" Then
-                sSQL += " And AreaCode In (" & msMouza & ") "
+                sSQL += " And AreaCode In (" & SafeInList(msMouza) & ") "
             End If
             If Not Trim(psArchitectID) = "-1" Then
-                sSQL += " And ArchitectId In (" & psArchitectID & ") "
+                sSQL += " And ArchitectId In (" & SafeInList(psArchitectID) & ") "
             End If
             If Not Trim(msNoofFloors) = "" Then
-                sSQL += " And FloorCount " & msNoofFloors
+                sSQL += " And FloorCount " & SafeCompare(msNoofFloors)
             End If
             Select Case menHardCopyReceived
                 Case Reports.HardCoprReceived.All
@@ -173,22 +173,22 @@ Partial Public Class Reports
                     sSQL += " And PahLName='' "
             End Select
             If Not Trim(msDivisionId) = "-1" Then
-                sSQL += " And Division In ( " & msDivisionId & ")"
+                sSQL += " And Division In ( " & SafeInList(msDivisionId) & ")"
             End If
             If Not Trim(msBuildingUse) = "" Then
-                sSQL += " And BuildingUse In ( " & msBuildingUse & ")"
+                sSQL += " And BuildingUse In ( " & SafeInList(msBuildingUse) & ")"
             End If
             If Not Trim(msNoofDewelling) = "" Then
-                sSQL += " And NoOfFlats  " & msNoofDewelling
+                sSQL += " And NoOfFlats  " & SafeCompare(msNoofDewelling)
             End If
             If Not Trim(msProposalType) = "" Then
-                sSQL += " And ProposalType In (" & msProposalType & ") "
+                sSQL += " And ProposalType In (" & SafeInList(msProposalType) & ") "
             End If
             If Not Trim(msProposedProject) = "" Then
-                sSQL += " And ProposedProject In (" & msProposedProject & ") "
+                sSQL += " And ProposedProject In (" & SafeInList(msProposedProject) & ") "
             End If
             If Not Trim(psProposalStatus) = "-1" Then
-                sSQL += " And ProposalStatus In (" & psProposalStatus & ")"
+                sSQL += " And ProposalStatus In (" & SafeInList(psProposalStatus) & ")"
             End If
             sSQL += " GROUP BY AreaCode, Mouza, CaseType, ProposalType, BuildingUse, NoOfFloors,FloorCount "
             sSQL += " order by Mouza, CaseType, ProposalType, BuildingUse, NoOfFloors  ASC "
@@ -231,35 +231,35 @@ Partial Public Class Reports
                 sSQL = sSQL & msQueryType
             End If
             If Not Trim(msMouza) = "-1" Then
-                sSQL += " And AreaCode In (" & msMouza & ") "
+                sSQL += " And AreaCode In (" & SafeInList(msMouza) & ") "
             End If
             If Not Trim(psProposalStatus) = "-1" Then
-                sSQL += " And BP.ProposalStatus In (" & psProposalStatus & ") "
+                sSQL += " And BP.ProposalStatus In (" & SafeInList(psProposalStatus) & ") "
             End If
             If Not Trim(msCaseType) = "" Then
-                sSQL += " And BP.CaseType In (" & msCaseType & ") "
+                sSQL += " And BP.CaseType In (" & SafeInList(msCaseType) & ") "
             End If
             If Not Trim(msProposalType) = "" Then
-                sSQL += " And BP.ProposalType In (" & msProposalType & ") "
+                sSQL += " And BP.ProposalType In (" & SafeInList(msProposalType) & ") "
             End If
             If Not Trim(msProposedProject) = "" Then
-                sSQL += " And BP.ProposedProject In (" & msProposedProject & ") "
+                sSQL += " And BP.ProposedProject In (" & SafeInList(msProposedProject) & ") "
             End If
             If Not Trim(msPlotArea) = "" Then
-                sSQL += " And case when Isnull(PRV.GrossPlotAreaMini,0) > 0 then Isnull(PRV.GrossPlotAreaMini,0) else A1.PlotActualArea end " & msPlotArea
+                sSQL += " And case when Isnull(PRV.GrossPlotAreaMini,0) > 0 then Isnull(PRV.GrossPlotAreaMini,0) else A1.PlotActualArea end " & SafeCompare(msPlotArea)
             End If
             If Not Trim(msPlinthArea) = "" Then
-                sSQL += " And case when Isnull(Sac.PlinthArea,0) > 0 then Isnull(Sac.PlinthArea,0) else A1.PlotZone  end " & msPlinthArea
+                sSQL += " And case when Isnull(Sac.PlinthArea,0) > 0 then Isnull(Sac.PlinthArea,0) else A1.PlotZone  end " & SafeCompare(msPlinthArea)
             End If
             If Not Trim(msBuildingHeight) = "" Then
-                sSQL += " And case when Isnull(DBO.getMaxBuldHeight(BP.ProposalID),0) > 0 then Isnull(DBO.getMaxBuldHeight(BP.ProposalID),0) else HeightofBuilding end " & msBuildingHeight
+                sSQL += " And case when Isnull(DBO.getMaxBuldHeight(BP.ProposalID),0) > 0 then Isnull(DBO.getMaxBuldHeight(BP.ProposalID),0) else HeightofBuilding end " & SafeCompare(msBuildingHeight)
 
             End If
             If Not Trim(mdBuiltupArea) = "" Then
-                sSQL += " And case when Isnull(Sac.TotalResi_NonResi,0) > 0 then Isnull(Sac.TotalResi_NonResi,0) else A1.HowManyTrees end " & mdBuiltupArea
+                sSQL += " And case when Isnull(Sac.TotalResi_NonResi,0) > 0 then Isnull(Sac.TotalResi_NonResi,0) else A1.HowManyTrees end " & SafeCompare(mdBuiltupArea)
             End If
             If Not Trim(msDivisionId) = "-1" Then
-                sSQL += " And BP.WardId In ( " & msDivisionId & ")"
+                sSQL += " And BP.WardId In ( " & SafeInList(msDivisionId) & ")"
             End If
             sSQL += " Group By TC.BankName,TC.BranchName, TC.VerificationDate,RC.PaymentMode, RC.PayorderNo,RC.ReconcileDate,RC.BankName ,Mst1.Description,BP.BCPNO ,BP.ApplicantName,RL1.LocationName ,BP.AreaCode, BP.PlotNo "
             sSQL += " Order By TC.BankName, TC.VerificationDate"

@@ -25,7 +25,7 @@ Partial Public Class Reports
 
                 If msOrgShortName = "LORRETOR" Then
                     mstrSQL = mstrSQL + "Left Outer Join Record$Location RL On RL.LocationId=Prop.AReaCode Left Outer Join Record$Location RL1 On RL1.LocationId=RL.ParentLocationId Left Outer Join Record$Location RL2 On RL2.LocationId=RL1.ParentLocationId Where 1 = 1 AND AmountByAuthority > 0 "
-                    If Trim(msZoneId) <> "" Then mstrSQL = mstrSQL & " AND RL2.LocationId In ( " & msZoneId & ")"
+                    If Trim(msZoneId) <> "" Then mstrSQL = mstrSQL & " AND RL2.LocationId In ( " & SqlIdList(msZoneId) & ")"
                 Else
                     mstrSQL += " Where 1 = 1 AND AmountByAuthority > 0 "
                 End If
@@ -72,7 +72,7 @@ Partial Public Class Reports
                 End If
 
                 If psBudgetID <> "All" Then
-                    mstrSQL = mstrSQL & " AND BudgetID In ( " & psBudgetID & ")"
+                    mstrSQL = mstrSQL & " AND BudgetID In ( " & SqlIdList(psBudgetID) & ")"
                 End If
                 If Len(Trim(pdtFromDate)) = 0 Then
                     pdtFromDate = #1/1/1900#
@@ -103,9 +103,9 @@ Partial Public Class Reports
 
                 If Len(Trim(psSortOnColumn)) > 0 Then
                     If SortBy = SortOrd.ASCENDING Then
-                        mstrSQL = mstrSQL & " order by " & psSortOnColumn & " ASC "
+                        mstrSQL = mstrSQL & " order by " & SqlSortColumn(psSortOnColumn) & " ASC "
                     Else
-                        mstrSQL = mstrSQL & "  order by  " & psSortOnColumn & " DESC "
+                        mstrSQL = mstrSQL & "  order by  " & SqlSortColumn(psSortOnColumn) & " DESC "
                     End If
                 End If
             Else
@@ -172,7 +172,7 @@ Partial Public Class Reports
                 End If
 
                 If psBudgetID <> "All" Then
-                    mstrSQL = mstrSQL & " AND A.ParentId In ( " & psBudgetID & ")"
+                    mstrSQL = mstrSQL & " AND A.ParentId In ( " & SqlIdList(psBudgetID) & ")"
                 End If
                 If Len(Trim(pdtFromDate)) = 0 Then
                     pdtFromDate = #1/1/1900#
@@ -205,9 +205,9 @@ Partial Public Class Reports
 
                 If Len(Trim(psSortOnColumn)) > 0 Then
                     If SortBy = SortOrd.ASCENDING Then
-                        mstrSQL = mstrSQL & " order by " & psSortOnColumn & " ASC "
+                        mstrSQL = mstrSQL & " order by " & SqlSortColumn(psSortOnColumn) & " ASC "
                     Else
-                        mstrSQL = mstrSQL & " order by  " & psSortOnColumn & " DESC "
+                        mstrSQL = mstrSQL & " order by  " & SqlSortColumn(psSortOnColumn) & " DESC "
                     End If
                 End If
             End If

@@ -164,7 +164,7 @@ Partial Public Class Reports
             lsSql = "Select LocationName, " & _
                     " SUM(Inward) as Inward "
             If Trim(msBudgetHead) <> "" Then
-                lsSql = lsSql & "," & msBudgetHead & " From VW_ZoneWiseBudgetAmt Where 1=1 "
+                lsSql = lsSql & "," & SafeSelectList(msBudgetHead) & " From VW_ZoneWiseBudgetAmt Where 1=1 "
             Else
                 lsSql = lsSql & " From VW_ZoneWiseBudgetAmt Where 1=1"
             End If
@@ -265,9 +265,9 @@ Partial Public Class Reports
             End If
             If Len(Trim(psSortOnColumn)) > 0 Then
                 If SortBy = SortOrd.ASCENDING Then
-                    lsSql.Append(" order by " & psSortOnColumn & " ASC ")
+                    lsSql.Append(" order by " & SqlSortColumn(psSortOnColumn) & " ASC ")
                 Else
-                    lsSql.Append(" order by  " & psSortOnColumn & " DESC ")
+                    lsSql.Append(" order by  " & SqlSortColumn(psSortOnColumn) & " DESC ")
                 End If
             End If
             Return GetData(lsSql.ToString(), "", Nothing, "TCDataSource")
@@ -276,5 +276,14 @@ Partial Public Class Reports
         Finally
             lsSql = Nothing
         End Try
+    End Function
+
+    'Accepts a comma separated list of columns, each alone or inside one aggregate and with an optional alias, such as "SUM(A) as A"
+    Private Shared Function SafeSelectList(ByVal psList As String) As String
+        Const sItem As String = "\s*(?:\w+\s*\(\s*[\w.\[\]]+\s*\)|[\w.\[\]]+)(?:\s+as\s+[\w\[\]]+)?\s*"
+        If Not Regex.IsMatch(psList, "^" & sItem & "(?:," & sItem & ")*$", RegexOptions.IgnoreCase) Then
+            Throw New ArgumentException("Invalid column list.")
+        End If
+        Return psList
     End Function
 End Class

@@ -24,11 +24,11 @@ Partial Public Class Reports
                     "Left Outer Join B_ProjectDetails as Prop On Prop.ProposalID = BT.ProposalID " & _
                     " Where 1=1 " & _
                     " And AmountbyAuthority > 0 "
-            If Trim(psChallanId_Not_IN) <> "" Then lsSql = lsSql & " AND BT.ChallanId Not IN (" & psChallanId_Not_IN & ")"
+            If Trim(psChallanId_Not_IN) <> "" Then lsSql = lsSql & " AND BT.ChallanId Not IN (" & SqlIdList(psChallanId_Not_IN) & ")"
             If iPaymentStatus <> ChallanPaymentStatus.ALL Then lsSql = lsSql & " AND PaymentStatus  = " & iPaymentStatus
-            If msBudgetID <> "All" Then lsSql = lsSql & " And A.ID In (" & msBudgetID & ")"
+            If msBudgetID <> "All" Then lsSql = lsSql & " And A.ID In (" & SqlIdList(msBudgetID) & ")"
             If piProposalId > 0 Then lsSql = lsSql & " And Prop.ProposalID=" & piProposalId
-            If Trim(psChallanType) <> "" Then lsSql = lsSql & " And BT.ChallanType IN (" & psChallanType & ")"
+            If Trim(psChallanType) <> "" Then lsSql = lsSql & " And BT.ChallanType IN (" & SqlIdList(psChallanType) & ")"
             If Trim(psDeptType) <> "" Then
                 If InStr(1, psDeptType, ",") > 0 Then
                     psDeptType = GetComma(psDeptType)

@@ -29,7 +29,7 @@ Partial Public Class Reports
                 If InStr(1, psCaseType, ",") > 0 Then
                     lsCaseType = GetComma(psCaseType)
                 Else
-                    lsCaseType = psCaseType
+                    lsCaseType = SqlIdList(psCaseType)
                 End If
             End If
 
@@ -67,12 +67,12 @@ Partial Public Class Reports
 
             'Add Zone Filter
             If Trim(psZoneId) <> "" Then
-                lsSql = lsSql & " And ZoneId IN (" & psZoneId & ")"
+                lsSql = lsSql & " And ZoneId IN (" & SqlIdList(psZoneId) & ")"
             End If
 
             'Add Ward Filter
             If Trim(psWardId) <> "" Then
-                lsSql = lsSql & " And AreaCode IN (" & psWardId & ")"
+                lsSql = lsSql & " And AreaCode IN (" & SqlIdList(psWardId) & ")"
             End If
 
             'Add Case Type Filter
@@ -82,7 +82,7 @@ Partial Public Class Reports
                     psCaseType = GetComma(psCaseType)
                     lsSql = lsSql & " And CaseType IN (" & psCaseType & ")"
                 Else
-                    lsSql = lsSql & " And CaseType =" & psCaseType
+                    lsSql = lsSql & " And CaseType =" & SqlIdList(psCaseType)
                 End If
             End If
 
@@ -181,22 +181,22 @@ Partial Public Class Reports
 
             'filter on zone is selected
             If Trim(psZoneId) <> "" Then
-                lsSql = lsSql & " And RL2.LocationID IN (" & psZoneId & ")"
+                lsSql = lsSql & " And RL2.LocationID IN (" & SqlIdList(psZoneId) & ")"
             End If
 
             'filter on Ward is selected
             If Trim(psWardId) <> "" Then
-                lsSql = lsSql & " And AreaCode IN (" & psWardId & ")"
+                lsSql = lsSql & " And AreaCode IN (" & SqlIdList(psWardId) & ")"
             End If
 
             'filter on proposal status is selected
             If Trim(psProposalStatus) <> "" Then
-                lsSql = lsSql & " And ProposalStatus IN (" & psProposalStatus & ")"
+                lsSql = lsSql & " And ProposalStatus IN (" & SqlIdList(psProposalStatus) & ")"
             End If
 
             'filter on dwg sub status is selected
             If Trim(psDwgSubStatus) <> "" Then
-                lsSql = lsSql & " And PROP.ProposalID IN (Select ProposalID From BP_Proposal_Status PS Where PS.DwgSubStatus IN (" & psDwgSubStatus & "))"
+                lsSql = lsSql & " And PROP.ProposalID IN (Select ProposalID From BP_Proposal_Status PS Where PS.DwgSubStatus IN (" & SqlIdList(psDwgSubStatus) & "))"
             End If
 
             'Add Case Type Filter
@@ -206,7 +206,7 @@ Partial Public Class Reports
                     psCaseType = GetComma(psCaseType)
                     lsSql = lsSql & " And CaseType IN (" & psCaseType & ")"
                 Else
-                    lsSql = lsSql & " And CaseType =" & psCaseType
+                    lsSql = lsSql & " And CaseType =" & SqlIdList(psCaseType)
                 End If
             End If
 
@@ -374,7 +374,7 @@ Partial Public Class Reports
                 If InStr(1, psCaseType, ",") > 0 Then
                     lsCaseType = GetComma(psCaseType)
                 Else
-                    lsCaseType = psCaseType
+                    lsCaseType = SqlIdList(psCaseType)
                 End If
             End If
             lsSql = "Select ArchitectId, ArchitectName,SUM(TotalInward) as TotalInward, SUM(InProcess) as InProcess, SUM(PlanApprove) as PlanApprove, SUM(Approved) as Approved,SUM(Rejected) as Rejected, SUM(DocRejected) as DocRejected,(Select COUNT(B.ProposalID) From BPPMC_TemplateProposals B Inner Join BP_Proposal_Status BPS On B.ProposalID=BPS.ProposalID Inner Join Message Msg On B.DocID=Msg.MsgID "
@@ -391,17 +391,17 @@ Partial Public Class Reports
 
             'Add Architect Filter
             If Trim(psArchitectId) <> "" Then
-                lsSql = lsSql & " And ArchitectId IN (" & psArchitectId & ")"
+                lsSql = lsSql & " And ArchitectId IN (" & SqlIdList(psArchitectId) & ")"
             End If
 
             'Add Zone Filter
             If Trim(psZoneId) <> "" Then
-                lsSql = lsSql & " And ZoneId IN (" & psZoneId & ")"
+                lsSql = lsSql & " And ZoneId IN (" & SqlIdList(psZoneId) & ")"
             End If
 
             'Add Ward Filter
             If Trim(psWardId) <> "" Then
-                lsSql = lsSql & " And AreaCode IN (" & psWardId & ")"
+                lsSql = lsSql & " And AreaCode IN (" & SqlIdList(psWardId) & ")"
             End If
 
             'Add Case Type Filter
@@ -411,7 +411,7 @@ Partial Public Class Reports
                     psCaseType = GetComma(psCaseType)
                     lsSql = lsSql & " And CaseType IN (" & psCaseType & ")"
                 Else
-                    lsSql = lsSql & " And CaseType =" & psCaseType
+                    lsSql = lsSql & " And CaseType =" & SqlIdList(psCaseType)
                 End If
             End If
 
