@@ -172,7 +172,7 @@ Partial Public Class Reports
                 End If
 
                 If psBudgetID <> "All" Then
-                    mstrSQL = mstrSQL & " AND A.ParentId In ( " & SqlIdList(psBudgetID) & ")"
+                    mstrSQL = mstrSQL & " AND Mst1.Id In ( " & SqlIdList(psBudgetID) & ")"
                 End If
                 If Len(Trim(pdtFromDate)) = 0 Then
                     pdtFromDate = #1/1/1900#

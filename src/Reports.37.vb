@@ -161,7 +161,7 @@ Partial Public Class Reports
                         sSqlString = sSqlString & " AND PaymentStatus  = " & iPaymentStatus
                     End If
                     If psBudgetID <> "All" Then
-                        sSqlString = sSqlString & " AND A.ParentID=0 and BudgetID In ( " & psBudgetID & ")"
+                        sSqlString = sSqlString & " AND Mst1.Id In ( " & psBudgetID & ")"
                     End If
                     If Len(Trim(pdtFromDate)) = 0 Then
                         pdtFromDate = #1/1/1900#
@@ -339,7 +339,7 @@ Partial Public Class Reports
                         sSqlString = sSqlString & " AND PaymentStatus  = " & iPaymentStatus
                     End If
                     If psBudgetID <> "All" Then
-                        sSqlString = sSqlString & " AND A.ParentID=0 and BudgetID In ( " & psBudgetID & ")"
+                        sSqlString = sSqlString & " AND Mst1.Id In ( " & psBudgetID & ")"
                     End If
                     If Len(Trim(pdtFromDate)) = 0 Then
                         pdtFromDate = #1/1/1900#
@@ -518,7 +518,7 @@ Partial Public Class Reports
                         sSqlString = sSqlString & " AND PaymentStatus  = " & iPaymentStatus
                     End If
                     If psBudgetID <> "All" Then
-                        sSqlString = sSqlString & " AND A.ParentID=0 and BudgetID In ( " & psBudgetID & ")"
+                        sSqlString = sSqlString & " AND Mst1.Id In ( " & psBudgetID & ")"
                     End If
                     If Len(Trim(pdtFromDate)) = 0 Then
                         pdtFromDate = #1/1/1900#

@@ -93,6 +93,7 @@ Public Class Reports34To40Tests
         Assert.Equal({"10", "20"}, Col(loRows, "BudgetID"))
         Assert.Equal({"80", "70"}, Col(loRows, "AmountByAuthority"))
         Assert.Equal("Asha B Rao", loRows(0)("OWNERNAME"))
+        Assert.Equal({"80"}, Col(Rows(moReports.GetBudgetDetailsNew(psBudgetID:="10", pdtFromDate:=New Date(2024, 2, 1), pdtToDate:=New Date(2024, 2, 29), psSortOnColumn:="ChallanNo", menBudgetHeadType:=Reports.BudgetHeadType.WithOutChild)), "AmountByAuthority"))
     End Sub
 
     <Fact>
@@ -326,6 +327,7 @@ Public Class Reports34To40Tests
         loRows = Rows(moReports.B_GetBudgetDetailsNew(piProposalStatus:=1, pdtFromDate:=New Date(2024, 2, 1), pdtToDate:=New Date(2024, 2, 29), menBudgetHeadType:=Reports.BudgetHeadType.WithOutChild))
         Assert.Equal({"10"}, Col(loRows, "BudgetID"))
         Assert.Equal(80D, CDec(loRows(0)("AmountByAuthority")))
+        Assert.Equal(80D, CDec(Rows(moReports.B_GetBudgetDetailsNew(psBudgetID:="10", pdtFromDate:=New Date(2024, 2, 1), pdtToDate:=New Date(2024, 2, 29), menBudgetHeadType:=Reports.BudgetHeadType.WithOutChild)).Single()("AmountByAuthority")))
         Assert.Equal("01/01/1900", Rows(moReports.B_GetBudgetDetailsNew(sFileNo:="T2", menBudgetHeadType:=Reports.BudgetHeadType.WithOutChild)).Single()("CCDate"))
     End Sub
 
