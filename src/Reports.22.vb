@@ -129,7 +129,7 @@ Partial Public Class Reports
             If psDocSubStatus <> "ALL" Then lsQueries.Append(" And BPS.DocSubStatus in(").Append(SqlIdList(psDocSubStatus)).Append(")")
             If psSiteSubStatus <> "ALL" Then lsQueries.Append(" And BPS.SiteSubStatus in(").Append(SqlIdList(psSiteSubStatus)).Append(")")
 
-            If piCurrentDesig <> -1 Then lsQueries.Append(" AND Msg.CurrentDesignationId in (").Append(SqlIdList(piCurrentDesig)).Append(")")
+            If piCurrentDesig <> "-1" Then lsQueries.Append(" AND Msg.CurrentDesignationId in (").Append(SqlIdList(piCurrentDesig)).Append(")")
 
             If psMsgState <> "ALL" Then lsQueries.Append(" AND Msg.state  in (").Append(SqlIdList(psMsgState)).Append(")")
             If psArcID <> "ALL" Then lsQueries.Append(" AND BP.ArchitectId  in (").Append(SqlIdList(psArcID)).Append(")")

@@ -117,7 +117,7 @@ Partial Public Class Reports
                 strSQL.Append(" And BPS.SiteSubStatus in(").Append(SqlIdList(psSiteSubStatus)).Append(")")
             End If
 
-            If piCurrentDesig <> -1 Then
+            If piCurrentDesig <> "-1" Then
                 strSQL.Append(" AND Msg.CurrentDesignationId in (").Append(SqlIdList(piCurrentDesig)).Append(")")
             End If
 
@@ -277,7 +277,7 @@ Optional ByVal BlnCurrDesgTemp As Boolean = False, Optional ByVal psOrgShortName
                 strSQL.Append(" And BPS.SiteSubStatus in(").Append(SqlIdList(psSiteSubStatus)).Append(")")
             End If
 
-            If piCurrentDesig <> -1 Then
+            If piCurrentDesig <> "-1" Then
                 strSQL.Append(" AND Msg.CurrentDesignationId in (").Append(SqlIdList(piCurrentDesig)).Append(")")
             End If
 

@@ -165,6 +165,8 @@ Partial Public Class Reports
 
 
             If pdtToDate = #1/1/1900# Then pdtToDate = Now()
+            If piZone <> 0 Then lsCommand.Append(" AND AreaCode = ").Append(piZone)
+            If piWard <> 0 Then lsCommand.Append(" AND WardID = ").Append(piWard)
 
 
             'Get Date Range
@@ -237,12 +239,12 @@ Partial Public Class Reports
 
 
             If CaseSubType <> "ALL" Then
-                lsCommand.Append(" AND CaseSubType in(").Append(CaseSubType).Append(")")
+                lsCommand.Append(" AND CaseSubType in(").Append(SqlIdList(CaseSubType)).Append(")")
             End If
 
             If Trim(AreaCode) <> "" Then
                 If AreaCode <> "-1" Then
-                    lsCommand.Append(" AND AreaCode in(").Append(AreaCode).Append(")")
+                    lsCommand.Append(" AND AreaCode in(").Append(SqlIdList(AreaCode)).Append(")")
                 End If
             End If
 
@@ -296,12 +298,12 @@ Partial Public Class Reports
 
 
             If CaseSubType <> "ALL" Then
-                lsCommand1.Append(" AND CaseSubType in(").Append(CaseSubType).Append(")")
+                lsCommand1.Append(" AND CaseSubType in(").Append(SqlIdList(CaseSubType)).Append(")")
             End If
 
             If Trim(AreaCode) <> "" Then
                 If AreaCode <> "-1" Then
-                    lsCommand1.Append(" AND AreaCode in(").Append(AreaCode).Append(")")
+                    lsCommand1.Append(" AND AreaCode in(").Append(SqlIdList(AreaCode)).Append(")")
                 End If
             End If
 
@@ -360,12 +362,12 @@ Partial Public Class Reports
                          " from vwAreaPassInRules where 1=1")
 
             If CaseSubType <> "ALL" Then
-                lsCommand.Append(" AND CaseSubType in(").Append(CaseSubType).Append(")")
+                lsCommand.Append(" AND CaseSubType in(").Append(SqlIdList(CaseSubType)).Append(")")
             End If
 
             If Trim(AreaCode) <> "-1" Then
                 If Trim(AreaCode) <> "0" Then
-                    lsCommand.Append(" AND AreaCode in (").Append(AreaCode).Append(")")
+                    lsCommand.Append(" AND AreaCode in (").Append(SqlIdList(AreaCode)).Append(")")
                 End If
             End If
             lsCommand.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, msCondition, " AND ", " BETWEEN "))
@@ -379,12 +381,12 @@ Partial Public Class Reports
                         " from vwAreaApproved where 1=1")
 
             If CaseSubType <> "ALL" Then
-                lsCommand.Append(" AND CaseSubType in(").Append(CaseSubType).Append(")")
+                lsCommand.Append(" AND CaseSubType in(").Append(SqlIdList(CaseSubType)).Append(")")
             End If
 
             If Trim(AreaCode) <> "-1" Then
                 If Trim(AreaCode) <> "0" Then
-                    lsCommand.Append(" AND AreaCode in (").Append(AreaCode).Append(")")
+                    lsCommand.Append(" AND AreaCode in (").Append(SqlIdList(AreaCode)).Append(")")
                 End If
             End If
             lsCommand.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, msCondition, " AND ", " BETWEEN "))
@@ -410,12 +412,12 @@ Partial Public Class Reports
                          " from vwAreaBUPassInRules where 1=1")
 
             If CaseSubType <> "ALL" Then
-                lsCommand.Append(" AND CaseSubType in(").Append(CaseSubType).Append(")")
+                lsCommand.Append(" AND CaseSubType in(").Append(SqlIdList(CaseSubType)).Append(")")
             End If
 
             If Trim(AreaCode) <> "-1" Then
                 If Trim(AreaCode) <> "0" Then
-                    lsCommand.Append(" AND AreaCode in (").Append(AreaCode).Append(")")
+                    lsCommand.Append(" AND AreaCode in (").Append(SqlIdList(AreaCode)).Append(")")
                 End If
             End If
             lsCommand.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, msCondition, " AND ", " BETWEEN "))
@@ -429,12 +431,12 @@ Partial Public Class Reports
                         " from vwAreaBUApproved where 1=1")
 
             If CaseSubType <> "ALL" Then
-                lsCommand.Append(" AND CaseSubType in(").Append(CaseSubType).Append(")")
+                lsCommand.Append(" AND CaseSubType in(").Append(SqlIdList(CaseSubType)).Append(")")
             End If
 
             If Trim(AreaCode) <> "-1" Then
                 If Trim(AreaCode) <> "0" Then
-                    lsCommand.Append(" AND AreaCode in (").Append(AreaCode).Append(")")
+                    lsCommand.Append(" AND AreaCode in (").Append(SqlIdList(AreaCode)).Append(")")
                 End If
             End If
             lsCommand.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, msCondition, " AND ", " BETWEEN "))

@@ -112,6 +112,7 @@ Public Class Reports21To27Tests
         Assert.Equal("South", loRow("Zone"))
         Execute("UPDATE dbo.message$document SET ischeckedout = 0 WHERE docid = 101")
         Assert.Equal({"B2"}, Col(Rows(moReports.GetFileApprovedDetail(pdtFromDate:=D(3, 1), psOffType:="0", PreFormat:="1")), "BCPNo"))
+        Assert.Equal({"B1", "B2"}, Col(Rows(moReports.GetFileApprovedDetail(pdtFromDate:=D(3, 1), psOffType:="0", piCurrentDesig:="4, 6")), "BCPNo"))
     End Sub
 
     <Fact>
@@ -237,6 +238,7 @@ Public Class Reports21To27Tests
 
         Assert.Equal({"20/03/2024", "05/03/2024", "02/03/2024", "28/02/2024"}, Col(loRows, "FileDate"))
         Assert.Equal(1, CInt(loRows(1)("FailedInRules")))
+        Assert.Equal({"28/02/2024"}, Col(Rows(moReports.GetDCRStatusWithDate(pdtFromDate:=D(2, 1), pdtToDate:=D(3, 31), piZone:=2)), "FileDate"))
     End Sub
 
     Private Const SummCols As String = "totrec, passinrules, sancareapassinrules, failedinrules, scrpending, scrntdn, approved, sancareaapproved, casesubtype, areacode, inwarddate, subdivisionlayoutdate, docreceivedate"
