@@ -109,7 +109,7 @@ Partial Public Class Reports
                     LsWhereSearchClause = LsWhereSearchClause & " And ChallanStatus=" & iPaymentStatus
                 End If
                 If Trim(psZoneId) <> "" Then
-                    LsWhereSearchClause = LsWhereSearchClause & " And AreaCode In (" & psZoneId & ")"
+                    LsWhereSearchClause = LsWhereSearchClause & " And AreaCode In (" & SqlIdList(psZoneId) & ")"
                 End If
 
                 If Len(Trim(pdtPaymentFromDate)) = 0 Then
@@ -148,7 +148,7 @@ Partial Public Class Reports
                     LsWhereSearchClause = LsWhereSearchClause & " And ChallanStatus=" & iPaymentStatus
                 End If
                 If Trim(psZoneId) <> "" Then
-                    LsWhereSearchClause = LsWhereSearchClause & " And AreaCode In (" & psZoneId & ")"
+                    LsWhereSearchClause = LsWhereSearchClause & " And AreaCode In (" & SqlIdList(psZoneId) & ")"
                 End If
 
                 If Len(Trim(pdtPaymentFromDate)) = 0 Then

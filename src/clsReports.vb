@@ -118,7 +118,7 @@ Public Class clsReports
                            " MA.EndDate as SiteVisitCompetedOn  , ").Append( _
                            " isNull((SELECT Remarks FROM ").Append(msDataBaseName).Append( _
                            "." & DBUser & "Message_FLow MF WHERE FlowID= (Select max(FlowID) from ").Append(msDataBaseName).Append( _
-                           "." & DBUser & "Message_FLow ) And  MF.Msgid = MA.ActionID ), ' ') as Remarks , ").Append(" MFT.TargetID, ").Append( _
+                           "." & DBUser & "Message_FLow WHERE Msgid = MA.ActionID) And  MF.Msgid = MA.ActionID ), ' ') as Remarks , ").Append(" MFT.TargetID, ").Append( _
                            " replace(P.Name,'$',' ') as MSName ").Append(" FROM ").Append(msDataBaseName).Append("." & DBUser & "Message M1, ").Append( _
                            msTCDataBaseName).Append("." & DBUser & "BPPMC_TemplateProposals PROP, ").Append(" ").Append(msDataBaseName).Append("." & DBUser & "Message$ActionItem MA , ").Append( _
                            " ").Append(msDataBaseName).Append("." & DBUser & "Message_Flow MF, ").Append(" ").Append(msDataBaseName).Append("." & DBUser & "Message_Flow_Target MFT, ").Append( _
@@ -314,7 +314,7 @@ Public Class clsReports
                             sCCNo = GetComma(sCCNo)
                             ssql.Append(" AND PROP.CCNo in (").Append(sCCNo).Append(")")
                         Else
-                            ssql.Append(" AND PROP.CCNo LIKE '").Append(sCCNo).Append("%'")
+                            ssql.Append(" AND PROP.CCNo LIKE '").Append(Replace(sCCNo, "'", "''")).Append("%'")
                         End If
                     End If
 
@@ -495,7 +495,7 @@ Public Class clsReports
                             sCCNo = GetComma(sCCNo)
                             ssql.Append(" AND PROP.CCNo in (").Append(sCCNo).Append(")")
                         Else
-                            ssql.Append(" AND PROP.CCNo LIKE '").Append(sCCNo).Append("%'")
+                            ssql.Append(" AND PROP.CCNo LIKE '").Append(Replace(sCCNo, "'", "''")).Append("%'")
                         End If
                     End If
 
@@ -1644,7 +1644,7 @@ Public Class clsReports
                             sCCNo = GetComma(sCCNo)
                             ssql.Append(" AND PROP.CCNo in (").Append(sCCNo).Append(")")
                         Else
-                            ssql.Append(" AND PROP.CCNo LIKE '").Append(sCCNo).Append("%'")
+                            ssql.Append(" AND PROP.CCNo LIKE '").Append(Replace(sCCNo, "'", "''")).Append("%'")
                         End If
                     End If
 
