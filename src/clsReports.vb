@@ -1429,7 +1429,7 @@ Public Class clsReports
             End If
 
             If UCase(Status) <> "ALL" Then
-                ssql.Append(" AND Msg.State=").Append(CInt(Status))
+                ssql.Append(" AND Msg.State=").Append(GetComma(Status))
             End If
 
 
@@ -1604,9 +1604,9 @@ Public Class clsReports
                     End If
                     If UCase(sProposalType) <> "ALL" Then
                         ssql.Append(" And (GutNo in ")
-                        ssql.Append("(select PlotId from BP_colony_Plots where landuse=" & CInt(sProposalType) & ")")
+                        ssql.Append("(select PlotId from BP_colony_Plots where landuse=" & GetComma(sProposalType) & ")")
                         ssql.Append(" or GutNo in")
-                        ssql.Append("(select Id from BP_Misc where ParentId=" & CInt(sProposalType) & "))")
+                        ssql.Append("(select Id from BP_Misc where ParentId=" & GetComma(sProposalType) & "))")
                     End If
                     If UCase(sSanctionedType) <> "ALL" Then
                         ssql.Append(" AND SanctionType =" & CInt(sSanctionedType))
@@ -1711,7 +1711,7 @@ Public Class clsReports
                         End If
                     End If
                     If UCase(sSanctionedType) <> "ALL" Then
-                        ssql.Append(" AND PROP.CaseSubType =").Append(CInt(sSanctionedType)).Append("")
+                        ssql.Append(" AND PROP.CaseSubType =").Append(GetComma(sSanctionedType)).Append("")
                     End If
                     ssql.Append(clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "ApprovedDate", " AND ", " BETWEEN "))
 
