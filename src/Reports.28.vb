@@ -64,7 +64,7 @@ Partial Public Class Reports
             If pdtToDate = #1/1/1900# Then
                 pdtToDate = Now()
             End If
-            If ChallanStatus <> "-1" Then
+            If Trim(msType) <> "" Then
                 msSelectQuery += " And Mst1.Type In(" & clsEnums.GetQuote(msType, False) & ") "
             End If
             msSelectQuery += clsEnums.GetDateRangeFilteration(pdtFromDate, pdtToDate, "BT.VerificationDate", " AND ", " BETWEEN ")

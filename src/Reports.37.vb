@@ -303,7 +303,7 @@ Partial Public Class Reports
                                   " Left Outer Join B_ProposalChallanReceipt as RC On " & _
                                   " RC.ChallanID = BD.ChallanID  Left Outer Join B_ProjectDetails as Prop On " & _
                                   "Prop.ProposalID = TC.ProposalID  " & _
-                                  " Left Outer Join Person as P On P.PersonId = PROP.ApplicantId " & _
+                                  " Left Outer Join Person as P On P.PersonId = PROP.ApplicantId Left Outer Join Message as Msg On Msg.MsgId = Prop.DocId " & _
                                   " Where 1 = 1 AND AmountByAuthority > 0 "
                     If UCase(sApplicationTyp) <> "ALL" Then
                         If InStr(1, sApplicationTyp, ",") > 0 Then
@@ -482,7 +482,7 @@ Partial Public Class Reports
                                   " Left Outer Join B_ProposalChallanReceipt as RC On " & _
                                   " RC.ChallanID = BD.ChallanID  Left Outer Join B_ProjectDetails as Prop On " & _
                                   "Prop.ProposalID = TC.ProposalID  " & _
-                                  " Left Outer Join Person as P On P.PersonId = PROP.ApplicantId " & _
+                                  " Left Outer Join Person as P On P.PersonId = PROP.ApplicantId Left Outer Join Message as Msg On Msg.MsgId = Prop.DocId " & _
                                   " Where 1 = 1 AND AmountByAuthority > 0 "
                     If UCase(sApplicationTyp) <> "ALL" Then
                         If InStr(1, sApplicationTyp, ",") > 0 Then

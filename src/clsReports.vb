@@ -1453,6 +1453,7 @@ Public Class clsReports
             Return GetData(ssql.ToString, "", Nothing, "TCDataSource")
 
         Catch ex As Exception
+            clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.Reports", "clsReports", "GetStatusReport", ex.Message)
         End Try
 
     End Function
@@ -1521,6 +1522,7 @@ Public Class clsReports
             Return GetData(ssql.ToString, "", Nothing, "TCDataSource")
 
         Catch ex As Exception
+            clsFunctions.ErrorLog(Today, "RALNETEC.BPAMS.Reports", "clsReports", "GetApproveTimeLimits", ex.Message)
         End Try
     End Function
 

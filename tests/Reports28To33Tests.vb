@@ -81,6 +81,8 @@ Public Class Reports28To33Tests
         Assert.Equal(500D, CDec(loRow("TotAmount")))
         Assert.Equal("01/12/2024", loRow("ReceivedDate"))
         Assert.Equal("R11", loRow("ReceiptNo"))
+        ' With no status the head type still filters: no head of type D is booked.
+        Assert.Empty(Db.Rows(moReports.GetDailyCollection(pdtFromDate:=#1/1/2024#, pdtToDate:=#1/31/2024#, msType:="D")))
     End Sub
 
     <Fact>
@@ -88,7 +90,7 @@ Public Class Reports28To33Tests
         Seed()
         Assert.Equal({"B1"}, Col(moReports.GetDailyCollection("x, 1", #1/1/2024#, #12/31/2024#), "FileNo"))
         Assert.Empty(Db.Rows(moReports.GetDailyCollection("0 ,y", #1/1/2024#, #12/31/2024#)))
-        ' With a status, the head type filters too: no challan head of type D is booked on a parent of type D.
+        ' The head type filters too: no challan head of type D is booked on a parent of type D.
         Assert.Empty(Db.Rows(moReports.GetDailyCollection("0,1", #1/1/2024#, #12/31/2024#, "D")))
     End Sub
 
