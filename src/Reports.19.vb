@@ -1,5 +1,4 @@
 Imports System.Text
-Imports System.Text.RegularExpressions
 Imports RALNETEC.DataAccess
 Imports System.Data.SqlClient
 Partial Public Class Reports

@@ -1,5 +1,4 @@
 Imports System.text
-Imports System.Text.RegularExpressions
 Imports System.Data
 Imports System.Data.OracleClient
 Imports RALNETEC.Grievance.BO
